@@ -1,0 +1,50 @@
+Partial Class FormMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents PopUpToolbarZoomObject As System.Windows.Forms.ToolStripButton
+    Friend WithEvents PopUpToolStrip2 As System.Windows.Forms.ToolStrip
+    Friend WithEvents PopupToolbarCreateFigure As System.Windows.Forms.ToolStripButton
+    Friend WithEvents PopUpToolbarClone As System.Windows.Forms.ToolStripButton
+    Friend WithEvents PopUpToolbarProfile As System.Windows.Forms.ToolStripButton
+    Friend WithEvents PopUpToolbarPaint As System.Windows.Forms.ToolStripButton
+    Friend WithEvents PopUpToolbarTextToolbar As System.Windows.Forms.ToolStripButton
+    Friend WithEvents PopUpToolbarTerrainToolbar As System.Windows.Forms.ToolStripButton
+    Friend WithEvents PopupToolbarUndo As System.Windows.Forms.ToolStripButton
+    Friend WithEvents PopupToolbarRedo As System.Windows.Forms.ToolStripButton
+    Friend WithEvents PopupToolbarFront As System.Windows.Forms.ToolStripButton
+    Friend WithEvents PopupToolbarBack As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator32 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator34 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents PopupToolbarDeleteFigureDef As System.Windows.Forms.ToolStripButton
+    Friend WithEvents PopUpToolbarElevate As System.Windows.Forms.ToolStripButton
+    Friend WithEvents PopupToolbarLast As System.Windows.Forms.ToolStripButton
+    Friend WithEvents TreeViewMenuZoomtoObject As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents LayerPropertiesToolStrip1 As System.Windows.Forms.ToolStrip
+    Friend WithEvents LayerPropertiesVisibleButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents LayerPropertiesHiddenButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents LayerPropertiesFrozenButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents FiguresTabToolStrip As System.Windows.Forms.ToolStrip
+    Friend WithEvents FiguresOpenToolstripButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ChangeToolstripButton As System.Windows.Forms.ToolStripButton
+    Friend WithEvents LayerPropertiesLayersEdit As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator31 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents PropertiesEndCapsToolStrip As System.Windows.Forms.ToolStrip
+    Friend WithEvents PropertiesToolstripStartEndcap As System.Windows.Forms.ToolStripDropDownButton
+    Friend WithEvents ToolStripMenuItem9 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem10 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem11 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem12 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem13 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem14 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem15 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PropertiesToolstripEndEndcap As System.Windows.Forms.ToolStripDropDownButton
+    Friend WithEvents ToolStripMenuItem16 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem17 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem18 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem19 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem20 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem21 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem22 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PopupToolbarZoomLast As System.Windows.Forms.ToolStripButton
+End Class
