@@ -201,8 +201,8 @@ Partial Module Commands_A_D
                                 ' cursor, clamped to the range CRScale/100 to CRScale*3. Example:
                                 ' a distance of 10 gives 7.
                                 thisDragData.dragobject.radius = 0.7 * Sqrt((thisDragData.dragobject.x1 - thisDragData.dragoverx) ^ 2 + (thisDragData.dragobject.y1 - thisDragData.dragovery) ^ 2)
-                                If thisDragData.dragobject.radius < Drawings.Item(CurrentDrawingIndex).DrawScreen.CRScale / 100 Then thisDragData.dragobject.radius = Drawings.Item(CurrentDrawingIndex).DrawScreen.CRScale / 100
-                                If thisDragData.dragobject.radius > Drawings.Item(CurrentDrawingIndex).DrawScreen.CRScale * 3 Then thisDragData.dragobject.radius = Drawings.Item(CurrentDrawingIndex).DrawScreen.CRScale * 3
+                                If thisDragData.dragobject.radius < Drawings(CurrentDrawingIndex).DrawScreen.CRScale / 100 Then thisDragData.dragobject.radius = Drawings(CurrentDrawingIndex).DrawScreen.CRScale / 100
+                                If thisDragData.dragobject.radius > Drawings(CurrentDrawingIndex).DrawScreen.CRScale * 3 Then thisDragData.dragobject.radius = Drawings(CurrentDrawingIndex).DrawScreen.CRScale * 3
                             Case 26
                                 ' Shifts the anchor x1, y1 so that the (bx2, by1) box corner lands
                                 ' on the cursor. The box itself is not updated here.
@@ -234,11 +234,11 @@ Partial Module Commands_A_D
                         If thisDragData.fixedobject.FontSize > 0 Then
                             fontscale = thisDragData.fixedobject.FontSize
                         Else
-                            fontscale = Drawings.Item(CurrentDrawingIndex).DrawScreen.CRScale / 30
+                            fontscale = Drawings(CurrentDrawingIndex).DrawScreen.CRScale / 30
                         End If
                         thisDragData.dragobject.FontSize = fontscale + (ty - tx)
-                        If thisDragData.dragobject.FontSize < Drawings.Item(CurrentDrawingIndex).DrawScreen.CRScale / 100 Then thisDragData.dragobject.FontSize = Drawings.Item(CurrentDrawingIndex).DrawScreen.CRScale / 100
-                        If thisDragData.dragobject.FontSize > Drawings.Item(CurrentDrawingIndex).DrawScreen.CRScale * 3 Then thisDragData.dragobject.FontSize = Drawings.Item(CurrentDrawingIndex).DrawScreen.CRScale * 3
+                        If thisDragData.dragobject.FontSize < Drawings(CurrentDrawingIndex).DrawScreen.CRScale / 100 Then thisDragData.dragobject.FontSize = Drawings(CurrentDrawingIndex).DrawScreen.CRScale / 100
+                        If thisDragData.dragobject.FontSize > Drawings(CurrentDrawingIndex).DrawScreen.CRScale * 3 Then thisDragData.dragobject.FontSize = Drawings(CurrentDrawingIndex).DrawScreen.CRScale * 3
                     Case 26    'move dimension
                         ttextobjectwidth = thisDragData.dragobject.bx2 - thisDragData.dragoverx
                         ttextobjectheight = thisDragData.dragobject.by1 - thisDragData.dragovery
@@ -500,7 +500,7 @@ Partial Module Commands_A_D
         Next
         ' The lock-free radius rule reads the figure row from DragFigure and CurrentDrawingIndex,
         ' not from the parameters. For FillStyle 3 or -3 it also scales the figure's radius by dr.
-        If Abs(Drawings.Item(CurrentDrawingIndex).ObjectArray(DragFigure).FillStyle) = 3 And thisDD.PicDragged <> 28 Then thisGroup.Figure.radius = thisGroup.Figure.radius * dr
+        If Abs(Drawings(CurrentDrawingIndex).ObjectArray(DragFigure).FillStyle) = 3 And thisDD.PicDragged <> 28 Then thisGroup.Figure.radius = thisGroup.Figure.radius * dr
 
     End Sub
     ''' <summary>
@@ -516,20 +516,20 @@ Partial Module Commands_A_D
         Dim thisfigurerow As Integer
         Dim objectlist() As Integer
         ReDim objectlist(0)
-        Dim thisobjectkc As Integer = Drawings.Item(CurrentDrawingIndex).ObjectArray(thisobjectrow).kc
+        Dim thisobjectkc As Integer = Drawings(CurrentDrawingIndex).ObjectArray(thisobjectrow).kc
         exitflag2 = False
         Call MakeObjectName(strwork, thisobjectkc)
         ' For a figure, the lock is read from ThisDragFigure, not thisobjectrow. A locked figure
         ' with an empty object list gets no prompt and is not unlocked.
         If thisobjectkc = 6 Then
-            If Drawings.Item(CurrentDrawingIndex).ObjectArray(ThisDragFigure).Locked > 0 Then
+            If Drawings(CurrentDrawingIndex).ObjectArray(ThisDragFigure).Locked > 0 Then
                 Call GetFigureObjects(0, CurrentDrawingIndex, thisobjectrow, objectlist)
                 If objectlist(0) > 0 Then 'subfigures in thisobjectrow figure
-                    strwork = strwork + Str(ThisDragFigure) + ":" + RTrim(Drawings.Item(CurrentDrawingIndex).ObjectArray(ThisDragFigure).FontName) + " is Locked." + Chr(13) + "Would you like to Un-Lock the Figure?"
+                    strwork = strwork + Str(ThisDragFigure) + ":" + RTrim(Drawings(CurrentDrawingIndex).ObjectArray(ThisDragFigure).FontName) + " is Locked." + Chr(13) + "Would you like to Un-Lock the Figure?"
                     answer = MsgBox(strwork, MsgBoxStyle.Question + MsgBoxStyle.OkCancel, "Locked Figure")
                     If answer = 1 Then
                         'if ok then un-lock and continue
-                        If SetLockedProperty = True Then Drawings.Item(CurrentDrawingIndex).ObjectArray(ThisDragFigure).Locked = 0
+                        If SetLockedProperty = True Then Drawings(CurrentDrawingIndex).ObjectArray(ThisDragFigure).Locked = 0
                     Else
                         exitflag2 = True
                         Exit Sub
@@ -538,12 +538,12 @@ Partial Module Commands_A_D
             Else
                 ' Runs when the figure is not locked, and sets Locked to 0 even if it held a
                 ' negative value.
-                If SetLockedProperty = True Then Drawings.Item(CurrentDrawingIndex).ObjectArray(ThisDragFigure).Locked = 0
+                If SetLockedProperty = True Then Drawings(CurrentDrawingIndex).ObjectArray(ThisDragFigure).Locked = 0
             End If
         Else
             ' A thisfigurerow of 0 means the object is not part of any figure.
             Call GetFigureNumber(CurrentDrawingIndex, thisobjectrow, thisfigurerow)
-            If thisfigurerow > 0 And Drawings.Item(CurrentDrawingIndex).ObjectArray(thisfigurerow).Locked > 0 Then 'object pasted is already part of a locked figure group
+            If thisfigurerow > 0 And Drawings(CurrentDrawingIndex).ObjectArray(thisfigurerow).Locked > 0 Then 'object pasted is already part of a locked figure group
                 Call GetFigureObjects(0, CurrentDrawingIndex, thisfigurerow, objectlist)
                 If objectlist(0) > 0 Then 'subfigures in figure being pasted into
                     'see if user wants to override 'locked' state of Figure
@@ -551,22 +551,22 @@ Partial Module Commands_A_D
                     answer = MsgBox(strwork, MsgBoxStyle.Question + MsgBoxStyle.OkCancel, "Locked Figure")
                     If answer = 1 Then
                         'if ok then un-lock figure and continue
-                        If SetLockedProperty = True Then Drawings.Item(CurrentDrawingIndex).ObjectArray(thisfigurerow).Locked = 0
+                        If SetLockedProperty = True Then Drawings(CurrentDrawingIndex).ObjectArray(thisfigurerow).Locked = 0
                     Else
                         'if cancel then exit
                         exitflag2 = True
                     End If
                 Else 'object part of malformed figures
                     ' A locked figure with no listed objects is unlocked without asking.
-                    If SetLockedProperty = True Then Drawings.Item(CurrentDrawingIndex).ObjectArray(thisfigurerow).Locked = 0
+                    If SetLockedProperty = True Then Drawings(CurrentDrawingIndex).ObjectArray(thisfigurerow).Locked = 0
                 End If
             Else
-                If Drawings.Item(CurrentDrawingIndex).ObjectArray(thisobjectrow).Locked > 0 Then 'object pasted is locked
+                If Drawings(CurrentDrawingIndex).ObjectArray(thisobjectrow).Locked > 0 Then 'object pasted is locked
                     strwork = strwork + Str(thisobjectrow) + " is Locked." + Chr(13) + "Would you like to Un-Lock the Object?"
                     answer = MsgBox(strwork, MsgBoxStyle.Question + MsgBoxStyle.OkCancel, "Locked Object")
 
                     If answer = 1 Then
-                        If SetLockedProperty = True Then Drawings.Item(CurrentDrawingIndex).ObjectArray(thisobjectrow).Locked = 0
+                        If SetLockedProperty = True Then Drawings(CurrentDrawingIndex).ObjectArray(thisobjectrow).Locked = 0
                     Else
                         exitflag2 = True
                         Exit Sub
@@ -583,7 +583,7 @@ Partial Module Commands_A_D
         Dim figurerotaterow As Integer
         ' When onerrflag is set, this turns off any error handler that is active in this routine.
         If onerrflag = True Then On Error GoTo 0
-        thisobject = Drawings.Item(CurrentDrawingIndex).ObjectArray(thisrotatefoundrow)
+        thisobject = Drawings(CurrentDrawingIndex).ObjectArray(thisrotatefoundrow)
         Select Case thisobject.kc
             Case 1
                 If thisrotateend = 1 Then
@@ -624,7 +624,7 @@ Partial Module Commands_A_D
                     Call GetFigureObjects(0, CurrentDrawingIndex, thisrotatefoundrow, firstrowarray)
                     figurerotaterow = firstrowarray(1)
                 Else
-                    If Drawings.Item(CurrentDrawingIndex).ObjectArray(grotatefoundrow).kc = 6 Then
+                    If Drawings(CurrentDrawingIndex).ObjectArray(grotatefoundrow).kc = 6 Then
                         ' The point is already recorded for this figure, so it is read back.
                         ' Leaving here skips the global update below, so grotate* keep their
                         ' values.

@@ -1436,17 +1436,17 @@ GetLine:
                     ReDim movearray(0)
                     For copymoveloop = 1 To UBound(foundobjectnumber)
                         Dim yobject2 As ObjectType
-                        Dim FoundObjectNumber As Integer
-                        FoundObjectNumber = foundobjectnumber(copymoveloop)
-                        yobject2 = Drawings(CurrentDrawingIndex).ObjectArray(FoundObjectNumber)
+                        Dim thisFoundObjectNumber As Integer
+                        thisFoundObjectNumber = foundobjectnumber(copymoveloop)
+                        yobject2 = Drawings(CurrentDrawingIndex).ObjectArray(thisFoundObjectNumber)
                         'Copy/Move the Found Object
                         If yobject2.kc > 0 Then
                             ' Rows with kc 0 are skipped. Move works in place, while copy writes
                             ' the new row back into the list.
                             If oldMasterCol = 4 Then
-                                MoveObject(CurrentDrawingIndex, FoundObjectNumber, moveX, moveY, moveZ, False, False)
+                                MoveObject(CurrentDrawingIndex, thisFoundObjectNumber, moveX, moveY, moveZ, False, False)
                             Else
-                                CopyObject(CurrentDrawingIndex, FoundObjectNumber, moveX, moveY, moveZ, False, False, newrow, False)
+                                CopyObject(CurrentDrawingIndex, thisFoundObjectNumber, moveX, moveY, moveZ, False, False, newrow, False)
                                 foundobjectnumber(copymoveloop) = newrow
                             End If
                         End If

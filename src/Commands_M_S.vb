@@ -23,7 +23,7 @@ Module Commands_M_S
     Private secondTangentX As Single 'second tangent point x (between tangents)
     Private baselineAngle As Single 'baseline angle (distance-angle)
     Private secondTangentY As Single 'second tangent point y (between tangents)
-    Private lastAngle As Single 'last entered angle (distance-angle)
+    Public lastAngle As Single 'last entered angle (distance-angle)
     Private offsetoldrow As Integer 'row of the object being offset
     Private fenceShift As Integer 'shift state at the first fence corner
     Private fitFoundRow As Integer 'circle or spiral row (fit to tangent)

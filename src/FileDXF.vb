@@ -604,7 +604,7 @@ Friend Module FileDXF
 
         ' When the first line was already "SECTION", it is dispatched directly instead of reading
         ' another line.
-        sVal = Trim(sVal)
+        sVal = Strings.Trim(sVal)
         If sVal <> "" Then GoTo SELECTSECTION
 
 INPUTDXF:
@@ -1418,7 +1418,7 @@ Cleanup:
 
                 ' Timer starts above timestartleft at 0, so the UI is serviced on the first row
                 ' and then at most every half second.
-                If Timer > timestart Then timestart = Timer + 0.5 : Application.DoEvents()
+                If DateAndTime.Timer > timestart Then timestart = DateAndTime.Timer + 0.5 : Application.DoEvents()
             Next i
 
             ' Style index 0 is left unconverted.
@@ -1636,7 +1636,7 @@ terr:
 
         On Error GoTo L0
         sVal = LineInput(3)
-        sVal = Trim(sVal)
+        sVal = Strings.Trim(sVal)
         ReadDxfLine = True
         Exit Function
 

@@ -1982,7 +1982,6 @@ Label1002:
 
     Private Sub Button8_Click(sender As Object, e As EventArgs) Handles Button8.Click
 
-        If onerrflag Then On Error Resume Next
         SavePictureDialogType = 1
         Dim SavePicture1 As SavePicture2 = New SavePicture2(SaveType, SetSize, SaveSize)
         Try

@@ -26,7 +26,6 @@ Partial Public Class FormMain
     ''' 0 = up, 1 = down, as for the terrain toolbar.
     ''' </summary>
     Private PopupToolbarMouseState As Integer
-    Public WithEvents tText1 As TextFtIn
 
 
     Private DrawingToolbarLocation As Point

@@ -19,7 +19,6 @@ Partial Public Class FormMain
     Friend WithEvents ToolStripFile As System.Windows.Forms.ToolStrip
     Friend WithEvents ToolStripDimensions As System.Windows.Forms.ToolStrip
     Friend WithEvents ToolStripLabels As System.Windows.Forms.ToolStrip
-    Public WithEvents CloseBBar As ButtonBar
     Public Sub FormMainResize(ByVal drawthedrawing As Boolean)
         Dim topy As Integer
         Dim row1y, heightx As Integer

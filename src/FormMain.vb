@@ -11,12 +11,12 @@ Imports System.Threading
 Partial Public Class FormMain
     Inherits System.Windows.Forms.Form
 
-    Dim CloseBBar As New ButtonBar(2, 4, Color.Silver, Color.DimGray, Color.AntiqueWhite)
+    Public WithEvents CloseBBar As New ButtonBar(2, 4, Color.Silver, Color.DimGray, Color.AntiqueWhite)
     ''' <summary>
     ''' Setting Parent adds this box to the form's Controls at construction, so it is disposed with
     ''' the form; it stays hidden until shown.
     ''' </summary>
-    Dim tText1 As New TextFtIn With {.Parent = Me, .Visible = False}
+    Public WithEvents tText1 As New TextFtIn With {.Parent = Me, .Visible = False}
     Dim acSource As New AutoCompleteStringCollection
     ''' <summary>
     ''' Plain fields without WithEvents, so their events need AddHandler instead of Handles clauses.

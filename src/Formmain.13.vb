@@ -183,7 +183,7 @@ Partial Public Class FormMain
             eng1b.FreeCars = Drawings(RunrailDrawingIndex).FreeCars
             eng1b.Switches = Drawings(RunrailDrawingIndex).Switches
             eng1b.Trains(CurrentTrainIndex) = Drawings(RunrailDrawingIndex).Trains(CurrentTrainIndex)
-            eng1b.thetime = Timer
+            eng1b.thetime = DateAndTime.Timer
             eng1b.chattext = ""
             Dim i As Integer
             For i = 1 To RunrailUsersTotal

@@ -2069,7 +2069,6 @@ nextobj1:
     End Function
 
     Sub DrawComboEndStyle(ByVal e As System.Windows.Forms.DrawItemEventArgs, ByVal leftright As Integer)
-        If onerrflag Then On Error Resume Next
 
         Dim leftoffset As Integer
         Dim thisCapIndex As Integer
@@ -2102,7 +2101,6 @@ nextobj1:
     ''' passed in directly.
     ''' </summary>
     Sub DrawDGVComboEndStyle(ByVal e As System.Windows.Forms.DataGridViewCellPaintingEventArgs, ByVal leftright As Integer, ByVal thisCapIndex As Integer, ByVal rect As Rectangle, ByVal thisColor As Color)
-        If onerrflag Then On Error Resume Next
 
         Dim leftoffset As Integer
         leftoffset = 15

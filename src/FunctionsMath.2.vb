@@ -449,7 +449,7 @@ Partial Module FunctionsMath
                 ' the dimension line.
                 SignedDistance(TheDim.x3, TheDim.y3,
                             TheDim.x1, TheDim.y1, TheDim.x2, TheDim.y2, dA)
-                CalcLineData(TheDim.x1, TheDim.y1, 0, TheDim.x2, TheDim.y2, 0, angle:=slope)
+                CalcLineData(TheDim.x1, TheDim.y1, 0, TheDim.x2, TheDim.y2, 0, Nothing, slope, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                 bh = -Sin(slope) * dA
                 bz = Cos(slope) * dA
 
@@ -588,9 +588,7 @@ Partial Module FunctionsMath
                     thistextx1 = TheDim.x3 - 1.3 * flTextLgth
                 End If
             Case 3
-                CalcLineData(x1:=ax1, y1:=ay1, z1:=0, _
-              x2:=ax2, y2:=ay2, z2:=0, _
-              angle:=slope, yintercept:=dy)
+                CalcLineData(ax1, ay1, 0, ax2, ay2, 0, Nothing, slope, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, dy)
 
                 If dy < 0 Then
                     dy = 0.5 * TheDim.radius

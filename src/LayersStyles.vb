@@ -10,6 +10,12 @@ Module LayersStyles
     ''' </summary>
     Public CancelTreeviewDoubleClick As Boolean
 
+    ''' <summary>The two colours a layer or style carries.</summary>
+    Public Enum ColorType
+        LayerColor
+        FillColor
+    End Enum
+
     ''' <summary>
     ''' Rebuilds the style list and the layer tree for one drawing, selects its current layer and
     ''' style, and shows its cap images.
@@ -266,7 +272,6 @@ Module LayersStyles
     End Function
 
     Public Sub LayersTreeViewDrawNodeSub(e As System.Windows.Forms.DrawTreeNodeEventArgs, thisTreeView As TreeView, theselayers() As globals.LayerType)
-        If onerrflag Then On Error Resume Next
 
         Dim layerpen As Pen
         Dim thebrush As SolidBrush
@@ -738,7 +743,7 @@ Module LayersStyles
 
 
         With thistype
-            .type = 1
+            .kc = 1
             .x1 = scale * 0.1
             .x2 = scale * 1.4
             .y1 = scale * 0.25

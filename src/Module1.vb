@@ -18,7 +18,7 @@ Module Module1
     ''' </summary>
     Dim LastMasterRow As Integer
     Dim TimerWasEnabled As Boolean
-    Dim LastMasterCol As Integer
+    Public LastMasterCol As Integer
 
     Public Sub InitializeTalrarel()
         On Error GoTo FileError

@@ -22,7 +22,7 @@ Module ToolBars
 
         Dim rect As New Rectangle(0, 0, theForm.ClientRectangle.Width, theForm.ClientRectangle.Height)
 
-        Dim b As New LinearGradientBrush(rect, CrBackColorLight, Color.WhiteSmoke, LinearGradientMode.Horizontal)
+        Dim b As New LinearGradientBrush(rect, Talrarel.CrBackColorLight, Color.WhiteSmoke, LinearGradientMode.Horizontal)
 
         Try
             g.FillRectangle(b, rect)
