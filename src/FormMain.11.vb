@@ -49,7 +49,7 @@ Partial Public Class FormMain
 		Call SetupDrawingTreeOrClear()
 		Call SetUpDrawingTabs()
 		
-		Call ClearDGV()
+		Call DgvObject.ClearDGV()
 		
 		Call MasterControl(True)
 		
@@ -511,7 +511,7 @@ showerror:
 			' Runs whether the dialog was confirmed or cancelled, so the controls always reflect
 			' the current preferences.
 			Call MasterControl(True)
-			Call ClearDGV()
+			Call DgvObject.ClearDGV()
 		End Using
 		
 	End Sub
