@@ -284,7 +284,7 @@ Partial Module FunctionsMath
                         CalcSpiralDistance(DrawingIndex, objectnumber, FindMouseDownX, FindMouseDownY, MinDistance, MinObjRow, MinObjectType)
                 End Select
             Case 4 '  point 
-                CalcPointDistance(MouseDownViewType, DrawingIndex, objectnumber, thisFindType, FindMouseDownX, FindMouseDownZ, MinDistance, MinObjRow, MinObjectType)
+                CalcPointDistance(MouseDownViewType, DrawingIndex, objectnumber, thisFindType, IIf(MouseDownViewType = 2, FindMouseDownY, FindMouseDownX), IIf(MouseDownViewType = 1 Or MouseDownViewType = 2, FindMouseDownZ, FindMouseDownY), MinDistance, MinObjRow, MinObjectType)
             Case 5 '  text 
                 If MouseDownViewType = 0 Then CalcTextDistance(DrawingIndex, objectnumber, FindMouseDownX, FindMouseDownY, MinDistance, MinObjRow, MinObjectType)
             Case 6
