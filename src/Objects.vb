@@ -258,6 +258,8 @@ Module Objects
             .TreeViewChanged = True
         End With
         Talrarel.View3dChanged(DrawingIndex) = True
+        ' Drawing reads both trains whether or not run-rail is on.
+        ResetRunrail(DrawingIndex)
     End Sub
 
     ''' <summary>Clears the step and flags of the tool in use, so it starts again from its set-up.</summary>

@@ -178,7 +178,7 @@ Public Module globals
         Public DragObjectRow As Integer
         Public PicDragged As Integer
         Public movetooltype As Integer
-        Public dragcommand1, dragcommand2 As Integer
+        Public dragcommand1, dragcommand2 As String
         Public dragoverx, dragovery, dragoverz As Single
         Public endX, endY, endZ As Single
         Public rotatex, rotatey, rotatez As Single

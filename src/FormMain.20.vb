@@ -1,0 +1,89 @@
+Option Strict Off
+Option Explicit On
+
+Partial Public Class FormMain
+
+    ''' <summary>
+    ''' The start: InitializeTalrarel (licence, symbols, cursors, fonts), the splash, the saved
+    ''' settings, the caption bar and the first drawing, an empty one or the one named on the
+    ''' command line.
+    ''' </summary>
+    Private Sub FormMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        InitializeTalrarel()
+        If onerrflag Then On Error Resume Next
+        ' The splash comes after the start messages: under Mono a form does not close while a
+        ' message box is open, and the splash closes itself after its worker.
+        StartUp.Show()
+        Application.DoEvents()
+        CopyMySettings(False)
+        With Talrarel
+            .CrBackColorDark = Color.DimGray
+            .CrBackColorLight = Color.Gainsboro
+            .CrTextColor = Color.White
+            .CrToolBarHeader = Color.SteelBlue
+            .SymbolsToolBarRadius = 10
+            .SymbolsToolBarRows = 4
+            .SymbolsToolBarcols = 8
+            .DrawingTabPageHeaderWidth = 20
+        End With
+        Controls.Add(CloseBBar)
+        CloseBBar.BringToFront()
+        AddHandler CloseBBar.SelectionChanged, AddressOf tbSelectionChanged
+        AddHandler tText1.Closed, AddressOf tText1_Closed
+        SaveSettingsOnExitToolStripMenuItem.Checked = Talrarel.SaveSetupOnExit
+
+        MasterRow = 1 : MasterCol = 1
+        If StartupCommand <> "" Then
+            DrawingOpen(IIf(LCase(Strings.Right(StartupCommand, 4)) = ".dxf", 1, 0), StartupCommand)
+        Else
+            DrawingOpen(0, GetNewDrawingName())
+        End If
+        started = True
+        ' The drawing buffers must exist before the first redraw.
+        SaveBackgrounds()
+        FormMainResize(True)
+        SetupLayersStyles(CurrentDrawingIndex)
+        SetupDrawingTreeOrClear()
+        MasterControl(True)
+        SetupCursor()
+    End Sub
+
+    Private Sub FormMain_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
+        If onerrflag Then On Error Resume Next
+        ' Shift and Control change what auto-find shows; every other key goes to the key commands.
+        If e.KeyCode = Keys.ShiftKey Or e.KeyCode = Keys.ControlKey Then
+            DrawAutoFind(ModifierKeys)
+        Else
+            KeyHandler(e)
+        End If
+    End Sub
+
+    Private Sub FormMain_KeyUp(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyUp
+        If onerrflag Then On Error Resume Next
+        If e.KeyCode = Keys.ShiftKey Or e.KeyCode = Keys.ControlKey Then DrawAutoFind(ModifierKeys)
+    End Sub
+
+    ''' <summary>Form1_Resize lays out without redrawing; the drawing is redrawn once the resize ends.</summary>
+    Private Sub FormMain_ResizeEnd(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ResizeEnd
+        FormMainResize(True)
+    End Sub
+
+    Private Sub PictureBox2_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles PictureBox2.MouseLeave
+        If onerrflag Then On Error Resume Next
+        Talrarel.SymbolsMouseRect = Rectangle.Empty
+        PictureBox2.Invalidate()
+    End Sub
+
+    Private Sub PictureBox4_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles PictureBox4.MouseMove
+        If onerrflag Then On Error Resume Next
+        Dim col, row As Integer
+        GetSymbolsToolBarColRow(e.X, e.Y, col, row, False)
+        Dim d As Integer = 2 * Talrarel.SymbolsToolBarRadius
+        Dim r As New Rectangle(col * d, row * d, d, d)
+        If r <> Talrarel.SymbolsMouseRect Then
+            Talrarel.SymbolsMouseRect = r
+            PictureBox4.Invalidate()
+        End If
+    End Sub
+
+End Class
