@@ -26,7 +26,6 @@ Partial Public Class CRObjectDGV
 
     Private DGVRowHeight As Integer = 20
 
-    Private Declare Function GetForegroundWindow Lib "user32.dll" () As IntPtr
 
     Public Sub New()
         MyBase.New()

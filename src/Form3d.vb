@@ -1,9 +1,6 @@
 Imports Microsoft.DirectX.Direct3D
 Imports Microsoft.DirectX
 Public Class Form3d
-    <System.Runtime.InteropServices.DllImport("user32.dll", EntryPoint:="GetForegroundWindow")> _
-    Public Shared Function GetForegroundWindow() As IntPtr
-    End Function
 #Region " Global Defines "
     ''' <summary>
     ''' Filled by OnCreateDevice and released by ResetData.

@@ -9,11 +9,6 @@ Partial Public Class FormMain
     Inherits System.Windows.Forms.Form
 
 
-    ''' <summary>
-    ''' Returns the handle of the window that currently has the foreground. The MouseEnter handlers
-    ''' compare it with this form's handle.
-    ''' </summary>
-    Public Declare Function GetForegroundWindow Lib "user32.dll" () As IntPtr
 
     'popup toolbar
     ''' <summary>

@@ -31,6 +31,13 @@ Partial Public Class FormMain
         AddHandler CloseBBar.SelectionChanged, AddressOf tbSelectionChanged
         AddHandler tText1.Closed, AddressOf tText1_Closed
         SaveSettingsOnExitToolStripMenuItem.Checked = Talrarel.SaveSetupOnExit
+        ScrollBarsToolStripButton.Checked = My.Settings.ScrollBars
+        ' The tool strips above, the dimension and coordinate strips below, the views between.
+        Panel1.Dock = DockStyle.Top
+        Panel5.Dock = DockStyle.Bottom
+        PanelMain.Dock = DockStyle.Fill
+        PanelMain.BringToFront()
+        PictureBox1.Visible = True
 
         MasterRow = 1 : MasterCol = 1
         If StartupCommand <> "" Then
@@ -41,6 +48,9 @@ Partial Public Class FormMain
         started = True
         ' The drawing buffers must exist before the first redraw.
         SaveBackgrounds()
+        ' The side views menu item turns the saved side views on or off and lays out the views.
+        SideViewsToolStripMenuItem.Checked = Not Talrarel.Multiview
+        SideViewsToolStripMenuItem_Click(Nothing, Nothing)
         FormMainResize(True)
         SetupLayersStyles(CurrentDrawingIndex)
         SetupDrawingTreeOrClear()

@@ -322,4 +322,17 @@ Partial Module Misc
         If theToolbar.Left < area.Left Then theToolbar.Left = area.Left
         If theToolbar.Top < area.Top Then theToolbar.Top = area.Top
     End Sub
+
+    ''' <summary>
+    ''' Returns the handle of the window that currently has the foreground: the form of this
+    ''' program that holds the focus, else the active form, else zero. The MouseEnter handlers
+    ''' compare it with their form's handle. (user32's GetForegroundWindow is not there under Mono.)
+    ''' </summary>
+    Public Function GetForegroundWindow() As IntPtr
+        For Each f As Form In Application.OpenForms
+            If f.ContainsFocus Then Return f.Handle
+        Next
+        If Form.ActiveForm Is Nothing Then Return IntPtr.Zero
+        Return Form.ActiveForm.Handle
+    End Function
 End Module
