@@ -1,7 +1,6 @@
 Option Strict Off
 Option Explicit On
 
-Imports System.Math
 
 Partial Module DrawObjects
 

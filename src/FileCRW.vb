@@ -1,9 +1,5 @@
 Option Strict Off
 Option Explicit On
-Imports System.IO
-Imports System.Reflection
-Imports System.Globalization
-Imports System.Drawing.Printing
 
 ''' <summary>
 ''' The drawing files, the recent files list and the window state. A .crw file is text, one record

@@ -38,6 +38,8 @@ Partial Public Class FormMain
         PanelMain.Dock = DockStyle.Fill
         PanelMain.BringToFront()
         PictureBox1.Visible = True
+        DrawingToolBar.Visible = True
+        DrawingToolBar.BringToFront()
 
         MasterRow = 1 : MasterCol = 1
         If StartupCommand <> "" Then

@@ -265,6 +265,8 @@ Module Objects
     ''' <summary>Clears the step and flags of the tool in use, so it starts again from its set-up.</summary>
     Public Sub ZeroFlags()
         ToolSetup.CommandStep = 0
+        dragflag = 0
+        DragFenceFlag = 0
         findflag = 0
         endflag = 0
         endpointflag = 0

@@ -1,4 +1,3 @@
-Imports System.IO
 
 ' The drawing files (.crw): written and read back, the 9.53 export that Merge reads, a file that is no drawing.
 Public Class DrawingFileTests
