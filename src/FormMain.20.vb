@@ -9,6 +9,8 @@ Partial Public Class FormMain
     ''' command line.
     ''' </summary>
     Private Sub FormMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        ' InitializeTalrarel checks that the preferred font of the settings is installed.
+        Talrarel.FontName = My.Settings.FontName
         InitializeTalrarel()
         If onerrflag Then On Error Resume Next
         ' The splash comes after the start messages: under Mono a form does not close while a

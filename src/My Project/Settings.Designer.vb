@@ -428,7 +428,7 @@ Namespace My
         
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("Arial")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("DejaVu Sans")>  _
         Public Property FontName() As String
             Get
                 Return CType(Me("FontName"),String)
@@ -596,7 +596,7 @@ Namespace My
         
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("False")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("True")>  _
         Public Property Multiview() As Boolean
             Get
                 Return CType(Me("Multiview"),Boolean)
