@@ -1993,6 +1993,7 @@ Partial Public Class CRObjectDGV
                     End If
                 Else
                     ReDim Drawings(thisDrawingIndex).Grids(1)
+                    thisGridIndex = 1
                 End If
                 GetGridSize(ObjectNumber, thisGridSpacing, GridRows, GridCols)
                 ' Bounds are inclusive, so the grid has rows+2 by cols+2 points.

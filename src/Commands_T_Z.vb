@@ -553,6 +553,7 @@ Module Commands_T_Z
                     FindObject(16, 1, exitflag)
                     If exitflag = True Then Exit Sub
                 End If
+                NoFindRow = 0
                 ' Picking the turnout leg again counts as an error. endflag ends the command.
                 If ToolSetup.FoundObject1 = FoundObjectRow Then
                     PrintError("Duplicate Objects Selected", "", 0)

@@ -320,7 +320,7 @@ Friend Module FileDXF
         PrintLine(5, " 70")
         ' Str puts a leading space before a positive number, so the padding gives a 6-character
         ' field for one and two digits. For example, 5 becomes "     5" and 12 becomes "    12".
-        column = UBound(Drawings(drawingindex).LayerArray) 'WRITE numofLayers
+        column = UBound(Drawings(drawingindex).LayerArray) + 1 'WRITE numofLayers
         If column > 9 Then
             sName = "   " & Str(column)
         Else

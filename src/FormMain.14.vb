@@ -508,7 +508,7 @@ again:
     End Sub
 
 
-    Private Sub tText_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub tText_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tText1.ValueChanged
         'HELP: Shift + F1 with mouse over the tText1 textbox for instructions
 
         If onerrflag Then On Error Resume Next

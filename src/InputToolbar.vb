@@ -34,14 +34,14 @@ Public Class InputToolbar
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
-        ' Hides rather than closes, so the instance and its entered values stay available; endflag
-        ' 0 means OK and 1 means Cancel.
-        Me.Hide()
+        ' Ends the dialog without disposing it, so its entered values stay available (under Mono a
+        ' Hide leaves the other windows disabled); endflag 0 means OK and 1 means Cancel.
+        Me.DialogResult = DialogResult.OK
         endflag = 0
     End Sub
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
-        Me.Hide()
+        Me.DialogResult = DialogResult.Cancel
         endflag = 1
     End Sub
 

@@ -1,4 +1,5 @@
-' The program's start: FormMain's Load, and a drawing named on the command line.
+' The program's start: FormMain's Load, and a drawing named on the command line. .ci/run runs
+' these in a process of their own, so the start meets the program as it is at start.
 Public Class StartTests
     <Fact>
     Public Sub LoadLeavesADrawingReadyInDemoMode()
@@ -43,7 +44,7 @@ Public Class StartTests
                 found = s.StandardOutput.ReadToEnd().Trim() <> ""
                 s.WaitForExit()
                 If found Then Exit For
-                Process.Start(New ProcessStartInfo("xdotool", "key Return") With {.UseShellExecute = False}).WaitForExit()
+                Process.Start(New ProcessStartInfo("xdotool", "search --name ""Talrarel Startup Message"" windowfocus key Return") With {.UseShellExecute = False}).WaitForExit()
             Next
         Finally
             p.Kill()
