@@ -38,6 +38,7 @@ Partial Public Class FormMain
             ToolBar_CADedit.Visible = False   'Reset toolbar
             HideTerrainToolbar()
             Talrarel.RunRail = True
+            If Not CarsDrawingLoaded Then ReadRunrailTemplate()
             DrawObjects.DrawDrawing(CurrentDrawingIndex)
             RunRails.RunRailActivate(CurrentDrawingIndex)
         End If
@@ -429,6 +430,7 @@ Partial Public Class FormMain
         If Talrarel.RunRail Then
             DrawingToolBar.Width = 100
             DrawingToolBar.Height = 450
+            ToolBar_Runrail.Left = ToolBar_CADedit.Left
             GroupBox2.Top = ToolBar_Runrail.Bottom + 4
             GroupBox2.Left = ToolBar_Runrail.Left
             GroupBox3.Top = GroupBox2.Top + GroupBox2.Height + 4

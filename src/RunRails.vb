@@ -12,7 +12,7 @@ Module RunRails
     ''' between those points.
     ''' </summary>
     Public carratio As Integer
-    Public TotalRunrailTrains As Integer
+    Public TotalRunrailTrains As Integer = 2
     Public PlaceTrainIndex As Integer
     Public justcoupled As Boolean
     Public speedscrollcancel As Boolean

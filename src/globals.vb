@@ -366,7 +366,7 @@ Public Module globals
     Public CarTemplates() As CarTemplateType
     Public CarMasterTemplates() As CarTemplateType
     Public TrackDrawings() As TrackDrawingType
-    Public runrailfigure As Integer
+    Public runrailfigure As Integer = 6
     Public CurrentTrainIndex As Integer
     Public RunrailDrawingIndex As Integer
     Public RunrailRefreshCheck As Boolean
@@ -593,7 +593,7 @@ Public Module globals
     Public TextBoxMain As New TextBox
 
     ' Program-wide state. Slots of Drawings: 0 scratch drawing of the builders, 1 to MaxOpenDrawings
-    ' open drawings, 6 Runrail, 8 the 3D copy, 10 figure library, 11 turnout file, 13 toolbar buttons.
+    ' open drawings, 6 run-rail cars, 8 the 3D copy, 10 figure library, 11 turnout file, 13 toolbar buttons.
     Public Drawings(13) As DrawingType
     Public CurrentDrawingIndex, CurrentDrawingIndex3D, MaxOpenDrawings As Integer
     Public UndoDrawings As New List(Of DrawingType)
