@@ -168,6 +168,11 @@ Partial Module DrawObjects
         End Select
 
     End Sub
+    ''' <summary>
+    ''' libgdiplus (Mono) rounds text below a pixel in size to whole pixels, laying glyphs on top
+    ''' of each other, so there text is laid out and measured this many times larger.
+    ''' </summary>
+    Public ReadOnly TextLayoutScale As Single = If(Type.GetType("Mono.Runtime") Is Nothing, 1, 100)
     Public Sub DrawText(ByVal TheObject As ObjectType, ByVal g As Graphics, ByVal p As Pen,
                           ByVal yoffset As Single, ByVal eraseText As Boolean)
         If onerrflag Then On Error Resume Next
@@ -187,7 +192,9 @@ Partial Module DrawObjects
 
         ' The text becomes a path so it can be rotated with the matrix and filled in the pen's
         ' colour, which lets the same call draw, highlight or erase.
-        fontpath.AddString(TheObject.text, New FontFamily(TheObject.FontName), BoldItalicStyle, TheObject.FontSize, PointO, StringFormat.GenericDefault)
+        Dim k As Single = TextLayoutScale
+        fontpath.AddString(TheObject.text, New FontFamily(TheObject.FontName), BoldItalicStyle, TheObject.FontSize * k, PointO, StringFormat.GenericDefault)
+        If k <> 1 Then fontpath.Transform(New Matrix(1 / k, 0, 0, 1 / k, PointO.X * (1 - 1 / k), PointO.Y * (1 - 1 / k)))
         If TheObject.Rotation <> 0 Then
             myMatrix = New Matrix
             ' Rotation is in degrees about the layout origin passed to AddString.

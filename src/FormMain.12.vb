@@ -362,6 +362,10 @@ Partial Public Class FormMain
     ''' </summary>
     Private Sub ToolStripInstruction_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ToolStripZoom.MouseMove, ToolStripGrid.MouseMove, ToolStripCoordinates.MouseMove, ToolStripFile.MouseMove, ToolStripDimensions.MouseMove, ToolStripLabels.MouseMove
         If onerrflag Then On Error Resume Next
+        ' Mono raises a move after a click without the mouse moving; that one leaves the input open.
+        Static lastlocation As Point
+        If e.Location = lastlocation Then Exit Sub
+        lastlocation = e.Location
         ToolsHide()
     End Sub
 

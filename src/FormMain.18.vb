@@ -457,6 +457,10 @@ Partial Public Class FormMain
     Private Sub ToolStripButton_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles OrthoToolStripButton.MouseMove, Dimension2ToolStripButton.MouseMove, Dimension1ToolStripButton.MouseMove, SnapToolStripButton.MouseMove, GridToolStripButton.MouseMove
         'prevents lowres raster grid from "flashing" when on grid then moving to over the buttons
         If onerrflag Then On Error Resume Next
+        ' Mono raises a move after a click without the mouse moving; that one leaves the input open.
+        Static lastlocation As Point
+        If e.Location = lastlocation Then Exit Sub
+        lastlocation = e.Location
 
         Dim activehandle As IntPtr = GetForegroundWindow()
         If Me.Handle = activehandle Then

@@ -713,8 +713,9 @@ Partial Module FunctionsMath
         ThisFontSize = ThisText.FontSize
         ' System.Drawing.Font rejects a size of zero, so a tiny size is used instead.
         If (ThisFontSize = 0) Then ThisFontSize = 0.1
-        thisFont = New System.Drawing.Font(thisFontFamily, ThisFontSize)
+        thisFont = New System.Drawing.Font(thisFontFamily, ThisFontSize * TextLayoutScale)
         TextSize = thisGraphics.MeasureString(ThisString, thisFont)
+        TextSize = New System.Drawing.SizeF(TextSize.Width / TextLayoutScale, TextSize.Height / TextLayoutScale)
         thisGraphics.Dispose()
         thisFont.Dispose()
 

@@ -39,6 +39,7 @@ Module Objects
         GetMaxObjectSize(FormMain.PictureBox1, DrawingIndex, ObjectRow, Drawings(DrawingIndex).ObjectArray(ObjectRow).bx1, Drawings(DrawingIndex).ObjectArray(ObjectRow).by1, Drawings(DrawingIndex).ObjectArray(ObjectRow).bz1, Drawings(DrawingIndex).ObjectArray(ObjectRow).bx2, Drawings(DrawingIndex).ObjectArray(ObjectRow).by2, Drawings(DrawingIndex).ObjectArray(ObjectRow).bz2)
         If UpdateFigureBox Then UpdateHolderBoxes(DrawingIndex, ObjectRow)
         If ThisObject.kc = 6 Then Drawings(DrawingIndex).TreeViewChanged = True
+        If started And DrawingIndex = CurrentDrawingIndex Then DrawObjectWindowMultiple(DrawingIndex, ObjectRow)
         Drawings(DrawingIndex).SaveFlag = True
         Talrarel.View3dChanged(DrawingIndex) = True
     End Sub
@@ -268,6 +269,8 @@ Module Objects
         dragflag = 0
         DragFenceFlag = 0
         findflag = 0
+        NoFindRow = 0
+        enterflag = 0
         endflag = 0
         endpointflag = 0
         fenceflag = 0
