@@ -515,6 +515,9 @@ DrawObjectsR:
                 If ythick < minwidth Then ythick = minwidth
                 visibletest = g.IsVisible(Drawings(DrawingIndex).ObjectArray(ThisFigureRow).bx1, yoffset - Drawings(DrawingIndex).ObjectArray(ThisFigureRow).by2, xthick, ythick)
         End Select
+        ' libgdiplus (Mono) printer graphics have no visible area, so IsVisible is False there and
+        ' a printed object counts as visible.
+        If AxisType = 9 AndAlso g.VisibleClipBounds.Width <= 0 Then visibletest = True
 
 TestvisibleExit:
         Exit Sub

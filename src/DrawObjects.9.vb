@@ -147,6 +147,17 @@ Partial Module DrawObjects
             g.DrawLine(p, thisobject.betapc, yoffset - thisobject.betapt, thisobject.x1, yoffset - thisobject.y1)
 
         End If
+        ' libgdiplus (Mono) draws an image on points without the world transform, so there the
+        ' points are transformed here and drawn untransformed.
+        Dim worldTransform As Drawing2D.Matrix = Nothing
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then worldTransform = g.Transform : worldTransform.TransformPoints(destinationArray) : g.ResetTransform()
+        ' Its printer graphics (no visible clip bounds) also draw an image DpiX/72 times too large
+        ' from the first corner, so there the other two corners are pulled in by that much.
+        If worldTransform IsNot Nothing AndAlso g.VisibleClipBounds.Width <= 0 Then
+            For i As Integer = 1 To 2
+                destinationArray(i) = New PointF(destinationArray(0).X + (destinationArray(i).X - destinationArray(0).X) * 72 / g.DpiX, destinationArray(0).Y + (destinationArray(i).Y - destinationArray(0).Y) * 72 / g.DpiX)
+            Next
+        End If
         ' The source rectangle is the whole bitmap, in pixels.
         drawingRegion = New Rectangle(0, 0, thisobject.bmp.Width, thisobject.bmp.Height)
         ' Only values below 1 act as a transparency key. Opaque ARGB colors are negative as
@@ -158,6 +169,7 @@ Partial Module DrawObjects
         Else
             g.DrawImage(thisobject.bmp, destinationArray, drawingRegion, GraphicsUnit.Pixel)
         End If
+        If worldTransform IsNot Nothing Then g.Transform = worldTransform
 
     End Sub
 

@@ -52,6 +52,8 @@ Public Class PrintDrawingDialog
         ' PrintableArea is in hundredths of an inch; metric drawings keep page sizes in centimetres.
         PageWidth = pd.DefaultPageSettings.PrintableArea.Width / 100
         PageHeight = pd.DefaultPageSettings.PrintableArea.Height / 100
+        ' Mono (CUPS) leaves PrintableArea empty and has no hard margins, so there the paper stands in.
+        If PageWidth = 0 Then PageWidth = pd.DefaultPageSettings.PaperSize.Width / 100 : PageHeight = pd.DefaultPageSettings.PaperSize.Height / 100
         If Drawings(CurrentDrawingIndex).DrawScreen.Units > 2 Then PageWidth = PageWidth * 2.54 : PageHeight = PageHeight * 2.54
         ShowPages()
     End Sub

@@ -293,9 +293,9 @@ Public Class SavePicture2
                                 Talrarel.LastPicturesFolder = .FileName
                                 ' Save the file
                                 Try
-                                    ' For the metafile choice the drawing goes into the metafile,
+                                    ' For the metafile choices the drawing goes into the metafile,
                                     ' and the bitmap is left blank.
-                                    If .FilterIndex = 6 Then
+                                    If .FilterIndex = 6 Or .FilterIndex = 7 Then
 
                                         ' in this case have to dcx the high resolution printer as the bitmap constructor does not duplicate the picture width or set goodresolution
                                         ' the bitmap resolution is created from the screen or by setting directly
@@ -314,6 +314,7 @@ Public Class SavePicture2
                                         ' recording is closed before the file is released.
                                         m_MetaFileGraph.Dispose()
                                         bitmapMetafile.Dispose()
+                                        NewGraph.ReleaseHdc(hdc)
                                         'hdc nb did not dispose the graph!
 
                                     Else

@@ -90,6 +90,8 @@ Module print
         Dim pagewidthin, pageheightin As Single
         pagewidthin = CSng(e.Graphics.VisibleClipBounds.Width)
         pageheightin = CSng(e.Graphics.VisibleClipBounds.Height)
+        ' libgdiplus (Mono) gives a printer page no visible clip bounds, so there the page bounds stand in.
+        If pagewidthin <= 0 Then pagewidthin = e.PageBounds.Width : pageheightin = e.PageBounds.Height
         ' VisibleClipBounds is in hundredths of an inch, so dividing by 100 gives inches and
         ' multiplying by dpi gives printer dots. Half of the spare width goes on each side, which
         ' centres the printed area. For example, a width of 850, PAGEWIDTH 8 and 600 dpi gives
@@ -109,7 +111,11 @@ Module print
         PBoxRect.Width = CInt(100 * (PrintBRX - PrintBLX) / x_dpi + 2) '   X Extent of box
         PBoxRect.Height = CInt(100 * (PrintBRY - PrintBLY) / y_dpi + 2) '   Y extent of box
         '   Create print box region
-        r = New Region(PBoxRect)
+        ' It is given in printer dots, because libgdiplus (Mono) reads a clip set in hundredths of an
+        ' inch as dots once DrawWindow switches to pixel units.
+        Dim PBoxDots As New RectangleF(PBoxRect.X * x_dpi / 100, PBoxRect.Y * y_dpi / 100, PBoxRect.Width * x_dpi / 100, PBoxRect.Height * y_dpi / 100)
+        e.Graphics.PageUnit = GraphicsUnit.Pixel
+        r = New Region(PBoxDots)
         e.Graphics.SetClip(r, CombineMode.Replace)
 
         '   Draw the drawing into this page with a drawscale of PrintDrawScreen
@@ -212,7 +218,10 @@ Module print
             pen.Color = Color.Black
             pen.DashStyle = DashStyle.Solid
             pen.Width = 4
-            gr.DrawRectangle(pen, CInt(gr.VisibleClipBounds.X + 1), CInt(gr.VisibleClipBounds.Y + 1), CInt(gr.VisibleClipBounds.Width - 2), CInt(gr.VisibleClipBounds.Height - 2))
+            Dim clipBox As RectangleF = gr.VisibleClipBounds
+            ' libgdiplus (Mono) printer graphics have no visible clip bounds; there the print box in dots stands in.
+            If clipBox.Width <= 0 Then clipBox = PBoxDots
+            gr.DrawRectangle(pen, CInt(clipBox.X + 1), CInt(clipBox.Y + 1), CInt(clipBox.Width - 2), CInt(clipBox.Height - 2))
             gr = Nothing
         End If
 
