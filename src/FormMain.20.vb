@@ -43,7 +43,7 @@ Partial Public Class FormMain
         DrawingToolBar.Visible = True
         DrawingToolBar.BringToFront()
 
-        MasterRow = 1 : MasterCol = 1
+        MasterRow = 1 : MasterCol = 1 : LastToolMasterCol(1) = 1
         If StartupCommand <> "" Then
             DrawingOpen(IIf(LCase(Strings.Right(StartupCommand, 4)) = ".dxf", 1, 0), StartupCommand)
         Else

@@ -18,7 +18,7 @@ Module Module1
     ''' </summary>
     Dim LastMasterRow As Integer
     Dim TimerWasEnabled As Boolean
-    Public LastMasterCol As Integer
+    Dim LastMasterCol As Integer
 
     Public Sub InitializeTalrarel()
         On Error GoTo FileError
@@ -268,16 +268,18 @@ FileError:
                     SetHighlightObject(FoundObjectRow)
                     FoundObjectRow = 0
                 End If
+                ' Columns 2 to 17 act at once on a highlight, so their own result is not kept highlighted.
+                If MasterRow = 1 And MasterCol > 1 And MasterCol < 18 Then FoundObjectRow = 0 : HighlightObject = 0
                 If Talrarel.AutoFind = False Then TotalRefresh()
                 If Talrarel.View3dChanged(CurrentDrawingIndex) = True And Talrarel.View3d = True Then Form3d1.Render()
             End If
 
-            ' FoundObjectRow from the previous pass becomes the highlight and is then cleared.
-            ' This way a command sets it only when it actually finds something new.
+            ' FoundObjectRow from the previous pass becomes the highlight and is then cleared,
+            ' unless it was just entered (enterflag) or found by a Shift press for the command.
             If FoundObjectRow > 0 Then
                 HighlightObject = FoundObjectRow
             End If
-            FoundObjectRow = 0
+            If enterflag = 0 And MouseDownShift Mod 2 = 0 Then FoundObjectRow = 0
             ' An object that is already selected and being dragged always goes to CommandDrag,
             ' whatever tool is active.
             If PicDragged > 0 And DragObjectRow > 0 And HighlightObject > 0 Then

@@ -278,6 +278,7 @@ Module Objects
         exitflag = False
         MouseUpDown = 0
         FirstTracer = 0
+        FigureCreateObjectRow = 0
     End Sub
 
     ''' <summary>

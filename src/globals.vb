@@ -464,7 +464,7 @@ Public Module globals
 
     Public Enum Commands
         Paste = 12
-        CopyToClipboard = 15
+        CopyToClipboard = 11
         PopupDeleteFromFigure = 16
         PicturePaint = 19
     End Enum
@@ -607,7 +607,7 @@ Public Module globals
     Public symbols(,) As PointF
 
     ' Tools, mouse, drag and find state.
-    Public MasterRow, MasterCol, MasterColumn, oldMasterCol As Integer
+    Public MasterRow, MasterCol, MasterColumn, oldMasterCol, LastMasterCol As Integer
     Public CursorX, CursorY, CursorZ As Single
     Public MouseDownX, MouseDownY, MouseDownZ, LastMouseDownX, LastMouseDownY, LastMouseDownZ As Single
     Public StartMouseDownX, StartMouseDownY, StartMouseDownZ As Single
@@ -622,7 +622,9 @@ Public Module globals
     Public HandleArray(10) As HandleType
     Public HighlightObject, AutoFindHighlightObject, AutoFindEndPointHighlight, LastAutoFindObject As Integer
     Public AutoFindEndpoint As point3d
-    Public FoundObjectRow, FoundObjectType, firstfoundrow, firstfoundobject, secondfoundrow As Integer
+    ''' <summary>A property, so a command handed it ByRef as its result row gets its own copy.</summary>
+    Public Property FoundObjectRow As Integer
+    Public FoundObjectType, firstfoundrow, firstfoundobject, secondfoundrow As Integer
     Public FigNumber, FirstFigureRow, FigureCreateObjectRow, NoFindFigure, NoFindRow, LineRow As Integer
     Public foundpointx, foundpointy, foundpointz, firstx1, firsty1, firstz1 As Single
     Public grotatex, grotatey, grotatez As Single

@@ -1,0 +1,240 @@
+' The editing tools as the program runs them: MasterControl with the tool's column and the press
+' points a user gives, the toolbar and Edit menu handlers, the object grid, undo and redo.
+Public Class EditingTests
+    Private Shared ReadOnly fm As FormMain = Global.Gartaria.My.MyProject.Forms.FormMain
+
+    ' Drawing 1 in a 24-unit view: rows 10 (0,0)-(4,0), 11 (2,-3)-(2,3), 12 (12,-2)-(12,6),
+    ' 13 (6,-3)-(6,-1), 14 (4,1)-(8,3) and the text "Yard" (row 15); layers 0 and 1.
+    Private Shared Sub MakeDrawing()
+        ' The program's start (its licence message is answered) when no test has shown it yet.
+        If Not started Then
+            Using Answer(New List(Of String)) : fm.Show() : fm.Hide() : End Using
+        End If
+        onerrflag = True
+        NewDrawing(1, False)
+        CurrentDrawingIndex = 1
+        MouseDownViewType = 0 : NoFindRow = 0 : NoFindFigure = 0 : enterflag = 0
+        MouseDownShift = 0 : MouseUpShift = 0 : endpointflag = 0 : PicDragged = 0 : DragResetRow = 0
+        HighlightObject = 0 : DragObjectRow = 0
+        UndoDrawings.Clear() : RedoDrawings.Clear()
+        With Drawings(1)
+            .DrawScreen.CRScale = 24 : .DrawScreen.SnapOffOn = 0
+            ReDim Preserve .LayerArray(1)
+            .LayerArray(1).layername = "Yard" : .LayerArray(1).Visible = 1 : .LayerArray(1).DisplayIndex = 1
+        End With
+        Dim l As ObjectType, row As Integer
+        For Each p In {({0, 0, 4, 0}), ({2, -3, 2, 3}), ({12, -2, 12, 6}), ({6, -3, 6, -1}), ({4, 1, 8, 3})}
+            l.kc = 1 : l.x1 = p(0) : l.y1 = p(1) : l.x2 = p(2) : l.y2 = p(3)
+            SaveObject(l, 0, row, False, "", False, 1)
+        Next
+        Dim t As ObjectType
+        t.kc = 5 : t.text = "Yard" : t.x1 = 2 : t.y1 = 8 : t.FontSize = 0.5 : t.FontName = "DejaVu Sans"
+        SaveObject(t, 0, row, False, "", False, 1)
+    End Sub
+
+    ' The tool as its toolbar button starts it.
+    Private Shared Sub Tool(col As Integer)
+        MasterRow = 1 : MasterCol = col
+        HighlightObject = 0 : DragObjectRow = 0 : FoundObjectRow = 0
+        MasterControl(True)
+    End Sub
+
+    ' A left press at (x, y) as MouseMasterDown hands it to MasterControl.
+    Private Shared Sub Press(x As Single, y As Single)
+        FindMouseDownX = x : FindMouseDownY = y : CursorX = x : CursorY = y
+        StartMouseDownX = x : StartMouseDownY = y : MouseDownX = x : MouseDownY = y
+        MouseUpDown = 1
+        MasterControl(False)
+    End Sub
+
+    Private Shared Sub Handler(name As String, ParamArray args() As Object)
+        If args.Length = 0 Then args = {Nothing, EventArgs.Empty}
+        GetType(FormMain).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(fm, args)
+    End Sub
+
+    ' Answers each input box with the next text and Ok; message boxes are closed and noted.
+    Private Shared Function Answer(seen As List(Of String), ParamArray texts() As String) As Timer
+        Dim queue As New Queue(Of String)(texts)
+        Dim t As New Timer With {.Interval = 300}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                   If Not f.Visible OrElse f Is fm Then Continue For
+                                   Dim box = f.Controls.OfType(Of TextBox).FirstOrDefault()
+                                   If box Is Nothing Then seen.Add(f.Text) : f.Close() : Continue For
+                                   box.Text = If(queue.Count > 0, queue.Dequeue(), "")
+                                   f.Controls.OfType(Of Button).First(Function(b) b.Text.Replace("&", "").ToUpper = "OK").PerformClick()
+                               Next
+                           End Sub
+        t.Start()
+        Return t
+    End Function
+
+    Private Shared Function Obj(row As Integer) As ObjectType
+        Return Drawings(1).ObjectArray(row)
+    End Function
+
+    Private Shared Function Members(fig As Integer) As Integer()
+        Dim rows(0) As Integer
+        GetObjects(1, fig, rows)
+        Return rows.Skip(1).ToArray
+    End Function
+
+    <Fact>
+    Public Sub MoveDragsThePickedObjectAndUndoRedoRestoreIt()
+        MakeDrawing()
+        Tool(1)
+        Press(12, 3)
+        Assert.Equal(12, HighlightObject)
+        ' Released 3 to the right and 1 up after a drag.
+        CursorX = 15 : CursorY = 4
+        MasterControl(False)
+        Assert.Equal({15.0!, -1.0!, 7.0!}, {Obj(12).x1, Obj(12).y1, Obj(12).y2})
+        UndoAction(False)
+        Assert.Equal({12.0!, -2.0!}, {Obj(12).x1, Obj(12).y1})
+        UndoAction(True)
+        Assert.Equal({15.0!, -1.0!}, {Obj(12).x1, Obj(12).y1})
+        Assert.Empty(RedoDrawings)
+    End Sub
+
+    <Fact>
+    Public Sub CopyToolMakesOneCopyAtThePickedOffsetAndStartsOver()
+        MakeDrawing()
+        Tool(3)
+        Press(12, 3)
+        Press(14, 3)
+        Assert.Equal(16, UBound(Drawings(1).ObjectArray))
+        Assert.Equal({14.0!, 14.0!, -2.0!, 6.0!}, {Obj(16).x1, Obj(16).x2, Obj(16).y1, Obj(16).y2})
+        ' The tool starts over: the next press picks anew, nothing is acted on at once.
+        Assert.Equal({3, 1, 0}, {MasterCol, ToolSetup.CommandStep, HighlightObject})
+    End Sub
+
+    <Fact>
+    Public Sub RotateToolTurnsTheObjectAboutThePickedEnd()
+        MakeDrawing()
+        Dim seen As New List(Of String)
+        Tool(6)
+        Using Answer(seen, "90")
+            Press(12, 6)
+        End Using
+        ' A quarter turn counterclockwise about (12, 6) takes (12, -2) to (20, 6).
+        Dim o = Obj(12)
+        Assert.Equal({12.0!, 6.0!}, {o.x1, o.y1})
+        Assert.InRange(o.x2, 19.999!, 20.001!) : Assert.InRange(o.y2, 5.999!, 6.001!)
+    End Sub
+
+    <Fact>
+    Public Sub DeleteToolDeletesEachPickedObjectAndStays()
+        MakeDrawing()
+        Tool(2)
+        Press(12, 3)
+        Press(2, 2)
+        Assert.Equal({0S, 0S, 1S}, {Obj(12).kc, Obj(11).kc, Obj(10).kc})
+        Assert.Equal(2, MasterCol)
+    End Sub
+
+    <Fact>
+    Public Sub FigureCreateAddsEachPickAndRemoveFromTakesThePickedMember()
+        MakeDrawing()
+        Tool(15)
+        Press(12, 3)
+        Press(6, -2)
+        Press(0.5, 0)
+        Dim fig As Integer = Array.FindIndex(Drawings(1).ObjectArray, Function(o) o.kc = 6)
+        Assert.Equal({12, 13, 10}, Members(fig))
+        ' The first pick of Remove From fixes the figure; the next one is taken out.
+        Tool(16)
+        Assert.Equal(0, FigureCreateObjectRow)
+        Press(12, 3)
+        Press(6, -2)
+        Assert.Equal({12, 10}, Members(fig))
+        ' Delete Figure Definition on the highlighted figure keeps its members.
+        HighlightObject = fig : DragObjectRow = fig : MasterCol = 17
+        MasterControl(False)
+        Assert.Equal(0S, Obj(fig).kc)
+        Assert.Equal(1S, Obj(12).kc)
+    End Sub
+
+    <Fact>
+    Public Sub ObjectGridChangesLayerAndFont()
+        MakeDrawing()
+        Dim rowOf = Function(caption As String) fm.DgvObject.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = caption).Index
+        SetUpObjectDGV(10)
+        fm.DgvObject.SaveObjectProperty(4, 1, "", rowOf("Layer"))
+        Assert.Equal(1S, Obj(10).layer)
+        SetUpObjectDGV(15)
+        fm.DgvObject.SaveObjectProperty(4, 0, "DejaVu Serif", rowOf("Font Name"))
+        Assert.Equal("DejaVu Serif", Obj(15).FontName)
+    End Sub
+
+    <Fact>
+    Public Sub CopyToClipboardAndPasteDropAnEqualObject()
+        MakeDrawing()
+        Tool(1)
+        Press(12, 3)
+        ' Both act only while the drawing has the focus.
+        fm.Show()
+        Dim focus = Sub()
+                        For i = 1 To 20
+                            fm.Activate() : fm.PictureBox1.Focus() : Application.DoEvents()
+                            If fm.PictureBox1.Focused Then Exit For
+                            Threading.Thread.Sleep(50)
+                        Next
+                    End Sub
+        focus()
+        Handler("CopyToClipboardMenuItem_Click")
+        focus()
+        Handler("PasteMenuItem_Click")
+        fm.Hide()
+        Assert.Equal(16, UBound(Drawings(1).ObjectArray))
+        Dim o = Obj(16)
+        Assert.Equal(1S, o.kc)
+        Assert.Equal(o.x1, o.x2)
+        Assert.Equal(8.0!, o.y2 - o.y1)
+    End Sub
+
+    ' An entered object number reaches the tool through FoundObjectRow (enterflag); text is refused.
+    <Fact>
+    Public Sub InputObjectNumberSelectsTheRowAndRefusesText()
+        MakeDrawing()
+        Dim seen As New List(Of String)
+        Tool(1)
+        Using Answer(seen, "abc")
+            Handler("InputObjectNumberToolStripMenuItem_Click")
+        End Using
+        Assert.Equal(0, HighlightObject)
+        Assert.Contains("Object Input Error", seen)
+        Using Answer(seen, "11")
+            Handler("InputObjectNumberToolStripMenuItem_Click")
+        End Using
+        Assert.Equal({11, 11}, {HighlightObject, DragObjectRow})
+    End Sub
+
+    ' A Shift press finds its object before MasterControl; Extend then meets that object.
+    <Fact>
+    Public Sub ExtendWithShiftEndsTheLineWhereItMeetsTheObject()
+        MakeDrawing()
+        Tool(25)
+        Press(6, -1.1)
+        MouseDownShift = 1
+        FindMouseDownX = 7 : FindMouseDownY = 2.5
+        FindObject(5, 1, exitflag)
+        Press(7, 2.5)
+        MouseDownShift = 0
+        Dim o = Obj(13)
+        Assert.Equal({6.0!, -3.0!, 6.0!}, {o.x1, o.y1, o.x2})
+        Assert.InRange(o.y2, 1.999!, 2.001!)
+    End Sub
+
+    ' The toolbar remembers the tool before the current one for the pop-up's Last Tool button.
+    <Fact>
+    Public Sub PopUpOffersTheToolUsedBefore()
+        MakeDrawing()
+        Dim click = Sub(i As Integer) Handler("ToolBar_CADedit_ButtonClick", Nothing, New ToolBarButtonClickEventArgs(fm.ToolBar_CADedit.Buttons(i)))
+        click(10)
+        click(0)
+        Assert.Equal(11, LastMasterCol)
+        Press(12, 3)
+        DrawPopupToolbar()
+        Assert.Equal("Last Tool: Divide Into Segments", fm.PopupToolbarLast.ToolTipText)
+    End Sub
+End Class
