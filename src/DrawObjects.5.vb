@@ -486,6 +486,7 @@ DrawObjectsR:
     Friend Sub TestVisible(ByVal ThisFigureRow As Integer, ByVal yoffset As Single, ByVal g As Graphics, ByVal AxisType As Integer, ByVal DrawingIndex As Integer, ByRef visibletest As Boolean)
         Dim ythick, xthick As Single
         Dim minwidth As Single
+        Dim r As RectangleF
         If onerrflag Then On Error GoTo TestvisibleR
         ' yoffset is the view height from DrawWindow. Boxes thinner than a tenth of it are widened
         ' to that size, so a horizontal or vertical line with zero extent still intersects the
@@ -500,21 +501,24 @@ DrawObjectsR:
                 ' The rectangle's top-left corner is (bx1, yoffset - bz2). This assumes bx1 is the
                 ' low x bound and bz2 the high vertical bound. The side view tests x against z, y
                 ' against z, and the top view x against y.
-                visibletest = g.IsVisible(Drawings(DrawingIndex).ObjectArray(ThisFigureRow).bx1, yoffset - Drawings(DrawingIndex).ObjectArray(ThisFigureRow).bz2, xthick, ythick)
+                r = New RectangleF(Drawings(DrawingIndex).ObjectArray(ThisFigureRow).bx1, yoffset - Drawings(DrawingIndex).ObjectArray(ThisFigureRow).bz2, xthick, ythick)
             Case 2
                 xthick = Abs(Drawings(DrawingIndex).ObjectArray(ThisFigureRow).by2 - Drawings(DrawingIndex).ObjectArray(ThisFigureRow).by1)
                 If xthick < minwidth Then xthick = minwidth
                 ythick = Abs(Drawings(DrawingIndex).ObjectArray(ThisFigureRow).bz2 - Drawings(DrawingIndex).ObjectArray(ThisFigureRow).bz1)
                 If ythick < minwidth Then ythick = minwidth
-                visibletest = g.IsVisible(Drawings(DrawingIndex).ObjectArray(ThisFigureRow).by1, yoffset - Drawings(DrawingIndex).ObjectArray(ThisFigureRow).bz2, xthick, ythick)
+                r = New RectangleF(Drawings(DrawingIndex).ObjectArray(ThisFigureRow).by1, yoffset - Drawings(DrawingIndex).ObjectArray(ThisFigureRow).bz2, xthick, ythick)
             Case Else
 
                 xthick = Abs(Drawings(DrawingIndex).ObjectArray(ThisFigureRow).bx2 - Drawings(DrawingIndex).ObjectArray(ThisFigureRow).bx1)
                 If xthick < minwidth Then xthick = minwidth
                 ythick = Abs(Drawings(DrawingIndex).ObjectArray(ThisFigureRow).by2 - Drawings(DrawingIndex).ObjectArray(ThisFigureRow).by1)
                 If ythick < minwidth Then ythick = minwidth
-                visibletest = g.IsVisible(Drawings(DrawingIndex).ObjectArray(ThisFigureRow).bx1, yoffset - Drawings(DrawingIndex).ObjectArray(ThisFigureRow).by2, xthick, ythick)
+                r = New RectangleF(Drawings(DrawingIndex).ObjectArray(ThisFigureRow).bx1, yoffset - Drawings(DrawingIndex).ObjectArray(ThisFigureRow).by2, xthick, ythick)
         End Select
+        ' libgdiplus (Mono) tests IsVisible in whole-unit steps against bounds rounded to whole
+        ' drawing units, so there the clip's bounds decide.
+        If Type.GetType("Mono.Runtime") Is Nothing Then visibletest = g.IsVisible(r) Else visibletest = g.ClipBounds.IntersectsWith(r)
         ' libgdiplus (Mono) printer graphics have no visible area, so IsVisible is False there and
         ' a printed object counts as visible.
         If AxisType = 9 AndAlso g.VisibleClipBounds.Width <= 0 Then visibletest = True

@@ -39,6 +39,8 @@ Partial Public Class FormMain
         Panel5.Dock = DockStyle.Bottom
         PanelMain.Dock = DockStyle.Fill
         PanelMain.BringToFront()
+        ' Mono first lays this strip out too narrow and leaves its last buttons off it until the next layout.
+        ToolStripLabels.PerformLayout()
         PictureBox1.Visible = True
         DrawingToolBar.Visible = True
         DrawingToolBar.BringToFront()

@@ -266,7 +266,8 @@ Partial Public Class FormMain
         LayerPropertiesTreeView.Left = 0
         LayerPropertiesTreeView.Top = LayerPropertiesToolStrip1.Bottom + 8
         LayerPropertiesTreeView.Width = SplitContainer1.Width
-        LayerPropertiesTreeView.Height = SplitContainer1.Panel1.Height - (LayerPropertiesTreeView.Top + 1)
+        ' The splitter distance is Panel1's height; Mono gives the hidden page's Panel1 no height yet.
+        LayerPropertiesTreeView.Height = SplitContainer1.SplitterDistance - (LayerPropertiesTreeView.Top + 1)
         StylesList.Top = PropertiesEndCapsToolStrip.Bottom + 5
         StylesList.Left = 0
         StylesList.Height = SplitContainer1.Panel2.ClientSize.Height - (PropertiesEndCapsToolStrip.Height + 2)

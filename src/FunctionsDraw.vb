@@ -432,9 +432,9 @@ Module FunctionsDraw
             .TranslateTransform(-ThisCornerX, ThisCornery)
             .PageUnit = GraphicsUnit.Pixel
             .PageScale = w / TheScale
-            ' libgdiplus (Mono) does not apply PageScale in pixel units, so there the scale goes into
-            ' the world transform as well.
-            If Type.GetType("Mono.Runtime") IsNot Nothing Then .ScaleTransform(w / TheScale, w / TheScale, MatrixOrder.Append)
+            ' libgdiplus (Mono) does not apply PageScale in pixel units, so there the page scale goes
+            ' into the world transform as well (an invalid scale leaves the old one, as on Windows).
+            If Type.GetType("Mono.Runtime") IsNot Nothing Then .ScaleTransform(.PageScale, .PageScale, MatrixOrder.Append)
             .SmoothingMode = SmoothingMode.AntiAlias
         End With
     End Sub

@@ -77,5 +77,7 @@ Public Class Preferences
         Talrarel.MakeBak = CheckBox2.Checked
         Talrarel.MaxUndos = CInt(NumericUpDown3.Value)
         Talrarel.TemplateFileName = TextBox1.Text
+        ' The units and colours show in the drawing once it is drawn again.
+        DrawDrawing(CurrentDrawingIndex)
     End Sub
 End Class

@@ -572,19 +572,20 @@ Public Module globals
         DrawingView = 2
     End Enum
 
-    ''' <summary>The buttons of the side view tool bars, in their order.</summary>
+    ''' <summary>The buttons of the side view tool bars, in their order. The click handlers show all
+    ''' for ZoomOut (button 0) and zoom out for ZoomFit (button 2).</summary>
     Public Enum LeftButtonClick
-        LeftZoomFit = 0
+        LeftZoomOut = 0
         LeftZoomIn = 1
-        LeftZoomOut = 2
+        LeftZoomFit = 2
         LeftWindowMax = 3
         LeftZoomFence = 4
     End Enum
 
     Public Enum RightButtonClick
-        RightZoomFit = 0
+        RightZoomOut = 0
         RightZoomIn = 1
-        RightZoomOut = 2
+        RightZoomFit = 2
         RightWindowMax = 3
         RightZoomFence = 4
     End Enum
