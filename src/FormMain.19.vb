@@ -26,7 +26,7 @@ Partial Public Class FormMain
     End Sub
 
     ''' <summary>Marks the symbol cell under the mouse; DrawSymbolsToolBar draws the mark.</summary>
-    Private Sub PictureBox2_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles PictureBox2.MouseMove
+    Private Sub PictureBox2_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles PictureBox2.MouseMove, PictureBox4.MouseMove
         If onerrflag Then On Error Resume Next
         Dim col, row As Integer
         GetSymbolsToolBarColRow(e.X, e.Y, col, row, False)
@@ -34,7 +34,7 @@ Partial Public Class FormMain
         Dim r As New Rectangle(col * d, row * d, d, d)
         If r <> Talrarel.SymbolsMouseRect Then
             Talrarel.SymbolsMouseRect = r
-            PictureBox2.Invalidate()
+            CType(sender, Control).Invalidate()
         End If
     End Sub
 

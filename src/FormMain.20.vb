@@ -90,16 +90,4 @@ Partial Public Class FormMain
         PictureBox2.Invalidate()
     End Sub
 
-    Private Sub PictureBox4_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles PictureBox4.MouseMove
-        If onerrflag Then On Error Resume Next
-        Dim col, row As Integer
-        GetSymbolsToolBarColRow(e.X, e.Y, col, row, False)
-        Dim d As Integer = 2 * Talrarel.SymbolsToolBarRadius
-        Dim r As New Rectangle(col * d, row * d, d, d)
-        If r <> Talrarel.SymbolsMouseRect Then
-            Talrarel.SymbolsMouseRect = r
-            PictureBox4.Invalidate()
-        End If
-    End Sub
-
 End Class

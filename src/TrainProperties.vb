@@ -20,11 +20,6 @@ Public Class TrainProperties
         If onerrflag Then On Error Resume Next
         Dim carlen As Single = GetTextSingle(TextBox1.Text)
         Dim couplerlen As Single = GetTextSingle(TextBox2.Text)
-        ' A car needs a length; the dialog stays open until one is given.
-        If carlen <= 0 Or couplerlen < 0 Then
-            Beep()
-            Exit Sub
-        End If
         ConvertFromDrawingUnits(Drawings(CurrentDrawingIndex).DrawScreen.Units, carlen, Talrarel.carlength)
         ConvertFromDrawingUnits(Drawings(CurrentDrawingIndex).DrawScreen.Units, couplerlen, Talrarel.couplerlength)
         DialogResult = Windows.Forms.DialogResult.OK
