@@ -146,11 +146,8 @@ Public Class ViewTests
     <Fact>
     Public Sub HiddenLayerIsNeitherDrawnNorFound()
         Setup()
-        Using host As New Form, tree As New TreeView With {.Dock = DockStyle.Fill}
-            host.Controls.Add(tree)
-            FillTreeview(tree, Drawings(1).LayerArray)
-            host.Show()
-            Application.DoEvents()
+        Using host As New Form
+            Dim tree As TreeView = LayerTree(host)
             ' The third zone of the node's signal hides the layer, the first shows it again.
             Dim b As Rectangle = GetLayerNode(tree, 1).Bounds
             LayersTreeViewMouseClickSub(New MouseEventArgs(MouseButtons.Left, 1, b.Left + 25, b.Top + 5, 0), tree, Drawings(1).LayerArray, 1)
@@ -166,6 +163,38 @@ Public Class ViewTests
             Assert.Equal(1, Drawings(1).LayerArray(1).Visible)
             Assert.NotEqual(0, Render(New Bitmap(250, 200)).GetPixel(100, 40).A)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub DraggedLayerGoesBeforeOrUnderTheLayerItIsDroppedOn()
+        Setup()
+        Using host As New Form
+            Dim tree As TreeView = LayerTree(host)
+            ' The top quarter of Layer 0 puts Track before it; its middle takes Layer 0 under Track.
+            DragLayer(tree, 1, 0, 1)
+            Assert.Equal({0, 1}, {Drawings(1).LayerArray(1).DisplayIndex, Drawings(1).LayerArray(0).DisplayIndex})
+            DragLayer(tree, 0, 1, GetLayerNode(tree, 1).Bounds.Height \ 2)
+            Assert.Equal({-1, 1}, {Drawings(1).LayerArray(1).Parent, Drawings(1).LayerArray(0).Parent})
+        End Using
+    End Sub
+
+    ' The drawing's layer tree, shown on a form of its own.
+    Private Shared Function LayerTree(host As Form) As TreeView
+        Dim tree As New TreeView With {.Dock = DockStyle.Fill}
+        host.Controls.Add(tree)
+        FillTreeview(tree, Drawings(1).LayerArray)
+        host.Show()
+        Application.DoEvents()
+        Return tree
+    End Function
+
+    ' Drags the layer's node over the target's node, offsetY pixels below its top, and drops it.
+    Private Shared Sub DragLayer(tree As TreeView, layer As Integer, target As Integer, offsetY As Integer)
+        Dim b As Rectangle = GetLayerNode(tree, target).Bounds
+        Dim p As Point = tree.PointToScreen(New Point(b.Left + 5, b.Top + offsetY))
+        Dim e As New DragEventArgs(New DataObject(GetLayerNode(tree, layer)), 1, p.X, p.Y, DragDropEffects.Move, DragDropEffects.Move)
+        LayersTreeViewDragOverSub(tree, e, tree)
+        LayersTreeViewDragDropSub(tree, e, tree, Drawings(1).LayerArray)
     End Sub
 
     ' The top view, 2.5 units over 250 pixels at the corner (-0.5, -1.5). (Under Mono the lowest
