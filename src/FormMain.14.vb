@@ -282,7 +282,7 @@ Partial Public Class FormMain
 
 
         ' The symbol grid is right-aligned in the toolbar. Its width is 2 plus one diameter per
-        ' column. For example, 8 columns of radius 10 give 162.
+        ' column. For example, 21 columns of radius 10 give 422.
         PictureBox2.Height = SymbolsToolbar.ClientSize.Height - 2
         PictureBox2.Top = 0
         PictureBox2.Width = 2 + (Talrarel.SymbolsToolBarcols * Talrarel.SymbolsToolBarRadius * 2)

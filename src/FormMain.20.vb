@@ -24,8 +24,8 @@ Partial Public Class FormMain
             .CrTextColor = Color.White
             .CrToolBarHeader = Color.SteelBlue
             .SymbolsToolBarRadius = 10
-            .SymbolsToolBarRows = 4
-            .SymbolsToolBarcols = 8
+            .SymbolsToolBarRows = 5
+            .SymbolsToolBarcols = 21
             .DrawingTabPageHeaderWidth = 20
         End With
         Controls.Add(CloseBBar)

@@ -695,7 +695,7 @@ Partial Module FunctionsMath
                             If Drawings(DrawingIndex).ObjectArray(ObjRow).Rotation < 0 Then linelocalslope = linelocalslope + PI
                             pointx = Drawings(DrawingIndex).ObjectArray(ObjRow).x1
                             pointy = Drawings(DrawingIndex).ObjectArray(ObjRow).y1
-                            Call CalcSymbolCoords(Drawings(DrawingIndex).ObjectArray(ObjRow).FillStyle, pointx, pointy, Drawings(DrawingIndex).ObjectArray(ObjRow).FontSize, linelocalslope, Drawings(DrawingIndex).ObjectArray(ObjRow).Rotation, symbolcoord)
+                            Call CalcSymbolCoords(Drawings(DrawingIndex).ObjectArray(ObjRow).FillStyle, pointx, pointy, Drawings(DrawingIndex).ObjectArray(ObjRow).radius, linelocalslope, Drawings(DrawingIndex).ObjectArray(ObjRow).Rotation, symbolcoord)
                             ' Entry (FillStyle, 0).X of symbols holds the number of outline edges.
                             ' symbolcoord has 11 slots, so that number must not exceed 10. Each
                             ' edge is measured as an infinite line, unsigned.
@@ -873,7 +873,7 @@ Partial Module FunctionsMath
                             If Drawings(DrawingIndex).ObjectArray(ObjRow).Rotation < 0 Then linelocalslope = linelocalslope + PI
                             pointx = Drawings(DrawingIndex).ObjectArray(ObjRow).x1
                             pointy = Drawings(DrawingIndex).ObjectArray(ObjRow).y1
-                            Call CalcSymbolCoords(Drawings(DrawingIndex).ObjectArray(ObjRow).FillStyle, pointx, pointy, Drawings(DrawingIndex).ObjectArray(ObjRow).FontSize, linelocalslope, Drawings(DrawingIndex).ObjectArray(ObjRow).Rotation, symbolcoord)
+                            Call CalcSymbolCoords(Drawings(DrawingIndex).ObjectArray(ObjRow).FillStyle, pointx, pointy, Drawings(DrawingIndex).ObjectArray(ObjRow).radius, linelocalslope, Drawings(DrawingIndex).ObjectArray(ObjRow).Rotation, symbolcoord)
                             For k = 1 To symbols(Drawings(DrawingIndex).ObjectArray(ObjRow).FillStyle, 0).X
                                 Call SignedDistance(dMousex, dMousey, symbolcoord(k).X, symbolcoord(k).Y, symbolcoord(k - 1).X, symbolcoord(k - 1).Y, d2)
                                 If Math.Abs(d2) < MinDistance Then

@@ -361,8 +361,8 @@ Module Misc
             With PenX
                 For i = 0 To cols - 1
                     For j = 0 To rows - 1
-                        ' In the horizontal layout numbers run down each column. With 4 rows,
-                        ' column 2, row 1 gives 1 + 2 * 4 = 9. This matches how
+                        ' In the horizontal layout numbers run down each column. With 5 rows,
+                        ' column 2, row 1 gives 1 + 2 * 5 = 11. This matches how
                         ' GetSymbolsToolBarColRow and MakeSymbolNumber decode a click.
                         Dim s As Integer = MakeSymbolNumber(j, i, isVert)
                         tempobj = MakeObjectFromSymbolNumber(s)

@@ -197,4 +197,25 @@ Public Class DrawingToolsTests
         Assert.Equal(3.0!, l.x2, 4)
         Assert.Equal(0.0!, l.y2, 4)
     End Sub
+
+    ' The picker as the start sizes it: the cell in column 17, row 1 is symbol 86, a tree of the
+    ' right-hand group whose branches are built (not the trunk alone).
+    <Fact>
+    Public Sub SymbolFromTheRightHandGroupIsATreeThatDraws()
+        Using t As New Timer With {.Interval = 300}
+            AddHandler t.Tick, Sub()
+                                   For Each m As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList() : m.Close() : Next
+                               End Sub
+            t.Start()
+            If Not started Then Main.Show() : Main.Hide()
+        End Using
+        StartTool(61)
+        GetType(FormMain).GetMethod("PictureBox2_MouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Main, {Nothing, New MouseEventArgs(MouseButtons.Left, 1, 350, 30, 0)})
+        Pick(5, 5)
+        Pick(5, 7)
+        Dim tree As New List(Of Line3d)
+        GetTree(Last(), tree)
+        Assert.Equal(86S, Last().FillStyle)
+        Assert.True(tree.Count > 1)
+    End Sub
 End Class

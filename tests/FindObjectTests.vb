@@ -79,4 +79,23 @@ Public Class FindObjectTests
         Assert.Equal(0.0F, foundpointx)
         Assert.Equal(0.0F, foundpointy)
     End Sub
+
+    ' A square flag of size 2 at (40, 20), as the symbols tool stores it (size in radius), does not
+    ' take a press on line 10 far from it. The symbol shapes are read at start.
+    <Fact>
+    Public Sub AFlagIsNotFoundFarFromIt()
+        Using t As New Timer With {.Interval = 300}
+            AddHandler t.Tick, Sub()
+                                   For Each m As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList() : m.Close() : Next
+                               End Sub
+            t.Start()
+            If symbols Is Nothing Then InitializeTalrarel()
+        End Using
+        MakeDrawing(100)
+        ReDim Preserve Drawings(1).ObjectArray(13)
+        With Drawings(1).ObjectArray(13)
+            .kc = 4 : .FillStyle = 2 : .x1 = 40 : .y1 = 20 : .radius = 2
+        End With
+        Assert.Equal(10, Find(13, 20, 0.5))
+    End Sub
 End Class
