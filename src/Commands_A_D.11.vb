@@ -128,9 +128,9 @@ StartOver:
                 ReDim Segments(2, 1)
                 CalcObjectSegments(ActualObjectCopy, Spacing, Segments, False, 0)
                 ' Column 1 of Segments is the start point, and each later column ends one piece. A
-                ' top column below 2 means no division point fits, so nothing is changed and the
-                ' spacing is asked for again.
-                If UBound(Segments, 2) < 2 Then
+                ' top column below 3 (the start and the end only) means no division point fits, so
+                ' nothing is changed and the spacing is asked for again.
+                If UBound(Segments, 2) < 3 Then
                     Beep()
                     InstructionText = "Spacing entered is beyond the length of the Object."
                     DrawObjectWithLabels(0, m_BufferGraphics, FormMain.PictureBox1.ClientSize.Width, FormMain.PictureBox1.ClientSize.Height, CurrentDrawingIndex, 1, SelectedObjectRow, False, 1)

@@ -42,6 +42,7 @@ Partial Public Class FormMain
         ' Mono first lays this strip out too narrow and leaves its last buttons off it until the next layout.
         ToolStripLabels.PerformLayout()
         PictureBox1.Visible = True
+        PictureBox1.AllowDrop = True
         DrawingToolBar.Visible = True
         DrawingToolBar.BringToFront()
 

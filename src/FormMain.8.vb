@@ -105,6 +105,7 @@ Partial Public Class FormMain
                     End If
                 Case 3
                     dragflag = 1
+                    PicDragged = 0
                     DragData.PicDragged = 0
                     ToolSetup.TracerType = 0
                     If Talrarel.AutoFind = 0 Then TotalRefresh()

@@ -196,6 +196,7 @@ Partial Public Class FormMain
         If VB.Left(NewName, 9) = "Un-Titled" Then
             NewDrawing(CurrentDrawingIndex, True)
             NewName = Drawings(CurrentDrawingIndex).FileName
+            Call ResetUndo(CurrentDrawingIndex)
             ' started is False during start-up, and the screen-level steps are skipped until then.
             If started Then
                 ClearScreen()

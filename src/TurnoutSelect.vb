@@ -36,6 +36,7 @@ ErrorHandler:
         ' index 0.
         ReDim turnoutrows(0)
         ReDim turnoutnames(0)
+        List1.Items.Clear()
 
         Me.Icon = FormMain.Icon
 

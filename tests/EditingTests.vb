@@ -237,4 +237,37 @@ Public Class EditingTests
         DrawPopupToolbar()
         Assert.Equal("Last Tool: Divide Into Segments", fm.PopupToolbarLast.ToolTipText)
     End Sub
+
+    ' A click on a handle of the selected object that does not move it leaves Delete acting on it.
+    <Fact>
+    Public Sub DeleteActsAfterAClickOnAHandle()
+        MakeDrawing()
+        Tool(1)
+        Press(12, 3)
+        Dim h = HandleArray(0)
+        Handler("MouseMasterDown", 0, CInt(MouseButtons.Left), h.x + 0.01!, h.y - 0.01!, 0!)
+        Handler("MouseMasterUp", 0, h.x + 0.01!, h.y - 0.01!, 0!)
+        Handler("ToolBar_CADedit_ButtonClick", Nothing, New ToolBarButtonClickEventArgs(fm.ToolBar_CADedit.Buttons(1)))
+        Assert.Equal(0S, Obj(12).kc)
+    End Sub
+
+    ' Divide at Spacing refuses a spacing longer than the object, leaving it and the undo list as
+    ' they were, and asks again.
+    <Fact>
+    Public Sub DivideAtSpacingAsksAgainForASpacingLongerThanTheObject()
+        MakeDrawing()
+        Dim typed As New Queue(Of String)({"20", "3"})
+        Using t As New Timer With {.Interval = 300}
+            AddHandler t.Tick, Sub()
+                                   For Each tb In Application.OpenForms.OfType(Of InputToolbar)().Where(Function(f) f.Visible).ToList()
+                                       If typed.Count > 0 Then tb.TextFtIn1.Text = typed.Dequeue() : tb.Button1.PerformClick() Else tb.Button2.PerformClick()
+                                   Next
+                               End Sub
+            t.Start()
+            Tool(12)
+            Press(1, 0)
+        End Using
+        Assert.Empty(typed)
+        Assert.Single(UndoDrawings)
+    End Sub
 End Class

@@ -183,4 +183,16 @@ Public Class FileMenuTests
         Assert.Equal({"DXF Import"}, shown)
         Assert.StartsWith("Un-Titled", Drawings(CurrentDrawingIndex).FileName)
     End Sub
+
+    ' File > New starts its drawing with no undo of the drawing open before it.
+    <Fact>
+    Public Sub NewDrawingTakesNoUndoOfTheDrawingBefore()
+        Start()
+        Menu("NewToolStripMenuItem_Click")
+        SaveUndoAction("Line Freehand")
+        Menu("NewToolStripMenuItem_Click")
+        Assert.Empty(UndoDrawings)
+        Menu("CloseToolStripMenuItem_Click")
+        Menu("CloseToolStripMenuItem_Click")
+    End Sub
 End Class

@@ -22,6 +22,8 @@ Public Class StartTests
         Assert.Equal(1, MasterRow)
         Assert.Equal(1, MasterCol)
         Assert.Equal("Edit Freehand", ToolSetup.ToolName)
+        ' The plan view takes drops (a figure dragged from the Library list).
+        Assert.True(Global.Gartaria.My.MyProject.Forms.FormMain.PictureBox1.AllowDrop)
         Global.Gartaria.My.MyProject.Forms.FormMain.Hide()
     End Sub
 

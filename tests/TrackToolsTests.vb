@@ -197,4 +197,17 @@ Public Class TrackToolsTests
             Talrarel.TerrainTool = 0
         End Using
     End Sub
+
+    ' The shared Select Turnout dialog lists each turnout name once, however often it opens.
+    <Fact>
+    Public Sub SelectTurnoutListsEachNameOnceEachTimeItOpens()
+        MakeTrack()
+        Using t As New Timer With {.Interval = 300}
+            AddHandler t.Tick, Sub() Commands_T_Z.TurnoutSelect.Command10.PerformClick()
+            t.Start()
+            Commands_T_Z.TurnoutSelect.ShowDialog()
+            Commands_T_Z.TurnoutSelect.ShowDialog()
+        End Using
+        Assert.Equal({"No. 6 Left"}, Commands_T_Z.TurnoutSelect.List1.Items.Cast(Of String).ToArray())
+    End Sub
 End Class
