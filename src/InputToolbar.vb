@@ -114,7 +114,8 @@ Public Class InputToolbar
 
     Private Sub InputToolbar_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
         ' Marks the panel as shown, so the guarded TextChanged and Enter handlers may now update
-        ' Label4; events raised while loading or setting initial text leave it alone.
-        Started = True
+        ' Label4; events raised while loading or setting initial text leave it alone. Under Mono
+        ' the first box takes the focus after Shown, so Started is set once that has been done.
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then BeginInvoke(Sub() Started = True) Else Started = True
     End Sub
 End Class

@@ -252,14 +252,16 @@ Public Class EditingTests
     End Sub
 
     ' Divide at Spacing refuses a spacing longer than the object, leaving it and the undo list as
-    ' they were, and asks again.
+    ' they were, and asks again with its message.
     <Fact>
     Public Sub DivideAtSpacingAsksAgainForASpacingLongerThanTheObject()
         MakeDrawing()
         Dim typed As New Queue(Of String)({"20", "3"})
+        Dim shown As String = ""
         Using t As New Timer With {.Interval = 300}
             AddHandler t.Tick, Sub()
                                    For Each tb In Application.OpenForms.OfType(Of InputToolbar)().Where(Function(f) f.Visible).ToList()
+                                       If typed.Count = 1 Then shown = tb.Label4.Text
                                        If typed.Count > 0 Then tb.TextFtIn1.Text = typed.Dequeue() : tb.Button1.PerformClick() Else tb.Button2.PerformClick()
                                    Next
                                End Sub
@@ -268,6 +270,7 @@ Public Class EditingTests
             Press(1, 0)
         End Using
         Assert.Empty(typed)
+        Assert.Equal("Spacing entered is beyond the length of the Object.", shown)
         Assert.Single(UndoDrawings)
     End Sub
 End Class
