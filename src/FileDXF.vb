@@ -794,7 +794,7 @@ SELECTSECTION:
 
                                                             Case "DASHDOT" : dxfStyles(1, dxfTotalStyles) = "3" : Drawings(drawingindex).StyleArray(dxfTotalStyles).LineStyle = 3
 
-                                                            Case "HIDDEN" : dxfStyles(1, dxfTotalStyles) = "4" : Drawings(drawingindex).StyleArray(dxfTotalStyles).LineStyle = 4
+                                                            Case "HIDDEN", "PHANTOM" : dxfStyles(1, dxfTotalStyles) = "4" : Drawings(drawingindex).StyleArray(dxfTotalStyles).LineStyle = 4
 
                                                             Case "CONTINUOUS" : dxfStyles(1, dxfTotalStyles) = "0" : Drawings(drawingindex).StyleArray(dxfTotalStyles).LineStyle = 0 : Drawings(drawingindex).StyleArray(dxfTotalStyles).StyleWidth = 1 : Drawings(drawingindex).StyleArray(dxfTotalStyles).StyleSolidType = 2
 
@@ -2776,17 +2776,17 @@ L0:
 
         PrintLine(5, "  6")
 
-        Select Case Drawings(drawingindex).ObjectArray(thisobjectrow).Style
-            Case 0
+        Select Case Drawings(drawingindex).StyleArray(Drawings(drawingindex).ObjectArray(thisobjectrow).Style).LineStyle
+            Case 1
                 tmpstr = "DASHED"
 
-            Case 1
+            Case 2
                 tmpstr = "DOT"
 
-            Case 2
+            Case 3
                 tmpstr = "DASHDOT"
 
-            Case 3
+            Case 4
                 tmpstr = "PHANTOM"
 
             Case Else

@@ -205,7 +205,7 @@ Partial Public Class FormMain
         Else
             ' The name is stored in the slot before NewDrawing and ReadDrawing run, so the slot
             ' carries it during the load.
-            Drawings(CurrentDrawingIndex).FileName = NewName
+            Drawings(CurrentDrawingIndex).FileName = IIf(FileType = 1, Mid$(NewName, 1, Len(NewName) - 3) & "crw", NewName)
             NewDrawing(CurrentDrawingIndex, False)
             If started Then
                 ClearScreen()

@@ -126,7 +126,6 @@ Public Class FileMenuTests
         Drawings(CurrentDrawingIndex).SaveFlag = False
         Menu("CloseToolStripMenuItem_Click")
         Using Answer(name) : Menu("ImportDXFToolStripMenuItem_Click") : End Using
-        Assert.Equal(name, Drawings(CurrentDrawingIndex).FileName)
         Assert.Equal({"Track", "Yard"}, Drawings(CurrentDrawingIndex).LayerArray.Select(Function(l) l.layername))
         Dim line As ObjectType = Found(1).Single(), arc As ObjectType = Found(2).Single(), text As ObjectType = Found(5).Single()
         Assert.Equal({1.0F, 2, 6, 4, 0}, {line.x1, line.y1, line.x2, line.y2, line.layer}.Select(Function(v) CSng(Math.Round(v, 4))))
@@ -139,11 +138,46 @@ Public Class FileMenuTests
     End Sub
 
     <Fact>
+    Public Sub DxfExportKeepsTheLineTypesOfTheStyles()
+        Start()
+        Dim name As String = Path.Combine(Dir, "styles.dxf")
+        File.Delete(name)
+        Menu("NewToolStripMenuItem_Click")
+        Draw()
+        ' The arc keeps the solid style 0, the line takes a new dashed style.
+        CreateNewStyle(CurrentDrawingIndex, "Dashed", 1)
+        Drawings(CurrentDrawingIndex).ObjectArray(10).Style = 1
+        Using Answer(name) : Menu("ExportAsDXFToolStripMenuItem_Click") : End Using
+        Drawings(CurrentDrawingIndex).SaveFlag = False
+        Menu("CloseToolStripMenuItem_Click")
+        Using Answer(name) : Menu("ImportDXFToolStripMenuItem_Click") : End Using
+        With Drawings(CurrentDrawingIndex)
+            Assert.Equal({1S, 0S}, {.StyleArray(Found(1).Single().Style).LineStyle, .StyleArray(Found(2).Single().Style).LineStyle})
+        End With
+        Menu("CloseToolStripMenuItem_Click")
+    End Sub
+
+    ' An imported DXF takes the .crw name, so Save writes the drawing beside the DXF.
+    <Fact>
+    Public Sub SaveAfterDxfImportWritesACrwBesideTheDxf()
+        Start()
+        Dim name As String = Path.Combine(Dir, "sample.dxf"), crw As String = Path.Combine(Dir, "sample.crw")
+        File.Copy(Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "data", "sample.dxf")), name, True)
+        File.Delete(crw)
+        Dim dxf() As Byte = File.ReadAllBytes(name)
+        Using Answer(name) : Menu("ImportDXFToolStripMenuItem_Click") : End Using
+        Assert.Equal(crw, Talrarel.FilesOpened(1))
+        Menu("SaveToolStripMenuItem_Click")
+        Assert.Equal(dxf, File.ReadAllBytes(name))
+        Assert.StartsWith("Talrarel Drawing", File.ReadAllLines(crw)(0))
+        Menu("CloseToolStripMenuItem_Click")
+    End Sub
+
+    <Fact>
     Public Sub DxfFromAnotherProgramImports()
         Start()
         Dim name As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "data", "sample.dxf"))
         Using Answer(name) : Menu("ImportDXFToolStripMenuItem_Click") : End Using
-        Assert.Equal(name, Drawings(CurrentDrawingIndex).FileName)
         ' The line and the closed polyline's three sides; the arc and the circle; the text.
         Assert.Equal(4, Found(1).Length)
         Assert.Equal(2, Found(2).Length)
