@@ -96,6 +96,9 @@ Module LayersStyles
 
         With theTreeView
             .BeginUpdate()
+            ' Mono's Clear selects the next node in place of a removed selected one and raises
+            ' AfterSelect, which would make that node's layer the current one.
+            If Type.GetType("Mono.Runtime") IsNot Nothing Then .SelectedNode = Nothing
             .Nodes.Clear()
             .DrawMode = TreeViewDrawMode.OwnerDrawText
             .Font = New Font("Arial", 9, FontStyle.Bold)

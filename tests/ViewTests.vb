@@ -178,6 +178,19 @@ Public Class ViewTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub CurrentLayerStaysWhenTheLayerTreeIsRebuilt()
+        Setup()
+        Using host As New Form
+            Dim tree As TreeView = LayerTree(host)
+            AddHandler tree.AfterSelect, Sub(s, e) LayersTreeViewAfterSelectSub(s, e, 1) ' as FormMain's tree
+            tree.SelectedNode = GetLayerNode(tree, 0)
+            ' EditLayers OK or Cancel, a drag, Undo and EditStyles OK rebuild the tree so.
+            FillTreeview(tree, Drawings(1).LayerArray)
+            Assert.Equal(0S, Drawings(1).DrawScreen.Layer)
+        End Using
+    End Sub
+
     ' The drawing's layer tree, shown on a form of its own.
     Private Shared Function LayerTree(host As Form) As TreeView
         Dim tree As New TreeView With {.Dock = DockStyle.Fill}
