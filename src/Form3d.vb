@@ -2103,18 +2103,21 @@ Label1002:
         Dim picWidth As Integer
         Dim picLeft As Integer
         Dim picTop As Integer
+        Dim bounds As RectangleF = e.Graphics.VisibleClipBounds
+        ' libgdiplus (Mono) gives a printer page no visible clip bounds, so there the page bounds stand in.
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then bounds = e.PageBounds
         Dim aspect1 As Single = PrintPicture.Width / PrintPicture.Height
         Dim aspect2 As Single =
-                CType(e.Graphics.VisibleClipBounds.Width, Single) /
-                CType(e.Graphics.VisibleClipBounds.Height, Single)
+                CType(bounds.Width, Single) /
+                CType(bounds.Height, Single)
         If aspect1 > aspect2 Then
-            picWidth = CType(e.Graphics.VisibleClipBounds.Width, Int32)
+            picWidth = CType(bounds.Width, Int32)
             picHeight = CType(picWidth / aspect1, Int32)
-            picTop = CInt((e.Graphics.VisibleClipBounds.Height / 2) - (picHeight / 2))
+            picTop = CInt((bounds.Height / 2) - (picHeight / 2))
         Else
-            picHeight = CType(e.Graphics.VisibleClipBounds.Height, Int32)
+            picHeight = CType(bounds.Height, Int32)
             picWidth = CType(picHeight * aspect1, Int32)
-            picLeft = CType((e.Graphics.VisibleClipBounds.Width / 2) - (picWidth / 2), Int32)
+            picLeft = CType((bounds.Width / 2) - (picWidth / 2), Int32)
         End If
         e.Graphics.DrawImage(PrintPicture, picLeft, picTop, picWidth, picHeight)
 

@@ -141,4 +141,19 @@ Public Class View3dTests
                      Assert.Equal(Form3d1.ClientSize.Height - Form3d1.Panel2.Height, p.Height)
                  End Sub)
     End Sub
+
+    <Fact>
+    Public Sub PrintedPageHasTheViewsPicture()
+        WithView(Sub()
+                     ' A picture as Print takes it, printed to a file as Print sends it to the printer.
+                     GetType(Form3d).GetField("PrintPicture", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(Form3d1, New Bitmap(40, 20))
+                     Dim name As String = Path.Combine(Path.GetTempPath(), "gartaria-3d-print.ps")
+                     Using pd As New Printing.PrintDocument
+                         pd.PrinterSettings.PrintToFile = True : pd.PrinterSettings.PrintFileName = name
+                         AddHandler pd.PrintPage, Sub(s, e) Handler("OnPrintPage", e)
+                         pd.Print()
+                     End Using
+                     Assert.Contains("/ImageType", File.ReadAllText(name))
+                 End Sub)
+    End Sub
 End Class
