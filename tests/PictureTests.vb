@@ -91,6 +91,22 @@ Public Class PictureTests
         Assert.True(c.B > 200 AndAlso c.R < 60)
     End Sub
 
+    <Fact>
+    Public Sub PictureWidthOfZeroThenAnotherLeavesThePictureUndrawn()
+        Dim row As Integer = MakeDrawing(), dgv = Global.Gartaria.My.MyProject.Forms.FormMain.DgvObject
+        ReDim Talrarel.View3dChanged(8) ' a change marks the drawing's 3D view
+        onerrflag2 = True ' as the start sets it: a redraw that fails ends and lets later ones draw
+        SetUpObjectDGV(row)
+        Dim width As Integer = dgv.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = "Image Scale Width").Index
+        ' 0 is taken as the least width; the next width then leaves corners that are not numbers.
+        dgv.SaveObjectProperty(1, 0, "", width)
+        dgv.SaveObjectProperty(1, 3, "", width)
+        Using bmp As New Bitmap(100, 100), g As Graphics = Graphics.FromImage(bmp)
+            DrawPicture(Drawings(8).ObjectArray(row), g, Pens.Black, 50, False, 1)
+            Assert.Equal(0, bmp.GetPixel(60, 48).A)
+        End Using
+    End Sub
+
     ' The fence is the picture itself, 4 x 2 units, and the dialog asks for 300 pixels across.
     Private Shared Function Export(filterIndex As Integer, ext As String) As String
         MakeDrawing()
