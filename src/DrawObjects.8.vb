@@ -194,6 +194,9 @@ Partial Module DrawObjects
 
 
         CircleSize = CircleSize * (FormMain.PictureBox1.Width / Drawings(CurrentDrawingIndex).DrawScreen.CRScale)
+        ' libgdiplus (Mono) scales text by the world transform that SetScale gives the drawing scale
+        ' too, so there the label size goes back to drawing units, laid out TextLayoutScale times larger.
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then CircleSize = CircleSize / gr.PageScale * TextLayoutScale
 
         Using DrawFont As New System.Drawing.Font("Arial", CircleSize)
             CX = MinX
@@ -279,7 +282,10 @@ Partial Module DrawObjects
                             End If
                             ' The label sits at the cell's left edge, 0.4 of a cell above its
                             ' lower edge.
-                            gr.DrawString(zText, DrawFont, DrawBrush, CX, YOffset - (CY + (0.4 * GridSize)))
+                            Dim LabelState As Drawing2D.GraphicsState = gr.Save()
+                            gr.ScaleTransform(1 / TextLayoutScale, 1 / TextLayoutScale)
+                            gr.DrawString(zText, DrawFont, DrawBrush, CX * TextLayoutScale, (YOffset - (CY + (0.4 * GridSize))) * TextLayoutScale)
+                            gr.Restore(LabelState)
                         End Using
 
                     End If

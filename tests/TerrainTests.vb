@@ -60,4 +60,22 @@ Public Class TerrainTests
         MakeTrianglesFromTerrain2(10, 1, Drawings(1).Grids(1), tris, lines)
         Assert.Equal(3 * 2 * 3, tris.Length)
     End Sub
+
+    <Fact>
+    Public Sub ElevationLabelsSitInTheirCells()
+        MakeTerrain()
+        Drawings(1).Grids(1).grid(2, 2).Z = 1.5
+        Drawings(1).DrawScreen.CRScale = 10
+        ' The top view, 10 units across, the terrain's corner one unit in from its left and lower
+        ' edges (its cells have no colour, so only the labels leave ink).
+        Dim w As Integer = Global.Gartaria.My.MyProject.Forms.FormMain.PictureBox1.Width, u As Single = w / 10.0F
+        Using bmp As New Bitmap(w, w), g As Graphics = Graphics.FromImage(bmp)
+            SetScale(g, w, -1, -1, 10)
+            DrawTerrain(g, 10, 10, False, True)
+            ' Each label starts at its point and stays in the cell beside it: x and y 0 to 3.
+            Dim ink = (From x In Enumerable.Range(0, w) From y In Enumerable.Range(0, w) Where bmp.GetPixel(x, y).A > 0 Select New PointF(x / u - 1, 9 - y / u)).ToList()
+            Assert.NotEmpty(ink)
+            Assert.All(ink, Sub(q) Assert.True(q.X > -0.1 AndAlso q.X < 3 AndAlso q.Y > 0 AndAlso q.Y < 3))
+        End Using
+    End Sub
 End Class
