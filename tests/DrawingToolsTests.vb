@@ -202,11 +202,7 @@ Public Class DrawingToolsTests
     ' right-hand group whose branches are built (not the trunk alone).
     <Fact>
     Public Sub SymbolFromTheRightHandGroupIsATreeThatDraws()
-        Using t As New Timer With {.Interval = 300}
-            AddHandler t.Tick, Sub()
-                                   For Each m As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList() : m.Close() : Next
-                               End Sub
-            t.Start()
+        Using MessageBoxes.Closer()
             If Not started Then Main.Show() : Main.Hide()
         End Using
         StartTool(61)

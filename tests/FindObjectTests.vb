@@ -84,11 +84,7 @@ Public Class FindObjectTests
     ' take a press on line 10 far from it. The symbol shapes are read at start.
     <Fact>
     Public Sub AFlagIsNotFoundFarFromIt()
-        Using t As New Timer With {.Interval = 300}
-            AddHandler t.Tick, Sub()
-                                   For Each m As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList() : m.Close() : Next
-                               End Sub
-            t.Start()
+        Using MessageBoxes.Closer()
             If symbols Is Nothing Then InitializeTalrarel()
         End Using
         MakeDrawing(100)
