@@ -696,16 +696,12 @@ Partial Module FunctionsMath
                             pointx = Drawings(DrawingIndex).ObjectArray(ObjRow).x1
                             pointy = Drawings(DrawingIndex).ObjectArray(ObjRow).y1
                             Call CalcSymbolCoords(Drawings(DrawingIndex).ObjectArray(ObjRow).FillStyle, pointx, pointy, Drawings(DrawingIndex).ObjectArray(ObjRow).radius, linelocalslope, Drawings(DrawingIndex).ObjectArray(ObjRow).Rotation, symbolcoord)
-                            ' Entry (FillStyle, 0).X of symbols holds the number of outline edges.
+                            ' Entry (FillStyle, 0).X of symbols holds the number of outline points,
+                            ' which slot 0 of symbolcoord holds too, so the edges start at point 1.
                             ' symbolcoord has 11 slots, so that number must not exceed 10. Each
-                            ' edge is measured as an infinite line, unsigned.
-                            For k = 1 To symbols(Drawings(DrawingIndex).ObjectArray(ObjRow).FillStyle, 0).X
-                                Call SignedDistance(pX, pY, symbolcoord(k).X, symbolcoord(k).Y, symbolcoord(k - 1).X, symbolcoord(k - 1).Y, d1)
-                                If Math.Abs(d1) < MinDistance Then
-                                    MinDistance = Math.Abs(d1)
-                                    MinObjRow = ObjRow
-                                    MinObjectType = 4
-                                End If
+                            ' edge is measured within its extent, as a line is.
+                            For k = 2 To symbols(Drawings(DrawingIndex).ObjectArray(ObjRow).FillStyle, 0).X
+                                Call CalcLineDistance(DrawingIndex, ObjRow, 4, pX, pY, symbolcoord(k - 1).X, symbolcoord(k - 1).Y, symbolcoord(k).X, symbolcoord(k).Y, MinDistance, MinObjRow, MinObjectType)
                             Next
 
                         Case Else

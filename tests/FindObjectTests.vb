@@ -93,5 +93,9 @@ Public Class FindObjectTests
             .kc = 4 : .FillStyle = 2 : .x1 = 40 : .y1 = 20 : .radius = 2
         End With
         Assert.Equal(10, Find(13, 20, 0.5))
+        ' Below its pole, and where the line through the flag's point and slot 0 (its point count)
+        ' would cross line 10.
+        Assert.Equal(10, Find(13, 40, 0.5))
+        Assert.Equal(10, Find(13, 5, 0.1))
     End Sub
 End Class
