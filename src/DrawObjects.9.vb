@@ -148,8 +148,9 @@ Partial Module DrawObjects
 
         End If
         ' libgdiplus (Mono) aborts the program on corners that are not numbers (as a width of 0 leaves
-        ' the next width), where GDI+ fails the one draw, so there such a picture is left undrawn.
-        If Type.GetType("Mono.Runtime") IsNot Nothing AndAlso destinationArray.Any(Function(d) Single.IsNaN(d.X + d.Y) OrElse Single.IsInfinity(d.X + d.Y)) Then Exit Sub
+        ' the next width) or that enclose no area (as a width of 0 leaves at x1 = 0), where GDI+ fails
+        ' the one draw, so there such a picture is left undrawn.
+        If Type.GetType("Mono.Runtime") IsNot Nothing AndAlso (destinationArray.Any(Function(d) Single.IsNaN(d.X + d.Y) OrElse Single.IsInfinity(d.X + d.Y)) OrElse (corner1.X - corner0.X) * (betapc.Y - corner0.Y) = (corner1.Y - corner0.Y) * (betapc.X - corner0.X)) Then Exit Sub
         ' libgdiplus (Mono) draws an image on points without the world transform, so there the
         ' points are transformed here and drawn untransformed.
         Dim worldTransform As Drawing2D.Matrix = Nothing

@@ -92,7 +92,7 @@ Public Class PictureTests
     End Sub
 
     <Fact>
-    Public Sub PictureWidthOfZeroThenAnotherLeavesThePictureUndrawn()
+    Public Sub PictureWidthOfZeroLeavesThePictureUndrawn()
         Dim row As Integer = MakeDrawing(), dgv = Global.Gartaria.My.MyProject.Forms.FormMain.DgvObject
         ReDim Talrarel.View3dChanged(8) ' a change marks the drawing's 3D view
         onerrflag2 = True ' as the start sets it: a redraw that fails ends and lets later ones draw
@@ -104,6 +104,11 @@ Public Class PictureTests
         Using bmp As New Bitmap(100, 100), g As Graphics = Graphics.FromImage(bmp)
             DrawPicture(Drawings(8).ObjectArray(row), g, Pens.Black, 50, False, 1)
             Assert.Equal(0, bmp.GetPixel(60, 48).A)
+            ' Where Insert Picture puts it (x1 = 0), a width of 0 leaves corners on one line.
+            row = InsertPicture(8, New Bitmap(40, 20), 0, 0, 8, 0, 0)
+            SetUpObjectDGV(row)
+            dgv.SaveObjectProperty(1, 0, "", width)
+            DrawPicture(Drawings(8).ObjectArray(row), g, Pens.Black, 50, False, 1)
         End Using
     End Sub
 
