@@ -166,10 +166,10 @@ Partial Public Class FormMain
             NewName = OpenFileDialog1.FileName
             Talrarel.LastDrawingFolder = NewName
         End If
-        ' Names are compared as exact strings. A match only brings the open drawing's tab forward
-        ' and ends the open.
+        ' Names are compared as exact strings, with the name the drawing will take (an imported DXF
+        ' takes the .crw name). A match only brings the open drawing's tab forward and ends the open.
         For i = 1 To MaxOpenDrawings
-            If Drawings(i).FileName = NewName Then
+            If Drawings(i).FileName = IIf(FileType = 1, Mid$(NewName, 1, Len(NewName) - 3) & "crw", NewName) Then
                 SetTabFocus(i)
                 MsgBox("The file:  " & Drawings(i).FileName & "  is already open.")
                 Exit Sub

@@ -159,7 +159,7 @@ Public Class FileMenuTests
 
     ' An imported DXF takes the .crw name, so Save writes the drawing beside the DXF.
     <Fact>
-    Public Sub SaveAfterDxfImportWritesACrwBesideTheDxf()
+    Public Sub SaveAfterDxfImportWritesACrwBesideTheDxfThatIsThenOpen()
         Start()
         Dim name As String = Path.Combine(Dir, "sample.dxf"), crw As String = Path.Combine(Dir, "sample.crw")
         File.Copy(Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "data", "sample.dxf")), name, True)
@@ -170,6 +170,10 @@ Public Class FileMenuTests
         Menu("SaveToolStripMenuItem_Click")
         Assert.Equal(dxf, File.ReadAllBytes(name))
         Assert.StartsWith("Talrarel Drawing", File.ReadAllLines(crw)(0))
+        ' Imported again while that drawing is open, it is said to be open already.
+        Using Answer(name) : Menu("ImportDXFToolStripMenuItem_Click") : End Using
+        Assert.Single(shown)
+        Assert.Single(Drawings.Where(Function(d) d.FileName = crw))
         Menu("CloseToolStripMenuItem_Click")
     End Sub
 
