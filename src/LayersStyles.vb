@@ -460,6 +460,9 @@ Module LayersStyles
                 DestinationNode.Nodes.Add(SourceNode.Clone)
                 DestinationNode.Expand()
         End Select
+        ' Mono's Remove selects another node in place of a removed selected one and raises
+        ' AfterSelect, as Clear does in FillTreeview.
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then thisTreeView.SelectedNode = Nothing
         SourceNode.Remove()
 
         Dim ThisNode As TreeNode

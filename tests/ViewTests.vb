@@ -179,7 +179,7 @@ Public Class ViewTests
     End Sub
 
     <Fact>
-    Public Sub CurrentLayerStaysWhenTheLayerTreeIsRebuilt()
+    Public Sub CurrentLayerStaysWhenTheLayerTreeIsRebuiltOrItsNodeDragged()
         Setup()
         Using host As New Form
             Dim tree As TreeView = LayerTree(host)
@@ -187,6 +187,10 @@ Public Class ViewTests
             tree.SelectedNode = GetLayerNode(tree, 0)
             ' EditLayers OK or Cancel, a drag, Undo and EditStyles OK rebuild the tree so.
             FillTreeview(tree, Drawings(1).LayerArray)
+            Assert.Equal(0S, Drawings(1).DrawScreen.Layer)
+            ' The current layer's own node dragged under Track.
+            tree.SelectedNode = GetLayerNode(tree, 0)
+            DragLayer(tree, 0, 1, GetLayerNode(tree, 1).Bounds.Height - 1)
             Assert.Equal(0S, Drawings(1).DrawScreen.Layer)
         End Using
     End Sub
@@ -280,5 +284,16 @@ Public Class ViewTests
         Assert.Equal(12345, CustomColor(3))
         Talrarel.BackgroundColor = old.Item1 : Talrarel.TalrarelFontSize = old.Item2
         Global.Gartaria.My.MySettingsProperty.Settings.Reload()
+    End Sub
+
+    <Fact>
+    Public Sub SettingsSavedAtOnceKeepTheirDefaultValues()
+        Dim f = Setup(), settings = Global.Gartaria.My.MySettingsProperty.Settings
+        ' Options - Save Settings on Exit saves the settings at once; the next start reads them.
+        f.SaveSettingsOnExitToolStripMenuItem.PerformClick()
+        settings.Reload()
+        Assert.Equal("DejaVu Sans", settings.FontName)
+        Assert.Equal("Black|-16777216", settings.CustomColor0)
+        f.SaveSettingsOnExitToolStripMenuItem.PerformClick()
     End Sub
 End Class
