@@ -140,6 +140,7 @@ Partial Public Class FormMain
         Dim cancel1 As Boolean
         Dim tempstring As String
         Dim iserror As Boolean
+        Dim DrawingName As String
 
         If onerrflag = True Then On Error Resume Next
 
@@ -166,10 +167,11 @@ Partial Public Class FormMain
             NewName = OpenFileDialog1.FileName
             Talrarel.LastDrawingFolder = NewName
         End If
-        ' Names are compared as exact strings, with the name the drawing will take (an imported DXF
-        ' takes the .crw name). A match only brings the open drawing's tab forward and ends the open.
+        ' An imported DXF takes the .crw name. Names are compared as exact strings, with the name the
+        ' drawing will take. A match only brings the open drawing's tab forward and ends the open.
+        DrawingName = IIf(FileType = 1, Mid$(NewName, 1, Len(NewName) - 3) & "crw", NewName)
         For i = 1 To MaxOpenDrawings
-            If Drawings(i).FileName = IIf(FileType = 1, Mid$(NewName, 1, Len(NewName) - 3) & "crw", NewName) Then
+            If Drawings(i).FileName = DrawingName Then
                 SetTabFocus(i)
                 MsgBox("The file:  " & Drawings(i).FileName & "  is already open.")
                 Exit Sub
@@ -205,7 +207,7 @@ Partial Public Class FormMain
         Else
             ' The name is stored in the slot before NewDrawing and ReadDrawing run, so the slot
             ' carries it during the load.
-            Drawings(CurrentDrawingIndex).FileName = IIf(FileType = 1, Mid$(NewName, 1, Len(NewName) - 3) & "crw", NewName)
+            Drawings(CurrentDrawingIndex).FileName = DrawingName
             NewDrawing(CurrentDrawingIndex, False)
             If started Then
                 ClearScreen()
