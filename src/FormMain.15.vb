@@ -49,9 +49,9 @@ ErrorHandler:
         InputObjectString = InputBox("Enter the Object Number below.", "Object Input", "")
         If LTrim(InputObjectString) <> "" Then
             ' Val returns 0 for text that does not start with a number, so such input falls into
-            ' the "Invalid Entry" case together with every number of 10 or below.
+            ' the "Invalid Entry" case together with every number below 10, the first object's row.
             k = Val(LTrim(InputObjectString))
-            If k <= 10 Then
+            If k < 10 Then
                 ErrType = 2
             ElseIf k > UBound(Drawings(CurrentDrawingIndex).ObjectArray) Then
                 ErrType = 1

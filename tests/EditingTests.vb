@@ -192,21 +192,27 @@ Public Class EditingTests
         Assert.Equal(8.0!, o.y2 - o.y1)
     End Sub
 
-    ' An entered object number reaches the tool through FoundObjectRow (enterflag); text is refused.
+    ' An entered object number reaches the tool through FoundObjectRow (enterflag); text and numbers below 10 are refused.
     <Fact>
     Public Sub InputObjectNumberSelectsTheRowAndRefusesText()
         MakeDrawing()
         Dim seen As New List(Of String)
         Tool(1)
-        Using Answer(seen, "abc")
-            Handler("InputObjectNumberToolStripMenuItem_Click")
-        End Using
-        Assert.Equal(0, HighlightObject)
-        Assert.Contains("Object Input Error", seen)
-        Using Answer(seen, "11")
-            Handler("InputObjectNumberToolStripMenuItem_Click")
-        End Using
-        Assert.Equal({11, 11}, {HighlightObject, DragObjectRow})
+        For Each refused In {"abc", "9"}
+            seen.Clear()
+            Using Answer(seen, refused)
+                Handler("InputObjectNumberToolStripMenuItem_Click")
+            End Using
+            Assert.Equal(0, HighlightObject)
+            Assert.Contains("Object Input Error", seen)
+        Next
+        ' Row 10 holds the drawing's first object.
+        For Each row In {10, 11}
+            Using Answer(seen, CStr(row))
+                Handler("InputObjectNumberToolStripMenuItem_Click")
+            End Using
+            Assert.Equal({row, row}, {HighlightObject, DragObjectRow})
+        Next
     End Sub
 
     ' A Shift press finds its object before MasterControl; Extend then meets that object.
