@@ -192,7 +192,8 @@ Public Class EditingTests
         Assert.Equal(8.0!, o.y2 - o.y1)
     End Sub
 
-    ' An entered object number reaches the tool through FoundObjectRow (enterflag); text and numbers below 10 are refused.
+    ' An entered object number reaches the tool through FoundObjectRow (enterflag); text and
+    ' numbers below 10 are refused.
     <Fact>
     Public Sub InputObjectNumberSelectsTheRowAndRefusesText()
         MakeDrawing()
