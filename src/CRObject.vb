@@ -194,7 +194,7 @@ Public Class CRObject
     Public Function GetValues() As List(Of String)
         Dim result As New List(Of String)
         With result
-            .Add(_Position.ToString)
+            .Add(_ObjectType.ToString)
             .Add(_layer.ToString)
             .Add(_Style.ToString)
             .Add(_Locked.ToString)
@@ -260,7 +260,7 @@ Public Class CRObject
             Return _ObjectType
         End Get
         Set(ByVal Value As Short)
-            Dim VisibleState As Object = Value
+            _ObjectType = Value
         End Set
     End Property
 
@@ -407,7 +407,7 @@ Public Class CRObject
             Return _FontItalic
         End Get
         Set(ByVal Value As Boolean)
-            Dim VisibleState As Object = Value
+            _FontItalic = Value
         End Set
     End Property
 
