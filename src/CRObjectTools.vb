@@ -76,7 +76,7 @@ Module CRObjectTools
         Dim ThisObject As CRObject = Nothing
         ' Returns Nothing when the drawing has no object array.
         If Drawings(thisDrawingIndex).ObjectArray Is Nothing Then Return Nothing
-        If Drawings(thisDrawingIndex).ObjectArray.Length < thisObjectNumber Then Return Nothing
+        If Drawings(thisDrawingIndex).ObjectArray.Length <= thisObjectNumber Then Return Nothing
         With Drawings(thisDrawingIndex).ObjectArray(thisObjectNumber)
             ThisObject = New CRObject(.kc, .Style, .layer, .text, .bx1, .bx2, .by1, .by2,
                                  .bz1, .bz2, .Locked, .Color, .FillStyle, .x1, .y1, .z1, .x2, .y2, .z2,
