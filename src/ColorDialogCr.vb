@@ -60,10 +60,10 @@ Public Class ColorDialogCr
             If Integer.TryParse(Rtb.Text, Rint) = False Then Rint = 0
             If Integer.TryParse(Gtb.Text, Gint) = False Then Gint = 0
             If Integer.TryParse(Btb.Text, Bint) = False Then Bint = 0
-            If Aint > 255 Then Aint = 255
-            If Rint > 255 Then Rint = 255
-            If Gint > 255 Then Gint = 255
-            If Bint > 255 Then Bint = 255
+            If Aint > 255 Then Aint = 255 Else Aint = Math.Max(Aint, 0)
+            If Rint > 255 Then Rint = 255 Else Rint = Math.Max(Rint, 0)
+            If Gint > 255 Then Gint = 255 Else Gint = Math.Max(Gint, 0)
+            If Bint > 255 Then Bint = 255 Else Bint = Math.Max(Bint, 0)
             Dim newclr As Color = Color.FromArgb(Aint, Rint, Gint, Bint)
             SetSelectedColorControls(newclr, 5)
         End If
@@ -150,7 +150,7 @@ Public Class ColorDialogCr
         For lidx As Integer = 0 To LayerColorsCb.Items.Count - 1
             ' Setting SelectedIndex raises SelectedIndexChanged. This is harmless only because
             ' callers hold the guard at this point.
-            If clr.ToArgb = Drawings(CurrentDrawingIndex).LayerArray(lidx).layercolor Then LayerColorsCb.SelectedIndex = lidx : Exit For
+            If clr.ToArgb = Drawings(CurrentDrawingIndex).LayerArray(GetLayerRowFromDisplayIndex(Drawings(CurrentDrawingIndex).LayerArray, lidx)).layercolor Then LayerColorsCb.SelectedIndex = lidx : Exit For
         Next lidx
     End Sub
 
@@ -258,7 +258,9 @@ Public Class ColorDialogCr
         ' against white.
         r.Inflate(-10, -10)
         e.Graphics.Clear(Color.White)
-        e.Graphics.FillRectangle(New SolidBrush(SelectedColor), r)
+        Using sb As New SolidBrush(SelectedColor)
+            e.Graphics.FillRectangle(sb, r)
+        End Using
     End Sub
 
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
@@ -286,7 +288,7 @@ Public Class ColorDialogCr
             Dim splits() As String = Split(itm, "|")
 
             Dim comparecolor As Color = Color.FromArgb(CInt(splits(1)))
-            If clr.Name = comparecolor.Name Then CustomList.SelectedIndex = cc : Exit For
+            If clr.ToArgb = comparecolor.ToArgb Then CustomList.SelectedIndex = cc : Exit For
         Next cc
 
 
@@ -301,23 +303,29 @@ Public Class ColorDialogCr
         Dim contrastColor As Color = Color.White
         ' The text turns black only when R+G+B exceeds 504. Yellow (255+255+0 = 510) gets black
         ' text here but white text in the combo boxes, whose cutoff is 540.
-        If qcolor.R + qcolor.G + qcolor.B > 240 + 240 + 24 Then
+        If CInt(qcolor.R) + qcolor.G + qcolor.B > 240 + 240 + 24 Then
             contrastColor = Color.Black
         End If
-        e.Graphics.FillRectangle(New SolidBrush(clr), e.Bounds)
+        Using fillbrush As New SolidBrush(clr)
+            e.Graphics.FillRectangle(fillbrush, e.Bounds)
+        End Using
         ' The selected entry gets a 2-pixel outline drawn in the same contrast color as its text.
         If e.Index = CustomList.SelectedIndex Then
             Dim co As Rectangle = e.Bounds
             co.Inflate(-1, -1)
-            e.Graphics.DrawRectangle(New System.Drawing.Pen(contrastColor, 2), co)
+            Using outlinepen As New System.Drawing.Pen(contrastColor, 2)
+                e.Graphics.DrawRectangle(outlinepen, co)
+            End Using
 
         End If
-        e.Graphics.DrawString(splits(0) & "   " & splits(1).ToString, e.Font, New SolidBrush(contrastColor), e.Bounds.X + 2, e.Bounds.Y + 2)
+        Using textbrush As New SolidBrush(contrastColor)
+            e.Graphics.DrawString(splits(0) & "   " & splits(1).ToString, e.Font, textbrush, e.Bounds.X + 2, e.Bounds.Y + 2)
+        End Using
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         If onerrflag = True Then On Error Resume Next
-        If CustomList.Items.Count > -1 Then
+        If CustomList.Items.Count > 0 Then
             ' On OK the entries are rejoined with commas in their current order, which is the
             ' format read back at load. Cancel leaves the stored list unchanged.
             Dim initialcolorstr As String = CustomList.Items.Item(0).ToString
@@ -326,6 +334,8 @@ Public Class ColorDialogCr
                 initialcolorstr = initialcolorstr & "," & nextcolorstr
             Next n
             My.Settings.CustomColor0 = initialcolorstr
+        Else
+            My.Settings.CustomColor0 = ""
         End If
         Me.DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()
@@ -352,7 +362,7 @@ Public Class ColorDialogCr
         Dim layerclr As Color = Color.FromArgb(Drawings(CurrentDrawingIndex).LayerArray(lay).layercolor)
         Using b As New SolidBrush(layerclr)
             e.Graphics.FillRectangle(b, e.Bounds)
-            If b.Color.R + b.Color.G + b.Color.B > 210 + 210 + 120 Then
+            If CInt(b.Color.R) + b.Color.G + b.Color.B > 210 + 210 + 120 Then
                 e.Graphics.DrawString(Drawings(CurrentDrawingIndex).LayerArray(lay).layername, KnownColorsCb.Font, Brushes.Black, e.Bounds.X + 2, e.Bounds.Y + 2)
             Else
                 e.Graphics.DrawString(Drawings(CurrentDrawingIndex).LayerArray(lay).layername, KnownColorsCb.Font, Brushes.White, e.Bounds.X + 2, e.Bounds.Y + 2)
@@ -362,10 +372,10 @@ Public Class ColorDialogCr
     Private Sub KnownColorsCb_DrawItem(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DrawItemEventArgs) Handles KnownColorsCb.DrawItem
         If onerrflag = True Then On Error Resume Next
 
-        Dim b As SolidBrush = New SolidBrush(CType(KnownColorsCb.Items(e.Index), Color))
+        Using b As SolidBrush = New SolidBrush(CType(KnownColorsCb.Items(e.Index), Color))
         With e.Graphics
             .FillRectangle(b, e.Bounds)
-            If b.Color.R + b.Color.G + b.Color.B > 210 + 210 + 120 Then
+            If CInt(b.Color.R) + b.Color.G + b.Color.B > 210 + 210 + 120 Then
                 .DrawString(CType(KnownColorsCb.Items(e.Index), Color).Name, KnownColorsCb.Font, Brushes.Black, e.Bounds.X + 2, e.Bounds.Y + 2)
             Else
                 .DrawString(CType(KnownColorsCb.Items(e.Index), Color).Name, KnownColorsCb.Font, Brushes.White, e.Bounds.X + 2, e.Bounds.Y + 2)
@@ -373,6 +383,7 @@ Public Class ColorDialogCr
             End If
 
         End With
+        End Using
 
     End Sub
 
