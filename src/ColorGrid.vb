@@ -299,9 +299,9 @@ Public Class ColorPanel
 
             Select Case e.Y
                 Case Is < r.Bottom + 5
-                    ' CInt rounds to nearest, half to even. With b = 2, a point 7 px in gives 3.5,
-                    ' so index 4.
-                    Dim idx As Double = CInt(ty / b)
+                    ' Floor of x / b. With b = 2, a point 7 px in gives 3.5,
+                    ' so index 3.
+                    Dim idx As Double = Math.Floor(ty / b)
                     If idx < 0 Then idx = 0
                     If idx > ColorList.Count - 1 Then idx = ColorList.Count - 1
                     ColorValue = CInt(idx)
