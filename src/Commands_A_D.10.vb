@@ -378,7 +378,7 @@ Partial Module Commands_A_D
                         ' A very large intercept marks the first line as vertical. Its slope
                         ' cannot give y, so y is taken from the second line.
                         If Abs(intcpt3) > 99999 Then    'Dividing line is a vertical
-                            yint2 = Abs(xint2 - FoundObject.x1) * slope4 + FoundObject.y1
+                            yint2 = (xint2 - FoundObject.x1) * slope4 + FoundObject.y1
                         Else
                             yint2 = slope3 * xint2 + intcpt3
                         End If
@@ -414,7 +414,7 @@ Partial Module Commands_A_D
 
                         ' The 0.00001 margin lets a point lying exactly on an end count as inside
                         ' the line.
-                        If (xr1 <= xint2 + 0.00001 And xr2 >= xint2 - 0.00001 And y2 <= yint2 + 0.00001 And yr >= yint2 - 0.00001) Then
+                        If (Min(xr1, xr2) <= xint2 + 0.00001 And Max(xr1, xr2) >= xint2 - 0.00001 And y2 <= yint2 + 0.00001 And yr >= yint2 - 0.00001) Then
                             'The divider and line intersect where we thought they would
                             DividerFoundRow = FirstObjectRowSave
                             DivideSave1(FirstObjectRowSave, xint2, yint2, ang2, "Divide at Intersection")
@@ -537,7 +537,7 @@ Partial Module Commands_A_D
                                 yr = yr2
                                 If yr1 > yr2 Then TOMSWAP(y2, yr)
 
-                                If (xr1 <= xint2 + 0.00001 And xr2 >= xint2 - 0.00001 And y2 <= yint2 + 0.00001 And yr >= yint2 - 0.00001) Then
+                                If (Min(xr1, xr2) <= xint2 + 0.00001 And Max(xr1, xr2) >= xint2 - 0.00001 And y2 <= yint2 + 0.00001 And yr >= yint2 - 0.00001) Then
                                     'The divider and line intersect where we thought they would
                                     Select Case DivideType
                                         Case 2
