@@ -277,7 +277,7 @@ Partial Module Commands_A_D
                     thisDragData.dragobject.x1 = thisDragData.dragoverx
                     thisDragData.dragobject.y1 = thisDragData.dragovery
                 Else
-                    CalcCircleAngle(thisDragData.fixedobject.bx2, thisDragData.fixedobject.by1, linex, liney, beta1)
+                    CalcCircleAngle(thisDragData.fixedobject.bx2, thisDragData.fixedobject.by1, thisDragData.fixedobject.x1, thisDragData.fixedobject.y1, beta1)
                     CalcCircleAngle(thisDragData.dragoverx, thisDragData.dragovery, thisDragData.fixedobject.x1, thisDragData.fixedobject.y1, beta2)
                     ' 57.29577952 is 180/π, converting radians to degrees. Only values above 360
                     ' are wrapped back.
@@ -626,7 +626,7 @@ Partial Module Commands_A_D
                         thisDragData.dragobject.x1 = thisDragData.dragoverx
                         thisDragData.dragobject.y1 = thisDragData.dragovery
                     Case 2 To 104 'text note
-                        dh = 0.5 * System.Math.Sqrt(System.Math.Pow(thisDragData.fixedobject.y2 - thisDragData.dragovery, 2) + System.Math.Pow(thisDragData.fixedobject.y2 - thisDragData.dragovery, 2))
+                        dh = 0.5 * System.Math.Sign(thisDragData.fixedobject.y2 - thisDragData.dragovery) * System.Math.Sqrt(System.Math.Pow(thisDragData.fixedobject.x2 - thisDragData.dragoverx, 2) + System.Math.Pow(thisDragData.fixedobject.y2 - thisDragData.dragovery, 2))
                         thisDragData.dragobject.radius = thisDragData.dragobject.radius + dh
                         ' Size is held between CRScale/100 and CRScale*3. Example: CRScale 50
                         ' gives 0.5 to 150.
