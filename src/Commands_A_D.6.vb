@@ -397,6 +397,7 @@ Partial Module Commands_A_D
             ' Figures with more than 200 member rows are not snapped, and the routine returns with
             ' nothing moved.
             If UBound(ObjectRows) > 200 Then
+                NoFindFigure = 0
                 Exit Sub
             End If
 
@@ -539,7 +540,7 @@ Partial Module Commands_A_D
         Dim pickdistance As Single
         Dim newx, newy As Single
         Dim holdfoundrow As Integer
-        Dim holdcursorx, holdcursory As Single
+        Dim holdcursorx, holdcursory, holdendx, holdendy As Single
 
         exitflag = False
         With Drawings(CurrentDrawingIndex).ObjectArray(thisobjectrow)
@@ -566,6 +567,8 @@ Partial Module Commands_A_D
                         holdcursory = foundpointy - FindMouseDownY
                         holdpickdistance = holdcursorx * holdcursorx + holdcursory * holdcursory
                         holdfoundrow = FoundObjectRow
+                        holdendx = ThisEndX
+                        holdendy = ThisEndY
                         newx = foundpointx
                         newy = foundpointy
                     End If
@@ -596,10 +599,10 @@ Partial Module Commands_A_D
                             If holdpickdistance < pickdistance Then
                                 foundpointx = newx
                                 foundpointy = newy
-                                FindMouseDownX = .x1
-                                FindMouseDownY = .y1
-                                ThisEndX = .x1
-                                ThisEndY = .y1
+                                FindMouseDownX = holdendx
+                                FindMouseDownY = holdendy
+                                ThisEndX = holdendx
+                                ThisEndY = holdendy
                                 FoundObjectRow = holdfoundrow
                             End If
                         ElseIf holdpickdistance > 0 Then
@@ -607,10 +610,10 @@ Partial Module Commands_A_D
                             foundpointx = newx
                             foundpointy = newy
 
-                            FindMouseDownX = .x1
-                            FindMouseDownY = .y1
-                            ThisEndX = .x1
-                            ThisEndY = .y1
+                            FindMouseDownX = holdendx
+                            FindMouseDownY = holdendy
+                            ThisEndX = holdendx
+                            ThisEndY = holdendy
                             FoundObjectRow = holdfoundrow
 
                         End If
