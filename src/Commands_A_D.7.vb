@@ -109,7 +109,7 @@ Partial Module Commands_A_D
                     If enterflag = 1 Then    'An Endpoint line is being selected
                         enterflag = 2
                         snapflag = 1
-                        ToolSetup.CommandStep = 1
+                        ToolSetup.CommandStep = 2
                         ToolSetup.Instruction = "Select the End Point of the Object"
                         Exit Sub
                     End If
@@ -173,7 +173,7 @@ Partial Module Commands_A_D
                     DrawObjectWindowMultiple(CurrentDrawingIndex, FirstFigureRow)
                     SetHighlightObjectRow = FirstFigureRow
                 Else
-                    DrawObjectWindowMultiple(CurrentDrawingIndex, secondfoundrow)
+                    DrawObjectWindowMultiple(CurrentDrawingIndex, firstfoundrow)
                     SetHighlightObjectRow = firstfoundrow
                 End If
                 Drawings(CurrentDrawingIndex).SaveFlag = True
