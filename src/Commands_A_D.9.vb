@@ -355,9 +355,11 @@ errorexit:
                     ToolSetup.Instruction = "Select the DIVIDE POINT"
                     GoTo errorexit
                 ElseIf enterflag = 2 Then 'canot enter the point, snap to it on an object
-                    ' A point cannot be typed, so Enter falls through with the object and type
-                    ' found by the last search.
+                    ' A point cannot be typed, so after Enter the pick is snapped to a line or
+                    ' circle.
                     enterflag = 0
+                    FindObject(15, 1, exitflag)
+                    If exitflag = True Then Exit Sub
                 Else
                     FindObject(15, 1, exitflag)
                     If exitflag = True Then Exit Sub
