@@ -72,7 +72,6 @@ Module Commands_E_J
                                 Exit Sub
                         End Select
 
-                        FigNumber = FoundFigNum
                         FoundFigNum = 0
                         FirstFigure = False
                         ToolSetup.Instruction = "2. Select the next Object to add to the Figure (Right Mouse Button to stop)."
@@ -284,6 +283,7 @@ Module Commands_E_J
                 If enterflag = 0 Then
                     FindObject(16, 1, exitflag)
                     If exitflag Then
+                        g.Dispose()
                         Exit Sub
                     End If
                 End If
@@ -297,6 +297,7 @@ Module Commands_E_J
                     Dim Answer As Integer
                     Answer = MsgBox("This object is part of Figure: " & Str(FoundFigureNumber) & Chr(13) & "Figures cannot be added with Auto-Create", MsgBoxStyle.OkOnly, "Auto-Create Figure")
                     ResetFlag = True
+                    g.Dispose()
                     Exit Sub
                 Else
                     ' Undo is saved before any object changes, so one undo reverts the whole
@@ -961,12 +962,12 @@ GetLine:
                                                     CursorY = TargetSlope * CursorX + TargetYint
                                                 End If
                                             Else
-                                                ' When an intercept is beyond ±9999 or the
-                                                ' intercepts are equal, no intersection is solved.
+                                                ' When an intercept is beyond ±9999 or both the
+                                                ' intercepts and slopes are equal, no intersection is solved.
                                                 ' The target end nearer the fixed end is used
                                                 ' instead, and a target end lying on the fixed end
                                                 ' is passed over for the other one.
-                                                If Math.Abs(ExtendYint) > 9999 Or Math.Abs(TargetYint) > 9999 Or Math.Abs(TargetYint - ExtendYint) < 0.00001 Then
+                                                If Math.Abs(ExtendYint) > 9999 Or Math.Abs(TargetYint) > 9999 Or (Math.Abs(TargetYint - ExtendYint) < 0.00001 And Math.Abs(ExtendSlope - TargetSlope) < 0.0001) Then
                                                     Framex = l.x1 - XStartCenter
                                                     Framey = l.y1 - YStartCenter
                                                     yextendstartdist = Framex * Framex + Framey * Framey
@@ -1317,7 +1318,7 @@ GetLine:
             Case 1
                 Dim foundobjectnumber(0) As Integer
                 GetObjectsInBox(MouseDownViewType, zoomx1, zoomy1, CursorX, CursorY, foundobjectnumber)
-                If foundobjectnumber.Length > 0 Then
+                If UBound(foundobjectnumber) > 0 Then
                     Dim fenceobject As ObjectType
                     Dim undostring As String
                     undostring = ""
@@ -1428,7 +1429,7 @@ GetLine:
                 ' The objects are found again at move time from the stored corners, not kept from
                 ' the highlight stage.
                 GetObjectsInBox(MouseDownViewType, zoomx1, zoomy1, fencedx1, fencedy1, foundobjectnumber)
-                If foundobjectnumber.Length > 0 Then
+                If UBound(foundobjectnumber) > 0 Then
                     Undo.SaveUndoAction("Copy/Move in Fence")
                     FirstObjectActionRow = 0
                     Dim copybox As BoxType
