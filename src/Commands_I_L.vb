@@ -215,7 +215,9 @@ Module Commands_I_L
                     ToolSetup.Instruction = "Select the End Point"
                     Exit Sub
                 ElseIf enterflag = 2 Then
+                    FindObject(4, 1, exitflag)
                     If exitflag Then Exit Sub
+                    enterflag = 0
                 End If
                 ' Unlike LineFreehand, a fixed length here is applied in plan, and Z stays at the
                 ' cursor's.
@@ -321,7 +323,7 @@ Module Commands_I_L
                 RectangleShift = MouseDownShift
                 If MouseDownShift = 3 Then
                     If enterflag > 0 Then FindObject(4, 1, exitflag) Else FindObject(6, 1, exitflag)
-                    If exitflag Then MouseDownShift = 0 : Exit Sub
+                    If exitflag Then MouseDownShift = 0 : ToolSetup.CommandStep = 1 : Exit Sub
                     l.x1 = foundpointx : l.y1 = foundpointy : l.z1 = foundpointz
                 Else
                     l.x1 = CursorX : l.y1 = CursorY : l.z1 = CursorZ
