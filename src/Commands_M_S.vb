@@ -177,11 +177,11 @@ Module Commands_M_S
                 End Select
                 angleX = CursorX
                 angleY = CursorY
-                ' Atan of a ratio only returns -π/2 to π/2. The baseline angle is therefore the
-                ' same whichever end of the baseline was picked first.
+                ' Atan of a ratio only returns -π/2 to π/2, so a half turn is added below when the
+                ' baseline point lies to the left of the base point.
                 baselineAngle = Math.Atan(CheckZero(baseY - angleY) / CheckZero(baseX - angleX))
                 'angle from base AZIMUTH
-                If baseX > angleX And MasterCol = 62 Then baselineAngle = baselineAngle + Math.PI
+                If baseX > angleX Then baselineAngle = baselineAngle + Math.PI
             Case 3
                 'continue entering points
             Case Else
@@ -218,6 +218,8 @@ Module Commands_M_S
             If endflag = 1 Then
                 endflag = 0
                 ResetFlag = True
+                proppen.Dispose()
+                g.Dispose()
                 Exit Do
             End If
             ' Stored before the radian conversion below, so the next prompt shows the value as
@@ -249,6 +251,7 @@ Module Commands_M_S
             g.DrawLine(proppen, baseX, yoffset - baseY, o.x1, yoffset - o.y1)
             SetUpObjectDGV(k)
             'Dispose of the Graphics object.
+            proppen.Dispose()
             g.Dispose()
         Loop
 
@@ -764,9 +767,9 @@ Module Commands_M_S
                     GetObjectBox(0, CurrentDrawingIndex, r34box, temp1)
                     ' FoundObjectRow is still the tangent line picked at step 2, so that line is
                     ' trimmed to the spiral's point 2.
-                    objradial = Drawings(CurrentDrawingIndex).ObjectArray(FoundObjectRow)
-                    TrimLine(objradial, FoundObjectRow, temp1, o.x2, o.y2)
-                    SaveObject(objradial, 1, FoundObjectRow, False, "", True, CurrentDrawingIndex)
+                    Dim tangentLine As ObjectType = Drawings(CurrentDrawingIndex).ObjectArray(FoundObjectRow)
+                    TrimLine(tangentLine, FoundObjectRow, temp1, o.x2, o.y2)
+                    SaveObject(tangentLine, 1, FoundObjectRow, False, "", True, CurrentDrawingIndex)
                     DrawWindowMultiple(r12box, True, False)
                     DrawWindowMultiple(r34box, True, True)
                 Else
@@ -1219,6 +1222,8 @@ Module Commands_M_S
                         ' accepted.
                         Answer = InputBox("Enter the number of Offsets", "Offset")
                         If Answer = "" Then
+                            newoffsetnumber = 0
+                        ElseIf Not IsNumeric(Answer) Then
                             newoffsetnumber = 0
                         Else
                             newoffsetnumber = Math.Abs(CInt(Answer))
