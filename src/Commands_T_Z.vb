@@ -387,6 +387,7 @@ Module Commands_T_Z
                 DrawFigure(0, CurrentDrawingIndex, 0, TurnoutRow, m_BufferGraphics, tPen, _
                     FormMain.PictureBox1.ClientSize.Width(), FormMain.PictureBox1.ClientSize.Height(), _
                     Drawings(CurrentDrawingIndex).DrawScreen.CornerX, Drawings(CurrentDrawingIndex).DrawScreen.CornerY, Drawings(CurrentDrawingIndex).DrawScreen.CRScale)
+                tPen.Dispose()
                 Using Graphic1 As Graphics = FormMain.PictureBox1.CreateGraphics()
                     AlignTurnout(Graphic1, True, CursorX, CursorY, foundpointx, foundpointy, _
                         TurnoutObject, TOx1, TOy1, TurnoutRow, _
