@@ -124,7 +124,7 @@ Module Draw
         Using bmp As New Bitmap(theRect.Width, theRect.Height)
             Using g = Graphics.FromImage(bmp)
                 g.FillRectangle(WhiteBrush, theRect)
-                Dim MyBrush As SolidBrush = New SolidBrush(Color.Black)
+                Dim MyBrush As SolidBrush
                 ' The channels are widened to Integer, because adding Byte values in VB stays Byte
                 ' and overflows above 255. Text is black when R+G+B is over 384. For example,
                 ' (200,200,0) gives 400, so the text is black.
@@ -133,11 +133,14 @@ Module Draw
                 Else
                     MyBrush = Brushes.White
                 End If
-                g.DrawString(TheLayers(i).layername, New Font(ThisFont.Name, 8, FontStyle.Bold), MyBrush, 0, 4)
+                Using layerFont As New Font(ThisFont.Name, 8, FontStyle.Bold)
+                    g.DrawString(TheLayers(i).layername, layerFont, MyBrush, 0, 4)
+                End Using
                 ' A clone is returned because bmp is disposed when the Using block ends.
                 bm = DirectCast(bmp.Clone, Bitmap)
             End Using
         End Using
+        WhiteBrush.Dispose()
         Return bm
     End Function
 
@@ -152,6 +155,7 @@ Module Draw
             Else
                 foreText = Brushes.White
             End If
+            g.DrawString(theText, ThisFont, foreText, theRect)
         End Using
     End Sub
 
@@ -190,6 +194,9 @@ Module Draw
         g.SmoothingMode = SmoothingMode.None
         ' Draw the styles sample picture
         Call DrawStyleSample(g, DrawingIndex, TheForeColor, TheStyleRow, w, h, 2, 2)
+        g.Dispose()
+        backBrush.Dispose()
+        fore.Dispose()
 
     End Sub
 
@@ -228,6 +235,7 @@ Module Draw
         End If
 
         ThisBMP.Dispose()
+        fw.Dispose()
 
     End Sub
 
@@ -295,9 +303,11 @@ Module Draw
             CustomColor = ThisCustomColor
             Call CopyCustomColors()
             My.Settings.Save()
+            cd.Dispose()
             Exit Function
         Else
             GetColor = 1
+            cd.Dispose()
             Exit Function
         End If
 
@@ -315,7 +325,9 @@ Module Draw
         Using gradientBrush As New System.Drawing.Drawing2D.LinearGradientBrush(rect, Talrarel.CrBackColorDark, Talrarel.CrBackColorLight, -90.0F)
             g.FillRectangle(gradientBrush, rect)
         End Using
-        g.FillRectangle(New SolidBrush(Talrarel.CrBackColorLight), rect)
+        Using lightBrush As New SolidBrush(Talrarel.CrBackColorLight)
+            g.FillRectangle(lightBrush, rect)
+        End Using
 
     End Sub
     Public Sub DrawGradientFillMetro(g As Graphics)
@@ -324,7 +336,9 @@ Module Draw
         ' fills the background with a metro fill
         If g.VisibleClipBounds.Width = 0 Or g.VisibleClipBounds.Height = 0 Then Exit Sub
         Dim rect As New System.Drawing.Rectangle(0, 0, g.VisibleClipBounds.Width, g.VisibleClipBounds.Height)
-        g.FillRectangle(New SolidBrush(Talrarel.CrBackColorLight), rect)
+        Using lightBrush As New SolidBrush(Talrarel.CrBackColorLight)
+            g.FillRectangle(lightBrush, rect)
+        End Using
 
     End Sub
 
@@ -383,7 +397,9 @@ Module Draw
             Using terrainBrush As New SolidBrush(Color.FromArgb(Drawings(CurrentDrawingIndex).DrawScreen.TerrainToolbar_TerrainColor))
                 g.FillRectangle(terrainBrush, bm.GetBounds(Drawing.GraphicsUnit.Pixel))
                 ' The bitmap becomes the label's background image, so it is not disposed here.
+                Dim oldImage As Image = FormMain.ToolStripLabel3.BackgroundImage
                 FormMain.ToolStripLabel3.BackgroundImage = bm
+                If oldImage IsNot Nothing Then oldImage.Dispose()
             End Using
         End Using
 
@@ -414,11 +430,17 @@ Module Draw
 
         With g
             ' Draw The instructions 
-            .FillRectangle(New SolidBrush(Talrarel.CrBackColorDark), theRect)
+            Using darkBrush As New SolidBrush(Talrarel.CrBackColorDark)
+                .FillRectangle(darkBrush, theRect)
+            End Using
             ' An 80-alpha light layer over the dark fill blends the two background colors.
-            .FillRectangle(New SolidBrush(Color.FromArgb(80, Talrarel.CrBackColorLight)), theRect)
+            Using lightBrush As New SolidBrush(Color.FromArgb(80, Talrarel.CrBackColorLight))
+                .FillRectangle(lightBrush, theRect)
+            End Using
             s2 = s1 + ":  " + ToolSetup.Instruction
-            .DrawString(s2, FormMain.Font, New SolidBrush(Talrarel.CrTextColor), theRect.X + 10, theRect.Y + 2)
+            Using textBrush As New SolidBrush(Talrarel.CrTextColor)
+                .DrawString(s2, FormMain.Font, textBrush, theRect.X + 10, theRect.Y + 2)
+            End Using
             ' Draw the top of screen separator bar
             .DrawLine(Pens.Goldenrod, cBorder, cCaption - 2, FormMain.ClientSize.Width - cBorder, cCaption - 2)
         End With
