@@ -100,6 +100,7 @@ Module DrawGrid
         Next cornery
 
         g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
+        testePen.Dispose()
 
         Select Case AxisType
             Case 1
@@ -299,7 +300,11 @@ Module DrawGrid
         ' Normally the gap is about ten label steps, because GridCorner backs off ten steps. A gap
         ' over 1000 means the rounded corner did not follow the view corner, and the label loop
         ' would then run through thousands of steps.
-        If (System.Math.Abs(((tempcornerx - drawcornerx) / cornerzoom)) > 1000) Then Exit Sub
+        If (System.Math.Abs(((tempcornerx - drawcornerx) / cornerzoom)) > 1000) Then
+            gridpen.Dispose()
+            gridtextpen.Dispose()
+            Exit Sub
+        End If
         temparea = New System.Drawing.SolidBrush(Color.FromArgb(Talrarel.BackgroundColor))
 
         ' On screen the ruler bands are filled with the background colour before the rulers are
