@@ -123,7 +123,7 @@ Partial Module DrawObjects
                 End With
                 scaleylw = Drawings(CurrentDrawingIndex).DrawScreen.SideRightScale
                 viewcornerh = Drawings(CurrentDrawingIndex).DrawScreen.SideCornerY
-                viewcornerv = Drawings(CurrentDrawingIndex).DrawScreen.SideLeftCornerZ
+                viewcornerv = Drawings(CurrentDrawingIndex).DrawScreen.SideRightCornerZ
                 SetScale(gr, m4, Drawings(CurrentDrawingIndex).DrawScreen.SideCornerY, Drawings(CurrentDrawingIndex).DrawScreen.SideRightCornerZ, Drawings(CurrentDrawingIndex).DrawScreen.SideRightScale)
                 With FormMain.PictureBoxSideRight.ClientSize
                     directy = .Height * (scaleylw / .Width)
@@ -158,7 +158,7 @@ Partial Module DrawObjects
                                     Case Is = 12, 22
                                         SetPenColorStyle(axistype, gr, selectpen, CurrentDrawingIndex, Drawings(CurrentDrawingIndex).ObjectArray(firstobjectrow).layer, Drawings(CurrentDrawingIndex).ObjectArray(firstobjectrow).Style)
                                         SetPenColorStyle(axistype, gr, pentick, CurrentDrawingIndex, Drawings(CurrentDrawingIndex).ObjectArray(firstobjectrow).layer, Drawings(CurrentDrawingIndex).ObjectArray(firstobjectrow).Style)
-                                        selectpen.SetLineCap(Drawings(CurrentDrawingIndex).DrawScreen.LineStartCap, Drawings(CurrentDrawingIndex).ObjectArray(firstobjectrow).LineEndCap, DashCap.Flat)
+                                        selectpen.SetLineCap(Drawings(CurrentDrawingIndex).ObjectArray(firstobjectrow).LineStartCap, Drawings(CurrentDrawingIndex).ObjectArray(firstobjectrow).LineEndCap, DashCap.Flat)
 
                                     Case Else
                                         SetPenColorStyle(axistype, gr, selectpen, CurrentDrawingIndex, Drawings(CurrentDrawingIndex).DrawScreen.Layer, Drawings(CurrentDrawingIndex).DrawScreen.Style)
@@ -478,6 +478,8 @@ Partial Module DrawObjects
                                                 CursorY = CSng(hotrody + Sin(ri) * offsetdistance)
                                                 newcenterx1 = hotrodx
                                                 newcentery1 = hotrody
+                                                tracerx1 = hotrodx
+                                                tracery1 = hotrody
                                             Else
                                                 CalcCircTan(CursorX, CursorY, c, ccMouseDownx, ccMouseDowny, tracerx1, tracery1, tracerz1, CursorZ)
                                             End If
@@ -660,7 +662,7 @@ Partial Module DrawObjects
                                         ' For the reverse direction the arc runs the other way
                                         ' around the circle, so its sweep is the complement, 2 *
                                         ' PI minus the delta.
-                                        If FirstBetaDirection = -1 Then Angle1 = CSng(2 * PI) - Angle1
+                                        If FirstBetaDirection <= 0 Then Angle1 = CSng(2 * PI) - Angle1
                                         ' Arc length is sweep times radius. For example, a sweep
                                         ' of PI / 2 on radius 10 gives about 15.708.
                                         SetDimension.LineLength.Value = StrgNum(Angle1 * c.radius)
@@ -990,7 +992,7 @@ Partial Module DrawObjects
 
                                     Case Is = 39
                                         If SetDimension.PointRadius.OnOff Then
-                                            pt.radius = CType(SetDimension.CircleRadius.Value, Single)
+                                            pt.radius = CType(SetDimension.PointRadius.Value, Single)
                                         Else
                                             pt.radius = CType(Sqrt((pt.x1 - CursorX) ^ 2 + (pt.y1 - CursorY) ^ 2), Single)
                                             SetDimension.PointRadius.Value = StrgNum(pt.radius)
