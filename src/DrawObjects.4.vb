@@ -405,7 +405,7 @@ Partial Module DrawObjects
         ' The redraw is limited to the object's box, so only that region is erased and repainted.
         GetObjectBox(0, drawingindex, dbox, theobjectrow)
 
-        DrawWindow(0, m_BufferGraphics, drawingindex, Drawings(CurrentDrawingIndex).DrawScreen, FormMain.PictureBox1.ClientSize.Width, FormMain.PictureBox1.ClientSize.Height, dbox, True, True)
+        DrawWindow(0, m_BufferGraphics, drawingindex, Drawings(drawingindex).DrawScreen, FormMain.PictureBox1.ClientSize.Width, FormMain.PictureBox1.ClientSize.Height, dbox, True, True)
 
         ' Side views are repainted only in multiview mode. Otherwise only the main view is
         ' refreshed.
