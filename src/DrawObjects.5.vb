@@ -43,7 +43,10 @@ Partial Module DrawObjects
 
         If onerrflag2 Then On Error GoTo DrawObjectsR
         'exit if called during a draw scroll
-        If ho Then Exit Sub
+        If ho Then
+            p.Dispose()
+            Exit Sub
+        End If
         ho = True
         Dim i As Integer
         Dim TextHeight As Single
@@ -441,7 +444,9 @@ Partial Module DrawObjects
         'end timer for drawing time
         If ShowDrawingTime Then
             TotalDrawTime.Stop()
-            g.DrawString(TotalDrawTime.ElapsedMilliseconds.ToString, New Font("arial", 14, FontStyle.Bold), Brushes.Black, g.VisibleClipBounds.X + g.VisibleClipBounds.Width / 4, g.VisibleClipBounds.Y)
+            Using timeFont As New Font("arial", 14, FontStyle.Bold)
+                g.DrawString(TotalDrawTime.ElapsedMilliseconds.ToString, timeFont, Brushes.Black, g.VisibleClipBounds.X + g.VisibleClipBounds.Width / 4, g.VisibleClipBounds.Y)
+            End Using
         End If
         Dim crscale As Single
         Dim vstext As String
