@@ -7,7 +7,7 @@ Partial Module DrawObjects
         ' Draw all objects in "Drawing" Function
         ' Flags and settings
         Dim ThisLayer As Integer
-        Dim Busy As Boolean
+        Static Busy As Boolean
         Dim Done As Boolean
         Dim DrawOnPrinter As Boolean
 
@@ -22,7 +22,10 @@ Partial Module DrawObjects
         Busy = True
 
         ' This exit happens before the wait cursor is set, so the cursor needs no restoring.
-        If Drawings(DrawingIndex).ObjectArray Is Nothing Then Exit Sub
+        If Drawings(DrawingIndex).ObjectArray Is Nothing Then
+            Busy = False
+            Exit Sub
+        End If
 
         Cursor.Current = Cursors.WaitCursor
 
@@ -293,9 +296,9 @@ ErrorHandler:
                             If System.Math.Abs(Offset) > ThisCRScale / 3000 Then
                                 Call CalcObjectSegments(thisobject, Offset, OL, PS, BXX)
                                 Call CalcPerpOffset(OL(0, 2), OL(1, 2), thisobject.x2, thisobject.y2, Offset * 2, L1Left.x1, L1Left.y1, L1Right.x1, L1Right.y1)
-                                ' j runs from 2 to UBound-2 because each step reads OL(j-1) and
+                                ' j runs from 2 to UBound-1 because each step reads OL(j-1) and
                                 ' OL(j+1), so both neighbours must exist.
-                                For j = 2 To UBound(OL, 2) - 2
+                                For j = 2 To UBound(OL, 2) - 1
                                     Call CalcPerpOffset(OL(0, j + 1), OL(1, j + 1), OL(0, j), OL(1, j), Offset * 2, L1Left.x1, L1Left.y1, L1Right.x1, L1Right.y1)
                                     tempx1 = OL(0, j) - OL(0, j - 1)
                                     tempy1 = OL(1, j) - OL(1, j - 1)
@@ -553,6 +556,7 @@ ErrorHandler:
             Case 5, 6
             Case 7
         End Select
+        tempp.Dispose()
 
     End Sub
 
@@ -681,6 +685,7 @@ ErrorHandler:
                     End Select
                 End If
         End Select
+        tempp.Dispose()
 
     End Sub
 
@@ -759,6 +764,7 @@ ErrorHandler:
                                         p2.EndCap = p.StartCap
                                         p2.StartCap = p.EndCap
                                         gr.DrawLine(p2, TheObject.x2, yoffset - TheObject.y2, TheObject.x1, yoffset - TheObject.y1)
+                                        p2.Dispose()
                                     End If
                                 End If
                             End If
