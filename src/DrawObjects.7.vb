@@ -213,7 +213,7 @@ Partial Module DrawObjects
         Dim xp1, yp1 As Single
         Dim lattemp As Single
         Dim aspect_ratio As Single
-        Dim p As Pen = New Pen(Color.Black)
+        Dim p As Pen
 
         If UBound(Drawings(DrawingIndex).ObjectArray) < thisobjectrow Then
             Exit Sub
@@ -259,6 +259,7 @@ Partial Module DrawObjects
         If maxdiameter > 9999990 Then
             Exit Sub
         End If
+        p = New Pen(Color.Black)
         ' This adds a margin of two minor_axis on each side. Example: maxdiameter 20 with aspect 2
         ' gives minor_axis 20 / 24 = 0.83 and a final width of 23.33.
         minor_axis = maxdiameter / (aspect_ratio * 12)
