@@ -213,8 +213,10 @@ Partial Module DrawObjects
                             cb = Color.White.B
                             ' A cell is drawn only if its centre lies below MaxX and MaxY.
                             If ((CY + GridSize / 2) < MaxY And (CX + GridSize / 2) < MaxX) Then
-                                gr.DrawLine(New Pen(Color.Red, GridSize / 100), CX, YOffset - (CY + GridSize), CX + GridSize, YOffset - CY)
-                                gr.DrawLine(New Pen(Color.Red, GridSize / 100), CX + GridSize, YOffset - (CY + GridSize), CX, YOffset - CY)
+                                Using CrossPen As New Pen(Color.Red, GridSize / 100)
+                                    gr.DrawLine(CrossPen, CX, YOffset - (CY + GridSize), CX + GridSize, YOffset - CY)
+                                    gr.DrawLine(CrossPen, CX + GridSize, YOffset - (CY + GridSize), CX, YOffset - CY)
+                                End Using
                             End If
                         End If
                     Else
