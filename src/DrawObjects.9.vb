@@ -133,7 +133,6 @@ Partial Module DrawObjects
         myarray(2) = betapc
         destinationArray = myarray
 
-        attributes = New ImageAttributes
         ' Selection is read from the pen color: the outline is drawn only when it equals one of
         ' the two highlight colors.
         If p.Color = Color.FromArgb(Talrarel.ObjectHighlightColor) Or p.Color = Color.FromArgb(Talrarel.FigureHighlightColor) Then
@@ -164,6 +163,7 @@ Partial Module DrawObjects
         End If
         ' The source rectangle is the whole bitmap, in pixels.
         drawingRegion = New Rectangle(0, 0, thisobject.bmp.Width, thisobject.bmp.Height)
+        attributes = New ImageAttributes
         ' Only values below 1 act as a transparency key. Opaque ARGB colors are negative as
         ' Integer; opaque white is -1. The key's low and high bounds are equal, so only that exact
         ' color is dropped.
@@ -173,6 +173,7 @@ Partial Module DrawObjects
         Else
             g.DrawImage(thisobject.bmp, destinationArray, drawingRegion, GraphicsUnit.Pixel)
         End If
+        attributes.Dispose()
         If worldTransform IsNot Nothing Then g.Transform = worldTransform
 
     End Sub
