@@ -47,12 +47,13 @@ Partial Module DrawObjects
                 Case Else
                     SetScale(gr, grwidth, Drawings(DrawingIndex).DrawScreen.CornerX, Drawings(DrawingIndex).DrawScreen.CornerY, Drawings(DrawingIndex).DrawScreen.CRScale)
             End Select
-            SetPenColorStyle(AxisType, gr, drawPen, DrawingIndex, Drawings(DrawingIndex).ObjectArray(thisobjectrow).layer, Drawings(DrawingIndex).ObjectArray(thisobjectrow).Style)
         End If
+        SetPenColorStyle(AxisType, gr, drawPen, DrawingIndex, Drawings(DrawingIndex).ObjectArray(thisobjectrow).layer, Drawings(DrawingIndex).ObjectArray(thisobjectrow).Style)
         drawPen.SetLineCap(Drawings(DrawingIndex).ObjectArray(thisobjectrow).LineStartCap, Drawings(DrawingIndex).ObjectArray(thisobjectrow).LineEndCap, Drawing.Drawing2D.DashCap.Flat)
         objectKind = Drawings(DrawingIndex).ObjectArray(thisobjectrow).kc
         Select Case objectKind
             Case 0
+                drawPen.Dispose()
                 Exit Sub
             ' Figures are drawn by DrawFigure, and this routine draws no labels for them.
             Case 6
