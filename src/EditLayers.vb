@@ -100,6 +100,10 @@ Public Class EditLayers
     Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button5.Click
         If onerrflag Then On Error Resume Next
         Dim CurLayer As Integer = LayerEditorTreeView.SelectedNode.Tag
+        Dim r As Integer = MsgBox("Delete Layer: " & TempLayers(CurLayer).layername & "?" & vbCr _
+            & vbCr & "Objects with the deleted Layer will be changed to the current drawing Layer.", CType((MsgBoxStyle.OkCancel + (MsgBoxStyle.Critical + MsgBoxStyle.Question)), MsgBoxStyle), _
+            "Delete Layer")
+        If r <> 1 Then Exit Sub
         ' The current layer is moved off the doomed layer before objects are reassigned to it, so
         ' they land on a surviving layer.
         If Drawings(CurrentDrawingIndex).DrawScreen.Layer = CurLayer Then
@@ -109,10 +113,6 @@ Public Class EditLayers
                 Drawings(CurrentDrawingIndex).DrawScreen.Layer = 0
             End If
         End If
-        Dim r As Integer = MsgBox("Delete Layer: " & TempLayers(CurLayer).layername & "?" & vbCr _
-            & vbCr & "Objects with the deleted Layer will be changed to the current drawing Layer.", CType((MsgBoxStyle.OkCancel + (MsgBoxStyle.Critical + MsgBoxStyle.Question)), MsgBoxStyle), _
-            "Delete Layer")
-        If r <> 1 Then Exit Sub
         Dim S As Integer
 
         For S = 1 To UBound(Drawings(CurrentDrawingIndex).ObjectArray)
@@ -137,10 +137,10 @@ Public Class EditLayers
 
         Dim it As Integer
         For it = 0 To Drawings(CurrentDrawingIndex).LayerArray.Length - 1
-            ' Children of the deleted layer take its parent. A parent of 0 or less leaves them at
+            ' Children of the deleted layer take its parent. A parent below 0 leaves them at
             ' -1, which is the value new layers get as top-level.
             If Drawings(CurrentDrawingIndex).LayerArray(it).Parent = CurLayer Then
-                If Drawings(CurrentDrawingIndex).LayerArray(CurLayer).Parent > 0 Then
+                If Drawings(CurrentDrawingIndex).LayerArray(CurLayer).Parent >= 0 Then
                     Drawings(CurrentDrawingIndex).LayerArray(it).Parent = Drawings(CurrentDrawingIndex).LayerArray(CurLayer).Parent
                 Else
                     Drawings(CurrentDrawingIndex).LayerArray(it).Parent = -1
@@ -148,7 +148,7 @@ Public Class EditLayers
             End If
         Next
 
-        For S = 1 To UBound(Drawings(CurrentDrawingIndex).LayerArray)
+        For S = 0 To UBound(Drawings(CurrentDrawingIndex).LayerArray)
             If Drawings(CurrentDrawingIndex).LayerArray(S).Parent > CurLayer Then
                 Drawings(CurrentDrawingIndex).LayerArray(S).Parent -= 1
             End If
@@ -172,7 +172,7 @@ Public Class EditLayers
         Next S
 
         ReDim Preserve Drawings(CurrentDrawingIndex).LayerArray(UBound(Drawings(CurrentDrawingIndex).LayerArray) - 1)
-        ReDim Preserve Drawings(CurrentDrawingIndex).Screen3d(UBound(Drawings(CurrentDrawingIndex).LayerArray) - 1)
+        ReDim Preserve Drawings(CurrentDrawingIndex).Screen3d(UBound(Drawings(CurrentDrawingIndex).LayerArray))
 
         ReDim TempLayers(UBound(Drawings(CurrentDrawingIndex).LayerArray))
         ' The tree, the display and later edits work on the compacted array again.
@@ -182,6 +182,7 @@ Public Class EditLayers
         UpdateLayerDisplay()
         Drawings(CurrentDrawingIndex).SaveFlag = True
         If Drawings(CurrentDrawingIndex).DrawScreen.Layer = CurLayer Then Drawings(CurrentDrawingIndex).DrawScreen.Layer = 0
+        If Drawings(CurrentDrawingIndex).DrawScreen.Layer > CurLayer Then Drawings(CurrentDrawingIndex).DrawScreen.Layer -= 1
     End Sub
     Private Sub Button6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button6.Click
         ' Color
