@@ -746,6 +746,7 @@ Public Class EditStyles
             If origin_index = listbox1mousedownflag Then Exit Sub
 
             ListBox1.DoDragDrop(CStr(listbox1mousedownflag), DragDropEffects.Copy)
+            listbox1mousedownflag = -1
 
 
         End If
@@ -1246,11 +1247,13 @@ Public Class EditStyles
             End If
         Next
 
-        'now update the styles coming from form_load()
-        ReDim TempStyles(UBound(Drawings(CurrentDrawingIndex).StyleArray))
-        For i = 0 To UBound(TempStyles)
-            TempStyles(i) = Drawings(CurrentDrawingIndex).StyleArray(i)
-        Next i
+        'now shift the styles coming from form_load() so their rows match the style array
+        If ThisStyleRow <= UBound(TempStyles) Then
+            For i = ThisStyleRow To UBound(TempStyles) - 1
+                TempStyles(i) = TempStyles(i + 1)
+            Next i
+            ReDim Preserve TempStyles(UBound(TempStyles) - 1)
+        End If
         FillList1()
     End Sub
 
