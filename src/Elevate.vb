@@ -23,9 +23,10 @@ Public Class Elevate
         LocateType = _locatetype
         ' Add any initialization after the InitializeComponent() call.
         CheckBox1.Enabled = True 'always can elevate symbols i think
+        If ElevateType = 1 Then CheckBox1.Checked = True
         With Drawings(CurrentDrawingIndex).ObjectArray(ThisObjectrow)
             If .kc = 6 Then
-                ' The saved ElevateType is only restored to the boxes when kc is 6 and FontSize is
+                ' The saved ElevateType 2 or 3 is only restored to the boxes when kc is 6 and FontSize is
                 ' positive. Case 3 fires CheckedChanged twice and ends at 3.
                 If .FontSize > 0 Then
                     CheckBox2.Enabled = True
