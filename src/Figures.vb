@@ -360,10 +360,12 @@ ch1:
                                 End Select
                                 Select Case .kc
                                     Case 3
+                                        Dim tx As Single = x1
+                                        Dim ty As Single = y1
                                         x1 = x2
                                         y1 = y2
-                                        x2 = x1
-                                        y2 = y1
+                                        x2 = tx
+                                        y2 = ty
                                 End Select
                             End With
 
@@ -725,10 +727,10 @@ ch1:
                             totalrecursions = 1001
                             Exit Sub
                         End If
+                        ' The slot reserved for the figure row is given back, and the figure's
+                        ' leaf members take its place.
+                        Htotal -= 1
                         If values(0) > 0 Then
-                            ' The slot reserved for the figure row is given back, and the figure's
-                            ' leaf members take its place.
-                            Htotal -= 1
                             For m1 = 1 To values(0)
                                 Htotal += 1
                                 If UBound(TheArray) < Htotal Then ReDim Preserve TheArray(Htotal + 100)
