@@ -31,7 +31,7 @@ Public Class Form3d
     Dim TheLineList(0) As point3dC
     Dim TheTextures As New List(Of VertX) 'VertX
     ''' <summary>
-    ''' Render fills TexturesList in this order, skipping objects whose bmp is Nothing. VertX.clr is
+    ''' Render fills TexturesList in this order, holding Nothing for objects whose bmp is Nothing. VertX.clr is
     ''' stored as a position in this list and used as a position in TexturesList.
     ''' </summary>
     Dim TextureIndexList As New List(Of Integer)
@@ -539,7 +539,7 @@ Public Class Form3d
         RenderCounter += 1
         ' About every 20 frames the rate is shown as 20 / seconds since the last update. Example:
         ' 2.0 s gives "10.0 fps".
-        If RenderCounter > 20 Then
+        If RenderCounter >= 20 Then
             RenderCounter = 0
             Dim t As Double = DateAndTime.Timer
             Dim dt1 As Double = t - oldtime
@@ -625,10 +625,12 @@ Public Class Form3d
                         ' texture stuff
                         If ResetTexture Then
                             ' reset textures
-                            TexturesList.Clear()
+                            DisposeTextures()
                             For Each aa As Integer In TextureIndexList
                                 If Drawings(CurrentDrawingIndex3D).ObjectArray(aa).bmp IsNot Nothing Then
                                     TexturesList.Add(New Texture(device, DirectCast(Drawings(CurrentDrawingIndex3D).ObjectArray(aa).bmp, Bitmap), Usage.Dynamic, Pool.Default))
+                                Else
+                                    TexturesList.Add(Nothing)
                                 End If
                             Next aa
                             ResetTexture = False
@@ -642,8 +644,10 @@ Public Class Form3d
                                 ' position in TexturesList. TheTextures must therefore hold whole
                                 ' triples.
                                 For ti = 0 To TheTextures.Count - 1 Step 3
-                                    device.SetTexture(0, TexturesList(TheTextures(ti).clr))
-                                    device.DrawPrimitives(PrimitiveType.TriangleList, ti, 1)
+                                    If TexturesList(TheTextures(ti).clr) IsNot Nothing Then
+                                        device.SetTexture(0, TexturesList(TheTextures(ti).clr))
+                                        device.DrawPrimitives(PrimitiveType.TriangleList, ti, 1)
+                                    End If
                                 Next ti
                             Catch ex As Exception
                                 If Not onerrflag Then MsgBox("Unable to define Texture: " & ti.ToString, MsgBoxStyle.OkCancel, "Talrarel Render")
@@ -722,7 +726,7 @@ Public Class Form3d
             dr = 100 * View3d.Crscale3d / ClientSize.Width
             spea = 20 ' angle speed
         End If
-        cx = View3d.Cornerx3d
+        cx = View3d.Crscale3d
 
         ' rotate the display as a function of the key pressed
         Select Case View3d.ViewType
@@ -912,6 +916,7 @@ L0:
         FormMain.View3dToolStripMenuItem.Checked = False
         Talrarel.View3d = False
         ResetData(True)
+        DisposeTextures()
 
         If Not (device Is Nothing) Then device.Dispose()
         device = Nothing
@@ -960,7 +965,6 @@ L0:
 
         ' draw the colors
         e.Graphics.FillRectangle(b1, CType(e.Bounds.X + n, [Single]), CType(e.Bounds.Y, [Single]), CType(e.Bounds.Width, [Single]), CType(e.Bounds.Height, [Single]))
-        b2 = New SolidBrush(Color.Black)
         ' Black text when R+G+B is above 384, otherwise white. Example: 200,200,100 sums to 500,
         ' so black.
         If (CInt(b1.Color.R) + CInt(b1.Color.G) + CInt(b1.Color.B)) > 3 * 128 Then
@@ -969,6 +973,7 @@ L0:
             b2 = DirectCast(Brushes.White, SolidBrush)
         End If
         e.Graphics.DrawString(Drawings(ndx).LayerArray(i).layername, e.Font, b2, n, e.Bounds.Y + 1)
+        b1.Dispose()
 
         'draw the boxes
         Dim pnew As New Pen(Color.Black)
@@ -1349,7 +1354,6 @@ L0:
                             terrain3d(jj + 1, ii) = noelevation Then
                             'no triangles
                         Else
-                            TerrainVertices = TerrainVertices + 3
                             TheTriangleList(ntvt).x = (jj * dx1) + minx3d
                             TheTriangleList(ntvt).y = (ii * dy1) + miny3d
                             TheTriangleList(ntvt).z = terrain3d(jj, ii)
@@ -1378,8 +1382,6 @@ L0:
                             terrain3d(jj + 1, ii) = noelevation Then
                             'no triangles
                         Else
-                            TerrainVertices = TerrainVertices + 3
-
                             TheTriangleList(ntvt + 3).x = (jj * dx1) + minx3d
                             TheTriangleList(ntvt + 3).y = ((ii + 1) * dy1) + miny3d
                             TheTriangleList(ntvt + 3).z = terrain3d(jj, ii + 1)
@@ -1856,6 +1858,7 @@ Label1002:
 
         If onerrflag Then On Error Resume Next
         If Not (Started3d) Then Exit Sub
+        ResetData(True)
         OnCreateDevice(device, Nothing)
         Render()
 
@@ -2241,6 +2244,14 @@ Label1002:
         End If
         ResetTexture = resetTextures
 
+    End Sub
+
+
+    Private Sub DisposeTextures()
+        For Each tx As Texture In TexturesList
+            If tx IsNot Nothing Then tx.Dispose()
+        Next tx
+        TexturesList.Clear()
     End Sub
 
 

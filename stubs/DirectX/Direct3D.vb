@@ -122,7 +122,12 @@ Namespace Microsoft.DirectX.Direct3D
     End Class
 
     Public Class Texture
+        Implements IDisposable
+
         Public Sub New(device As Device, image As Bitmap, usage As Usage, pool As Pool)
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
     End Class
 
