@@ -158,7 +158,12 @@ Partial Public Class FormMain
 		If onerrflag Then On Error Resume Next
 		
 		' Don't draw anything if there arnt any tabs!
-		If thisTabControl.TabCount = 0 Then Exit Sub
+		If thisTabControl.TabCount = 0 Then
+			TextPen.Dispose()
+			TextBrush.Dispose()
+			Exit Sub
+		End If
+		Dim BackBrush As System.Drawing.SolidBrush = New System.Drawing.SolidBrush(Talrarel.CrBackColorLight)
 		
 		' Draw each Tab
 		For p = 0 To thisTabControl.TabCount - 1
@@ -169,7 +174,7 @@ Partial Public Class FormMain
 			TabText = " " & thisTabControl.TabPages(p).Text
 			
 			If thisTabControl.SelectedIndex = p Then
-				e.Graphics.FillRectangle(New System.Drawing.SolidBrush(Talrarel.CrBackColorLight), TabRect)
+				e.Graphics.FillRectangle(BackBrush, TabRect)
 				e.Graphics.DrawRectangle(TextPen, TabRect)
 				
 				' With the drawing toolbar at position (0, 0), Button4 is shifted right by the
@@ -185,11 +190,14 @@ Partial Public Class FormMain
 				Button4.Left = 2 + Sx + TabRect.Left + TabRect.Width - Button4.Width
 				Button4.Top = 2
 			Else
-				e.Graphics.FillRectangle(New System.Drawing.SolidBrush(Talrarel.CrBackColorLight), TabRect)
+				e.Graphics.FillRectangle(BackBrush, TabRect)
 				e.Graphics.DrawLine(TextPen, TabRect.X + 0, TabRect.Y, TabRect.X + 0, TabRect.Height)
 			End If
 			System.Windows.Forms.TextRenderer.DrawText(e.Graphics, TabText, TextFont, TabRect, Talrarel.CrTextColor)
 		Next p
+		BackBrush.Dispose()
+		TextPen.Dispose()
+		TextBrush.Dispose()
 		
 	End Sub
 	
@@ -614,9 +622,6 @@ Partial Public Class FormMain
 				SideRightW = PictureBoxSideRight.ClientSize.Width
 				SideRightH = PictureBoxSideRight.ClientSize.Height
 				
-				PrevScreenY = PictureBox1.ClientSize.Height
-				ddy = (PrevScreenY - PrevBottom) * Drawings(CurrentDrawingIndex).DrawScreen.CRScale / PrevRight
-				Drawings(CurrentDrawingIndex).DrawScreen.CornerY = Drawings(CurrentDrawingIndex).DrawScreen.CornerY - ddy
 				PanelTop.Height = SplitterHorz.Top
 				' The new panel sizes are kept in Talrarel so the layout can be rebuilt later.
 				Talrarel.PanelTopHeight = PanelTop.Height
@@ -629,16 +634,6 @@ Partial Public Class FormMain
 				SideRightW = PictureBoxSideRight.ClientSize.Width
 				SideRightH = PictureBoxSideRight.ClientSize.Height
 				
-				PrevScreenX = PictureBoxSideLeft.ClientSize.Width
-				ddx = (PrevScreenX - SideLeftW) * Drawings(CurrentDrawingIndex).DrawScreen.SideLeftScale / SideLeftW
-				Drawings(CurrentDrawingIndex).DrawScreen.SideLeftScale = Drawings(CurrentDrawingIndex).DrawScreen.SideLeftScale + ddx
-				
-				PrevScreenX = PictureBoxSideRight.ClientSize.Width
-				ddx = (PrevScreenX - SideRightW) * Drawings(CurrentDrawingIndex).DrawScreen.SideRightScale / SideRightW
-				Drawings(CurrentDrawingIndex).DrawScreen.SideRightScale = Drawings(CurrentDrawingIndex).DrawScreen.SideRightScale + ddx
-				
-				Drawings(CurrentDrawingIndex).DrawScreen.SideCornerY = Drawings(CurrentDrawingIndex).DrawScreen.SideCornerY - ddx
-				
 				Talrarel.PanelLeftWidth = PanelLeft.Width
 				
 		End Select
@@ -646,6 +641,25 @@ Partial Public Class FormMain
 		' Controls are resized before redrawing, and the backgrounds are saved after the redraw,
 		' so the saved images match the new sizes.
 		Call FormMainResize(False)
+		
+		Select Case CType(sender, System.Windows.Forms.Splitter).Name
+			Case "SplitterHorz"
+				PrevScreenY = PictureBox1.ClientSize.Height
+				ddy = (PrevScreenY - PrevBottom) * Drawings(CurrentDrawingIndex).DrawScreen.CRScale / PrevRight
+				Drawings(CurrentDrawingIndex).DrawScreen.CornerY = Drawings(CurrentDrawingIndex).DrawScreen.CornerY - ddy
+			Case "SplitterVert"
+				If SideLeftW > 0 Then
+					PrevScreenX = PictureBoxSideLeft.ClientSize.Width
+					ddx = (PrevScreenX - SideLeftW) * Drawings(CurrentDrawingIndex).DrawScreen.SideLeftScale / SideLeftW
+					Drawings(CurrentDrawingIndex).DrawScreen.SideLeftScale = Drawings(CurrentDrawingIndex).DrawScreen.SideLeftScale + ddx
+				End If
+				If SideRightW > 0 Then
+					PrevScreenX = PictureBoxSideRight.ClientSize.Width
+					ddx = (PrevScreenX - SideRightW) * Drawings(CurrentDrawingIndex).DrawScreen.SideRightScale / SideRightW
+					Drawings(CurrentDrawingIndex).DrawScreen.SideRightScale = Drawings(CurrentDrawingIndex).DrawScreen.SideRightScale + ddx
+					Drawings(CurrentDrawingIndex).DrawScreen.SideCornerY = Drawings(CurrentDrawingIndex).DrawScreen.SideCornerY - ddx
+				End If
+		End Select
 		
 		Call DrawDrawing(CurrentDrawingIndex)
 		Call SaveBackgrounds()
