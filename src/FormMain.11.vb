@@ -177,7 +177,7 @@ showerror:
 				Call ReadDrawing(2, DWGFileNames, 0, status, False, False, True,True)
 				If status Then
 					Call MsgBox("Could not Open: " & DWGFileNames, MsgBoxStyle.Exclamation, "Import - Merge")
-					' Files merged before the failing one stay in the drawing. The flags and
+					' Files merged before the failing one stay in the drawing. The view flag and
 					' redraw at the end of the handler are not reached.
 					Exit Sub
 				End If
@@ -284,6 +284,7 @@ showerror:
 					Call UpdateFigureBoundingBox(CurrentDrawingIndex, Ctr)
 				Next 
 				Talrarel.LastDrawingFolder = DWGFileNames
+				Drawings(CurrentDrawingIndex).SaveFlag = True
 				
 			Next DWGFileNames
 		Else
@@ -428,7 +429,8 @@ showerror:
 			End If
 			
 			If Not Form3d1.Initialize3dGraphics(Form3d1.Handle) Then
-				MessageBox.Show("Talrarel could not initialize DirectX Version 9c", "Create Direct3d Device", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+				MessageBox.Show("Talrarel could not initialize DirectX Version 9c", "Create Direct3d Device", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+				View3dToolStripMenuItem.Checked = False
 			Else
 				Talrarel.View3d = True
 				
