@@ -134,7 +134,7 @@ Partial Public Class FormMain
                                         DrawLabel(0, m_BufferGraphics, CurrentDrawingIndex, PictureBox1.ClientSize.Width, PictureBox1.ClientSize.Height, Drawings(CurrentDrawingIndex).DrawScreen.CRScale, k, Drawings(CurrentDrawingIndex).ObjectArray(k), 1, LabelColor, Temp)
                                         If Talrarel.Multiview = True Then
                                             DrawLabel(1, sideleft_BufferGraphics, CurrentDrawingIndex, PictureBoxSideLeft.ClientSize.Width, PictureBoxSideLeft.ClientSize.Height, Drawings(CurrentDrawingIndex).DrawScreen.SideLeftScale, k, Drawings(CurrentDrawingIndex).ObjectArray(k), 1, LabelColor, Temp)
-                                            DrawLabel(2, sideright_BufferGraphics, CurrentDrawingIndex, PictureBoxSideRight.ClientSize.Width, PictureBoxSideRight.ClientSize.Height, Drawings(CurrentDrawingIndex).DrawScreen.SideLeftScale, k, Drawings(CurrentDrawingIndex).ObjectArray(k), 1, LabelColor, Temp)
+                                            DrawLabel(2, sideright_BufferGraphics, CurrentDrawingIndex, PictureBoxSideRight.ClientSize.Width, PictureBoxSideRight.ClientSize.Height, Drawings(CurrentDrawingIndex).DrawScreen.SideRightScale, k, Drawings(CurrentDrawingIndex).ObjectArray(k), 1, LabelColor, Temp)
                                         End If
                                     End If
                                 Case 4
@@ -154,7 +154,7 @@ Partial Public Class FormMain
                                         DrawLabel(0, m_BufferGraphics, CurrentDrawingIndex, PictureBox1.ClientSize.Width, PictureBox1.ClientSize.Height, Drawings(CurrentDrawingIndex).DrawScreen.CRScale, k, Drawings(CurrentDrawingIndex).ObjectArray(k), 3, LabelColor, Temp)
                                         If Talrarel.Multiview = True Then
                                             DrawLabel(1, sideleft_BufferGraphics, CurrentDrawingIndex, PictureBoxSideLeft.ClientSize.Width, PictureBoxSideLeft.ClientSize.Height, Drawings(CurrentDrawingIndex).DrawScreen.SideLeftScale, k, Drawings(CurrentDrawingIndex).ObjectArray(k), 3, LabelColor, Temp)
-                                            DrawLabel(2, sideright_BufferGraphics, CurrentDrawingIndex, PictureBoxSideRight.ClientSize.Width, PictureBoxSideRight.ClientSize.Height, Drawings(CurrentDrawingIndex).DrawScreen.SideLeftScale, k, Drawings(CurrentDrawingIndex).ObjectArray(k), 3, LabelColor, Temp)
+                                            DrawLabel(2, sideright_BufferGraphics, CurrentDrawingIndex, PictureBoxSideRight.ClientSize.Width, PictureBoxSideRight.ClientSize.Height, Drawings(CurrentDrawingIndex).DrawScreen.SideRightScale, k, Drawings(CurrentDrawingIndex).ObjectArray(k), 3, LabelColor, Temp)
                                         End If
                                     End If
                             End Select 'type = x
@@ -429,6 +429,7 @@ Partial Public Class FormMain
         shapebuilderdialogue = New ShapeBuilder()
         ' ShapeBuilder is modal, so the main window waits until it closes.
         shapebuilderdialogue.ShowDialog()
+        shapebuilderdialogue.Dispose()
     End Sub
 
     Private Sub ShapeBuilderToolStripButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ShapeBuilderToolStripButton.Click
