@@ -269,9 +269,12 @@ Partial Public Class FormMain
         DrawPoint(ThisObject, e.Graphics, SymbolPen, VWidth, Vpixelsize2, PointScale, 1)
 
         'draw the font name in the bottom left corner
+        Dim SymbolFont As New Font(Talrarel.FontName, Talrarel.TalrarelFontSize)
         e.Graphics.DrawString(ThisObject.FontName & " " & _
                               Talrarel.SymbolsObjectNumber.ToString, _
-        New Font(Talrarel.FontName, Talrarel.TalrarelFontSize), Brushes.Black, 10, CType(0.95 * SymbolsToolbar.Height, Single))
+        SymbolFont, Brushes.Black, 10, CType(0.95 * SymbolsToolbar.Height, Single))
+        SymbolFont.Dispose()
+        SymbolPen.Dispose()
 
     End Sub
 
@@ -424,6 +427,7 @@ again:
 
         e.Graphics.DrawString(FontNameCombo.Items(e.Index).ToString, _
                                 FontItem, Brushes.Black, 0, e.Bounds.Y)
+        FontItem.Dispose()
 
     End Sub
 
@@ -660,7 +664,7 @@ again:
 
                 ConvertFromDrawingUnits(Drawings(CurrentDrawingIndex).DrawScreen.Units, _
                     value, value)
-                If System.Math.Abs(value) > 9999999 Then value = 9999999
+                If System.Math.Abs(value) > 9999999 Then value = 9999999 * System.Math.Sign(value)
 
                 Drawings(CurrentDrawingIndex).DrawScreen.TerrainToolbar_ChangeElevation = value
             Case 6
@@ -669,7 +673,7 @@ again:
                 ToolStripLabel2.Text = StrgNum(value)
                 ConvertFromDrawingUnits(Drawings(CurrentDrawingIndex).DrawScreen.Units, _
                     value, value)
-                If System.Math.Abs(value) > 9999999 Then value = 9999999
+                If System.Math.Abs(value) > 9999999 Then value = 9999999 * System.Math.Sign(value)
 
                 Drawings(CurrentDrawingIndex).DrawScreen.TerrainToolbar_SetElevation = value
 
