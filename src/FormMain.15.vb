@@ -390,6 +390,7 @@ ErrorHandler:
 
         Exit Sub
 ErrorHandler:
+        AfterSubflagDragging = False
         MsgBox("FormMain.TreeView1_AfterSelect:  " + Err.Description + " Error Number = " + CStr(Err.Number))
         Exit Sub
 
