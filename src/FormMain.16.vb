@@ -38,6 +38,7 @@ Partial Public Class FormMain
             ' child text is one letter followed by the number alone.
             If thisNode.Text.Substring(0, 1) = "F" Then
                 endtext = thisNode.Parent.Text.IndexOf(" ")
+                If endtext = -1 Then endtext = thisNode.Parent.Text.Length - 1
                 thisParentFigureNumber = thisNode.Parent.Text.Substring(1, endtext)
                 endtext = thisNode.Text.IndexOf(" ")
                 ' For "F12 Yard" the space is at 3, so Substring(1, 3) gives "12 ", which converts
@@ -294,7 +295,7 @@ Partial Public Class FormMain
         ' The grid's object is used as the highlight only when nothing is highlighted, and the old
         ' value is restored two lines down.
         If (HighlightObject = 0) Then HighlightObject = DgvObject.ObjectNumber
-        PictureBox3.Invalidate()
+        PictureBox3.Refresh()
         HighlightObject = TempHighlightObject
         If DgvObject.ObjectNumber > 0 Then DrawObjectWindowMultiple(DgvObject.DrawingIndex, DgvObject.ObjectNumber)
 
@@ -720,13 +721,19 @@ Partial Public Class FormMain
         ' DrawItem fires only when the TabControl's DrawMode is owner drawn. The selected tab gets
         ' the light back colour and the others get the dark one.
         If e.Index = TabControl2.SelectedIndex Then
-            e.Graphics.FillRectangle(New SolidBrush(Talrarel.CrBackColorLight), e.Bounds)
+            Using BackBrush As New SolidBrush(Talrarel.CrBackColorLight)
+                e.Graphics.FillRectangle(BackBrush, e.Bounds)
+            End Using
         Else
-            e.Graphics.FillRectangle(New SolidBrush(Talrarel.CrBackColorDark), e.Bounds)
+            Using BackBrush As New SolidBrush(Talrarel.CrBackColorDark)
+                e.Graphics.FillRectangle(BackBrush, e.Bounds)
+            End Using
         End If
         ' The text uses the control's font family at a fixed 9 points, offset 2 and 4 pixels from
         ' the tab corner.
-        e.Graphics.DrawString(TabName, New Font(e.Font.Name, 9), New SolidBrush(Talrarel.CrTextColor), e.Bounds.X + 2, e.Bounds.Y + 4)
+        Using TabFont As New Font(e.Font.Name, 9), TextBrush As New SolidBrush(Talrarel.CrTextColor)
+            e.Graphics.DrawString(TabName, TabFont, TextBrush, e.Bounds.X + 2, e.Bounds.Y + 4)
+        End Using
 
     End Sub
 
