@@ -510,8 +510,11 @@ Partial Public Class FormMain
         imgattr = New System.Drawing.Imaging.ImageAttributes
         imgattr.SetColorKey(Color.FromArgb(0, 0, 0), Color.FromArgb(20, 20, 20))
 
-        rec = New System.Drawing.Rectangle(8, 4, My.Resources.Crlogo.Width, My.Resources.Crlogo.Height)
-        g.DrawImage(My.Resources.Crlogo, rec, 0, 0, My.Resources.Crlogo.Width, My.Resources.Crlogo.Height, GraphicsUnit.Pixel, imgattr)
+        Dim logo As System.Drawing.Bitmap = My.Resources.Crlogo
+        rec = New System.Drawing.Rectangle(8, 4, logo.Width, logo.Height)
+        g.DrawImage(logo, rec, 0, 0, logo.Width, logo.Height, GraphicsUnit.Pixel, imgattr)
+        imgattr.Dispose()
+        logo.Dispose()
 
         Call Draw.DrawInstructions(e.Graphics)
         g = Nothing
