@@ -215,12 +215,12 @@ Partial Public Class FormMain
         Panel5.Refresh()
 
         If SymbolsToolbar.Visible Then
-            If DrawingToolBar.Left < 2 Then
-                nmid = DrawingToolBar.Right
+            If globals.Talrarel.DrawingToolBarX = 0 And globals.Talrarel.DrawingToolBarY = 0 Then
+                nmid = DrawingToolBar.Width + 10
             Else
                 nmid = 10
             End If
-            SymbolsToolbar.Left = DrawingToolBar.Width + 10
+            SymbolsToolbar.Left = nmid
             SymbolsToolbar.Top = 2 + TabControl1.Height
             ' Each symbol row or column takes two radii. Example: radius 10, 2 rows and 5 columns
             ' give height 4 + 40 = 44 and width 54 + 44 + 100 = 198.
