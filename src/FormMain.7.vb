@@ -138,9 +138,9 @@ Partial Public Class FormMain
         If Drawings(CurrentDrawingIndex).DrawScreen.SnapOffOn Then MakeSnap(CursorX, CursorY, CursorZ)
         Dim xtime, xmuX As Single, xmuY As Single, xAbsX As Single, xAbsY As Single, xAbsZ As Single, xAbsSum As Single, XDistSnapOK As Single
         xtime = CSng(VB.DateAndTime.Timer - MouseDownTime)
-        ' xmuX and xmuY use the snapped cursor, while the xAbs values use raw coordinates.
-        xmuX = FindMouseDownX - CursorX
-        xmuY = FindMouseDownY - CursorY
+        ' xmuX and xmuY, like the xAbs values, use raw coordinates.
+        xmuX = FindMouseDownX - cx
+        xmuY = FindMouseDownY - cy
         xAbsX = Math.Abs(FindMouseDownX - cx)
         xAbsY = Math.Abs(FindMouseDownY - cy)
         xAbsZ = Math.Abs(FindMouseDownZ - cz)
@@ -216,10 +216,10 @@ Partial Public Class FormMain
                                 Select Case ViewType
                                     Case 1, 2
                                         Dim SideViewLoc As Point
-                                        ' Side views anchor the popup in screen pixels at the
+                                        ' Side views anchor the popup in PictureBox1 pixels at the
                                         ' right edge of the left side box, 20 pixels down.
                                         SideViewLoc = New Point(PictureBoxSideLeft.Width, 20)
-                                        SideViewLoc = PictureBoxSideLeft.PointToScreen(SideViewLoc)
+                                        SideViewLoc = PictureBox1.PointToClient(PictureBoxSideLeft.PointToScreen(SideViewLoc))
                                         cx = SideViewLoc.X
                                         cy = SideViewLoc.Y
                                     Case Else
@@ -411,7 +411,7 @@ CheckForErrorError:
                         If Talrarel.AutoFind = 0 Then
                             ' Spins on the UI thread until 0.2 s after the press, unless AutoFind
                             ' is on.
-                            Do Until VB.DateAndTime.Timer >= Waiting : Loop
+                            Do Until VB.DateAndTime.Timer >= Waiting Or VB.DateAndTime.Timer < Waiting - 0.2 : Loop
                         End If
                     Case 2
                         ' Ctrl switches MasterCol to 101 and remembers the previous value. If it
