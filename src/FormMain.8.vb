@@ -303,9 +303,11 @@ Partial Public Class FormMain
 
         crs = Drawings(CurrentDrawingIndex).DrawScreen.CRScale
 
+        mwScaleRatio = crs / displaywidth
+
         If mwScaleRatio <> 0 Then
-            ' The drawing point under the mouse is found with the ratio from the previous wheel
-            ' event. It is then re-anchored at the same pixel through the new ratio, so that point
+            ' The drawing point under the mouse is found with the ratio of the current scale and
+            ' width. It is then re-anchored at the same pixel through the new ratio, so that point
             ' stays fixed under the cursor while zooming.
             cornerCrx = Drawings(CurrentDrawingIndex).DrawScreen.CornerX + e.X * mwScaleRatio
             cornerCry = Drawings(CurrentDrawingIndex).DrawScreen.CornerY + (yo - e.Y * mwScaleRatio)
@@ -400,6 +402,8 @@ Partial Public Class FormMain
         e.Graphics.DrawLine(pen, 0, e.Bounds.Y, e.Bounds.Width, e.Bounds.Y)
 
         gx.Dispose()
+        bmap.Dispose()
+        pen.Dispose()
 
 
     End Sub
@@ -509,7 +513,7 @@ Partial Public Class FormMain
 
                     ext = System.IO.Path.GetExtension(i).ToLower
 
-                    If formats.Contains(ext) Then
+                    If Array.IndexOf(formats.Split("."c), ext.TrimStart("."c)) > 0 Then
                         Using bmap As New Bitmap(i)
                             DropSaveBitmap(bmap, mapx, mapy)
                         End Using
@@ -686,7 +690,7 @@ Bugger:
     End Sub
 
     Private Sub AskIfSaveFirst(ByVal DrawingIndex As Integer, ByVal TheMessage As String, ByVal TheTitle As String, ByRef cancel As Boolean)
-        ' If an exception occurs before cancel is assigned, the caller's value stays as it was.
+        ' If an exception occurs, cancel is set to True.
         Try
 
             Dim rsp As Integer
@@ -718,6 +722,7 @@ Bugger:
 
         Catch ex As Exception
             MsgBox("An Operation Problem Occurred: " & vbLf & vbLf & ex.ToString & vbLf & vbLf, MsgBoxStyle.Critical, "Talrarel Save File?")
+            cancel = True
         End Try
 
     End Sub
