@@ -413,7 +413,7 @@ ReStartSaveAs:
                     GoTo ReStartSaveAs
                 End If
             Next i
-            CheckObjectArraySpace(CurrentDrawingIndex)
+            CheckObjectArraySpace(DrawingIndex)
             WriteDrawing(tempname, DrawingIndex)
             Drawings(DrawingIndex).SaveFlag = False
             ' The slot's name changes only after the write. cancel is False only on this path, and
@@ -456,7 +456,7 @@ ReStartSaveAs:
 
         tickCount = tickCount + 1
         ' The readout refreshes only every few ticks, to keep text updates out of most frames.
-        If tickCount > 20 Then
+        If tickCount >= 20 Then
             tickCount = 0
             tnow = VB.Timer()
             tdiff = tnow - lastFpsTime
