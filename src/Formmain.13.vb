@@ -126,12 +126,14 @@ Partial Public Class FormMain
                     e.Result = 0
                 End If
             Else
+                If BGW_Cancel = False And GiveUpdateMessage Then Throw New WebException("The update server could not be reached.")
                 BGW_Cancel = False
             End If
         Catch ex As Exception
             MessageBox.Show("Problem checking Talrarel Update status. You may not be connected to the Internet." & vbCr & vbCr & ex.Message &
                             vbCr & vbCr & "To disable update checking, use menu item OPTIONS - PREFERENCES - PROGRAM SETUP tab.",
                                 "Talrarel Update", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            GiveUpdateMessage = False
             Exit Sub
         End Try
     End Sub
@@ -183,6 +185,7 @@ Partial Public Class FormMain
         If thisRunrailPlayers = 2 Then      'Rail2Server - Only step number2 engineer
             eng1b.FreeCars = Drawings(RunrailDrawingIndex).FreeCars
             eng1b.Switches = Drawings(RunrailDrawingIndex).Switches
+            eng1b.Trains = Drawings(RunrailDrawingIndex).Trains
             eng1b.Trains(CurrentTrainIndex) = Drawings(RunrailDrawingIndex).Trains(CurrentTrainIndex)
             eng1b.thetime = DateAndTime.Timer
             eng1b.chattext = ""
@@ -196,7 +199,7 @@ Partial Public Class FormMain
                 Dim j As Integer
                 For j = 1 To UBound(thatengineer.FreeCars)
                     If RunrailEngineestrains2(i).FreeCars(j).carx1 <> thatengineer.FreeCars(j).carx1 Or
-                                Drawings(RunrailDrawingIndex).FreeCars(j).cary1 <> thatengineer.FreeCars(j).cary1 Then eng1b.FreeCars(j) = thatengineer.FreeCars(j)
+                                RunrailEngineestrains2(i).FreeCars(j).cary1 <> thatengineer.FreeCars(j).cary1 Then eng1b.FreeCars(j) = thatengineer.FreeCars(j)
                 Next j
                 For j = 1 To UBound(thatengineer.Switches)
                     If RunrailEngineestrains2(i).Switches(j).direction <> thatengineer.Switches(j).direction Then eng1b.Switches(j) = thatengineer.Switches(j)
@@ -204,9 +207,9 @@ Partial Public Class FormMain
                 eng1b.Trains(i) = thatengineer.Trains(i)
                 RunrailEngineestrains2(i) = thatengineer
             Next i
-            Dim stream As New FileStream(RunrailSourcePath & "runrailmaster.dat", FileMode.Create)
+            Dim stream As New FileStream(RunrailSourcePath & "\runrailmaster.dat", FileMode.Create)
             stream.Close()
-            My.Computer.Network.UploadFile(RunrailSourcePath & "runrailmaster.dat", RunrailServerPath & "runrailmaster.dat", RRusername, RRpassword)
+            My.Computer.Network.UploadFile(RunrailSourcePath & "\runrailmaster.dat", RunrailServerPath & "\runrailmaster.dat", RRusername, RRpassword)
             Drawings(RunrailDrawingIndex).FreeCars = eng1b.FreeCars
             Drawings(RunrailDrawingIndex).Switches = eng1b.Switches
             Drawings(RunrailDrawingIndex).Trains = eng1b.Trains
@@ -218,8 +221,8 @@ Partial Public Class FormMain
 
             'Download latest version of master
             Dim RunrailServerPath0 As String = RunrailServerPath & "\runrailmaster.dat"
-            My.Computer.Network.DownloadFile(RunrailServerPath0, RunrailSourcePath & "runrailmaster.dat", RRusername, RRpassword)
-            Dim stream0 As New FileStream(RunrailSourcePath & "runrailmaster.dat", FileMode.Open, FileAccess.Read)
+            My.Computer.Network.DownloadFile(RunrailServerPath0, RunrailSourcePath & "\runrailmaster.dat", RRusername, RRpassword)
+            Dim stream0 As New FileStream(RunrailSourcePath & "\runrailmaster.dat", FileMode.Open, FileAccess.Read)
             stream0.Close()
 
             Dim j As Integer
@@ -240,9 +243,9 @@ Partial Public Class FormMain
             Dim RunrailServerFile As String = RunrailServerPath & "\engineer" & i.ToString & ".dat"
             My.Computer.Network.UploadFile(RunrailPath, RunrailServerFile, RRusername, RRpassword)
             eng1a = eng1b
-            Drawings(RunrailDrawingIndex).FreeCars = eng1b.FreeCars   'Put changes back thisdrawing
-            Drawings(RunrailDrawingIndex).Switches = eng1b.Switches
-            Drawings(RunrailDrawingIndex).Trains = eng1b.Trains
+            Drawings(RunrailDrawingIndex).FreeCars = thatengineer.FreeCars   'Put changes back thisdrawing
+            Drawings(RunrailDrawingIndex).Switches = thatengineer.Switches
+            Drawings(RunrailDrawingIndex).Trains = thatengineer.Trains
         End If
     End Sub
 
