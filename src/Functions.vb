@@ -168,6 +168,7 @@ Module Functions
 					tSingle3 = 0.000001
 				End If
 				
+				tSingle = TheValue
 				If tSingle < tSingle3 Then
 					tSingle = tSingle3
 					MessageBox.Show("Minimum at this Scale: " & tSingle.ToString)
