@@ -398,6 +398,7 @@ Module FunctionsDraw
     Sub SaveDrawingBackground(ByVal w As Integer, ByVal h As Integer, ByRef thisBufferGraphics As System.Drawing.Graphics, ByRef thisBufferBitmap As Bitmap)
         If onerrflag Then On Error Resume Next
         Dim workspace As System.Drawing.Bitmap = New Bitmap(w, h)
+        If thisBufferGraphics IsNot Nothing Then thisBufferGraphics.Dispose()
         thisBufferGraphics = Graphics.FromImage(CType(workspace, Image))
         If thisBufferBitmap IsNot Nothing Then
             thisBufferGraphics.DrawImage(thisBufferBitmap, 0, 0)
@@ -1767,12 +1768,15 @@ nextobj1:
                                     End If
                                 Case 2, 3
                                     If tempnextobjecttype = 3 Then
+                                        Dim swapx As Single = r2.x1
+                                        Dim swapy As Single = r2.y1
+                                        Dim swapz As Single = r2.z1
                                         r2.x1 = r2.x2
                                         r2.y1 = r2.y2
                                         r2.z1 = r2.z2
-                                        r2.x2 = r2.x1
-                                        r2.y2 = r2.y1
-                                        r2.z2 = r2.z1
+                                        r2.x2 = swapx
+                                        r2.y2 = swapy
+                                        r2.z2 = swapz
                                     End If
                                     If Math.Abs(r2.x1 - tempxpxc) < predictlength And Math.Abs(r2.y1 - temypxc) < predictlength Then
                                         pxfa = temxpxc
@@ -1953,6 +1957,7 @@ nextobj1:
         ' The 0.00001 added before rounding to hundredths pushes a value sitting on a
         ' half-hundredth up, rather than to the even neighbour that CInt would pick.
         temps = CInt((Station - Fix(Station) + 0.00001) * 100)
+        If temps >= 100 Then Return StringStation(Fix(Station) + 1)
         Select Case temps
             Case Is < 1
                 tempstring1 = "00"
@@ -2046,9 +2051,13 @@ nextobj1:
 
             If Talrarel.Multiview Then
                 sideleft_BufferGraphics.Clear(Color.FromArgb(Talrarel.BackgroundColor))
-                CopyDrawingBackground(FormMain.PictureBoxSideLeft.CreateGraphics, m_BufferBitmap)
+                Using gLeft As System.Drawing.Graphics = FormMain.PictureBoxSideLeft.CreateGraphics
+                    CopyDrawingBackground(gLeft, m_BufferBitmap)
+                End Using
                 sideright_BufferGraphics.Clear(Color.FromArgb(Talrarel.BackgroundColor))
-                CopyDrawingBackground(FormMain.PictureBoxSideRight.CreateGraphics, m_BufferBitmap)
+                Using gRight As System.Drawing.Graphics = FormMain.PictureBoxSideRight.CreateGraphics
+                    CopyDrawingBackground(gRight, m_BufferBitmap)
+                End Using
             End If
         End Using
     End Sub
@@ -2085,11 +2094,11 @@ nextobj1:
         thepen = New Pen(Color.Black, 10)
         Try
             If leftright = 0 Then
-                g1.DrawLine(New Pen(Color.Gray), leftoffset, e.Bounds.Y, leftoffset, e.Bounds.Y + e.Bounds.Height)
+                g1.DrawLine(Pens.Gray, leftoffset, e.Bounds.Y, leftoffset, e.Bounds.Y + e.Bounds.Height)
                 thepen.SetLineCap(CType(thisCapIndex, LineCap), LineCap.Flat, DashCap.Flat)
                 g1.DrawLine(thepen, leftoffset, e.Bounds.Y + CInt(e.Bounds.Height / 2), CInt(0.7 * e.Bounds.Width), e.Bounds.Y + CInt(e.Bounds.Height / 2))
             Else
-                g1.DrawLine(New Pen(Color.Gray), e.Bounds.Width - leftoffset, e.Bounds.Y, e.Bounds.Width - leftoffset, e.Bounds.Y + e.Bounds.Height)
+                g1.DrawLine(Pens.Gray, e.Bounds.Width - leftoffset, e.Bounds.Y, e.Bounds.Width - leftoffset, e.Bounds.Y + e.Bounds.Height)
                 thepen.SetLineCap(LineCap.Flat, CType(thisCapIndex, LineCap), DashCap.Flat)
                 g1.DrawLine(thepen, CInt(0.3 * e.Bounds.Width), e.Bounds.Y + CInt(e.Bounds.Height / 2), e.Bounds.Width - leftoffset, e.Bounds.Y + CInt(e.Bounds.Height / 2))
             End If
