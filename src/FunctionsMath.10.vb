@@ -51,7 +51,7 @@ Partial Module FunctionsMath
         ' (10,0) with radii 6 and 8 give BC = (100+36-64)/120 = 0.6, and the meeting points (3.6,
         ' ±4.8) lie 6*0.6 along and 6*0.8 across the center line. Rounding can push |BC| past 1;
         ' the clamp keeps the Sqrt below from a negative argument.
-        If System.Math.Abs(BC) >= 1.0! Then BC = 1.0!
+        If System.Math.Abs(BC) >= 1.0! Then BC = System.Math.Sign(BC) * 1.0!
         ' CosC holds sqrt(1-BC²)/BC, which is 0.8/0.6 ≈ 1.333 in the example above. With BC = 0
         ' the floating-point division yields Infinity rather than raising an error.
         CosC = System.Math.Sqrt(1 - BC * BC) / BC
@@ -59,11 +59,11 @@ Partial Module FunctionsMath
         InterseptX1 = radx1 + rad1 * System.Math.Cos(A + AngleCBD)
         InterseptY1 = rady1 + rad1 * System.Math.Sin((A + AngleCBD))
         ' Near ±1 the two points merge into one on the center line, rad1 from center 1, on the
-        ' side toward center 2 by default.
+        ' side toward center 2 when BC is positive and away from it when BC is negative.
         If System.Math.Abs(BC) > 0.999999 Then
             condition = 1
-            InterseptX1 = radx1 + rad1 * System.Math.Cos(A)
-            InterseptY1 = rady1 + rad1 * System.Math.Sin((A))
+            InterseptX1 = radx1 + rad1 * System.Math.Sign(BC) * System.Math.Cos(A)
+            InterseptY1 = rady1 + rad1 * System.Math.Sign(BC) * System.Math.Sin((A))
             ' A candidate whose x lies more than rad2 from center 2 cannot be on circle 2, so the
             ' point on the far side of center 1 is taken instead.
             If System.Math.Abs(InterseptX1 - radx2) > rad2 Then InterseptX1 = radx1 - (rad1 * System.Math.Cos(A)) : InterseptY1 = rady1 - (rad1 * System.Math.Sin((A)))
@@ -383,7 +383,7 @@ Partial Module FunctionsMath
 
         ' Builds an arc of radius r from (px1, py1) to (px2, py2). (cx, cy) is used twice: it
         ' orders the endpoints by the same cross-product test as Arc3Points, and it decides
-        ' between the two possible centers.
+        ' between the two possible centers: the one whose circle passes nearer it.
         Dim dist As Single
 
         If (px2 - px1) * (cy - py1) - (py2 - py1) * (cx - px1) < 0.0! Then
@@ -413,10 +413,10 @@ Partial Module FunctionsMath
         y2 = my - System.Math.Sqrt(System.Math.Pow(r, 2) - System.Math.Pow((dist / 2), 2)) * (px2 - px1) / dist
         dx = cx - x1
         dy = cy - y1
-        d1 = System.Math.Sqrt(System.Math.Pow(dx, 2)) + System.Math.Pow(dy, 2)
+        d1 = System.Math.Abs(System.Math.Sqrt(System.Math.Pow(dx, 2) + System.Math.Pow(dy, 2)) - r)
         dx = cx - x2
         dy = cy - y2
-        d2 = System.Math.Sqrt(System.Math.Pow(dx, 2)) + System.Math.Pow(dy, 2) - r
+        d2 = System.Math.Abs(System.Math.Sqrt(System.Math.Pow(dx, 2) + System.Math.Pow(dy, 2)) - r)
 
         ' The first candidate wins ties.
         If d1 > d2 Then
@@ -513,7 +513,7 @@ Partial Module FunctionsMath
         ' sign included, so -100000 also takes the plain-number branch.
         If CStr(CLng(length)).Length > 6 Then
 
-            If length > 9999999.0# Then length = 99999999.0#
+            If length > 9999999.0# Then length = 9999999.0#
             MakeFraction64 = StrgNum(length)
         Else
             ' Works in 64ths of an inch (768 per foot) on the absolute value; Math.Round sends
