@@ -173,14 +173,14 @@ Partial Module FunctionsMath
                 ' else is X/Y.
                 Select Case MouseDownViewType
                     Case 1
-                        distance1 = Abs(Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).x1 - ThisFindMouseDownX) ^ 2 + Abs(Drawings(DrawingIndex).ObjectArray(FoundObjectRow).z1 - ThisFindMouseDownZ) ^ 2
-                        distance2 = CheckZero(Abs(Drawings(DrawingIndex).ObjectArray(FoundObjectRow).x2 - ThisFindMouseDownX) ^ 2 + Abs(Drawings(DrawingIndex).ObjectArray(FoundObjectRow).z2 - ThisFindMouseDownZ) ^ 2)
+                        distance1 = Abs(Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).x1 - ThisFindMouseDownX) ^ 2 + Abs(Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).z1 - ThisFindMouseDownZ) ^ 2
+                        distance2 = CheckZero(Abs(Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).x2 - ThisFindMouseDownX) ^ 2 + Abs(Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).z2 - ThisFindMouseDownZ) ^ 2)
                     Case 2
-                        distance1 = Abs(Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).y1 - ThisFindMouseDownY) ^ 2 + Abs(Drawings(DrawingIndex).ObjectArray(FoundObjectRow).z1 - ThisFindMouseDownZ) ^ 2
-                        distance2 = CheckZero(Abs(Drawings(DrawingIndex).ObjectArray(FoundObjectRow).y2 - ThisFindMouseDownY) ^ 2 + Abs(Drawings(DrawingIndex).ObjectArray(FoundObjectRow).z2 - ThisFindMouseDownZ) ^ 2)
+                        distance1 = Abs(Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).y1 - ThisFindMouseDownY) ^ 2 + Abs(Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).z1 - ThisFindMouseDownZ) ^ 2
+                        distance2 = CheckZero(Abs(Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).y2 - ThisFindMouseDownY) ^ 2 + Abs(Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).z2 - ThisFindMouseDownZ) ^ 2)
                     Case Else
-                        distance1 = Abs(Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).x1 - ThisFindMouseDownX) ^ 2 + Abs(Drawings(DrawingIndex).ObjectArray(FoundObjectRow).y1 - ThisFindMouseDownY) ^ 2
-                        distance2 = Abs(Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).x2 - ThisFindMouseDownX) ^ 2 + Abs(Drawings(DrawingIndex).ObjectArray(FoundObjectRow).y2 - ThisFindMouseDownY) ^ 2
+                        distance1 = Abs(Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).x1 - ThisFindMouseDownX) ^ 2 + Abs(Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).y1 - ThisFindMouseDownY) ^ 2
+                        distance2 = Abs(Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).x2 - ThisFindMouseDownX) ^ 2 + Abs(Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).y2 - ThisFindMouseDownY) ^ 2
                 End Select
                 ' On a tie this keeps end 1.
                 If distance1 > distance2 Then
@@ -193,8 +193,8 @@ Partial Module FunctionsMath
                     fz = Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).z1
                 End If
             Case 2
-                distance1 = (Drawings(DrawingIndex).ObjectArray(FoundObjectRow).x1 - ThisFindMouseDownX) ^ 2 + (Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).y1 - ThisFindMouseDownY) ^ 2
-                distance2 = (Drawings(DrawingIndex).ObjectArray(FoundObjectRow).x2 - ThisFindMouseDownX) ^ 2 + (Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).y2 - ThisFindMouseDownY) ^ 2
+                distance1 = (Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).x1 - ThisFindMouseDownX) ^ 2 + (Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).y1 - ThisFindMouseDownY) ^ 2
+                distance2 = (Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).x2 - ThisFindMouseDownX) ^ 2 + (Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).y2 - ThisFindMouseDownY) ^ 2
                 ' On a tie this keeps end 2.
                 If distance1 < distance2 Then
                     fx = Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).x1
@@ -208,8 +208,8 @@ Partial Module FunctionsMath
             Case 3
                 ' Uses the sum of the x and y gaps, not squared distance. On a tie the point goes
                 ' to end 2.
-                delta1 = Abs(ThisFindMouseDownX - Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).x1) + Abs(ThisFindMouseDownY - Drawings(DrawingIndex).ObjectArray(FoundObjectRow).y1)
-                delta2 = Abs(ThisFindMouseDownX - Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).x2) + Abs(ThisFindMouseDownY - Drawings(DrawingIndex).ObjectArray(FoundObjectRow).y2)
+                delta1 = Abs(ThisFindMouseDownX - Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).x1) + Abs(ThisFindMouseDownY - Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).y1)
+                delta2 = Abs(ThisFindMouseDownX - Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).x2) + Abs(ThisFindMouseDownY - Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).y2)
                 If delta1 < delta2 Then
                     fx = Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).x1
                     fy = Drawings(DrawingIndex).ObjectArray(ThisFoundObjectRow).y1
@@ -547,7 +547,9 @@ Partial Module FunctionsMath
 
         lnglen = Len(strMtext)
         flFontSize = TheDim.FontSize
-        TextSize = g.MeasureString(strMtext, New Font(TheDim.FontName, TheDim.FontSize))
+        Dim dimFont As New Font(TheDim.FontName, TheDim.FontSize)
+        TextSize = g.MeasureString(strMtext, dimFont)
+        dimFont.Dispose()
 
 
         ' Estimates the label length in drawing units by scaling the font size by the measured
@@ -618,7 +620,7 @@ Partial Module FunctionsMath
                         dx = 0
                     End If
                 End If
-                thistextx1 = TheDim.x3 + db + dx * flTextLgth
+                thistextx1 = TheDim.x3 + dy + dx * flTextLgth
                 thistexty1 = TheDim.y3 + tLen * flFontSize
         End Select
     End Sub
@@ -656,7 +658,7 @@ Partial Module FunctionsMath
         dwgType = 7
 
         ' The label position comes back in TheText.x1/y1, which CalcTextRect reads below.
-        CalcDimensionCoords(g, DrawingIndex, Drawings(globals.CurrentDrawingIndex).ObjectArray(ObjRow), ax1, ay1, ax2, ay2, bx1, by1, bx2, by2, cx1, cy1, cx2, cy2, TheText.x1, TheText.y1)
+        CalcDimensionCoords(g, DrawingIndex, Drawings(DrawingIndex).ObjectArray(ObjRow), ax1, ay1, ax2, ay2, bx1, by1, bx2, by2, cx1, cy1, cx2, cy2, TheText.x1, TheText.y1)
 
         ' The three lines must be measured before CalcTextRect reuses ax1..ay2 for the label box.
         CalcLineDistance(DrawingIndex, ObjRow, 1, pX, pY, ax1, ay1, ax2, ay2, MinDistance, MinObjRow, MinObjectType)
