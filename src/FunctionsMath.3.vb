@@ -250,10 +250,12 @@ Partial Module FunctionsMath
                     Case 1
                         ' Option 1 applies the 2D coefficients and also scales z about level gg by
                         ' zz: z' = gg + (z - gg) * zz. With gg = 10, zz = 2 and z = 15, z' = 20.
+                        x1temp = thisobject.x1
                         thisobject.x1 = thisobject.x1 * aa + thisobject.y1 * cc + ee
-                        thisobject.y1 = thisobject.x1 * bb + thisobject.y1 * dd + ff
+                        thisobject.y1 = x1temp * bb + thisobject.y1 * dd + ff
+                        x1temp = thisobject.x2
                         thisobject.x2 = thisobject.x2 * aa + thisobject.y2 * cc + ee
-                        thisobject.y2 = thisobject.x2 * bb + thisobject.y2 * dd + ff
+                        thisobject.y2 = x1temp * bb + thisobject.y2 * dd + ff
                         thisobject.z1 = gg + (thisobject.z1 - gg) * zz
                         thisobject.z2 = gg + (thisobject.z2 - gg) * zz
                     ' Options 3 and 4 ignore the aa..dd coefficients and rotate each point by
@@ -262,10 +264,12 @@ Partial Module FunctionsMath
                         CalcMatrix2(cmbeta, ee, ff, thisobject.x1, thisobject.y1)
                         CalcMatrix2(cmbeta, ee, ff, thisobject.x2, thisobject.y2)
                     Case Else
+                        x1temp = thisobject.x1
                         thisobject.x1 = thisobject.x1 * aa + thisobject.y1 * cc + ee
-                        thisobject.y1 = thisobject.x1 * bb + thisobject.y1 * dd + ff
+                        thisobject.y1 = x1temp * bb + thisobject.y1 * dd + ff
+                        x1temp = thisobject.x2
                         thisobject.x2 = thisobject.x2 * aa + thisobject.y2 * cc + ee
-                        thisobject.y2 = thisobject.x2 * bb + thisobject.y2 * dd + ff
+                        thisobject.y2 = x1temp * bb + thisobject.y2 * dd + ff
                 End Select
 
                 ' Lines are kept with x1 <= x2 after any transform. z is swapped with x and y so
@@ -281,8 +285,9 @@ Partial Module FunctionsMath
                 '*******************************************************************************
                 Select Case cmoption
                     Case 1
+                        x1temp = thisobject.x3
                         thisobject.x3 = thisobject.x3 * aa + thisobject.y3 * cc + ee
-                        thisobject.y3 = thisobject.x3 * bb + thisobject.y3 * dd + ff
+                        thisobject.y3 = x1temp * bb + thisobject.y3 * dd + ff
 
                         ' A full circle is marked by betapc = 0 and betapt = 6.2831855F (2*pi as a
                         ' Single). The test is an exact float compare, so a full circle must store
@@ -295,10 +300,12 @@ Partial Module FunctionsMath
                             thisobject.x1 = thisobject.x2
                             thisobject.y1 = thisobject.y2
                         Else
+                            x1temp = thisobject.x1
                             thisobject.x1 = thisobject.x1 * aa + thisobject.y1 * cc + ee
-                            thisobject.y1 = thisobject.x1 * bb + thisobject.y1 * dd + ff
+                            thisobject.y1 = x1temp * bb + thisobject.y1 * dd + ff
+                            x1temp = thisobject.x2
                             thisobject.x2 = thisobject.x2 * aa + thisobject.y2 * cc + ee
-                            thisobject.y2 = thisobject.x2 * bb + thisobject.y2 * dd + ff
+                            thisobject.y2 = x1temp * bb + thisobject.y2 * dd + ff
 
                             'Need to rotate the arc independently of rotating the whole circle
                             'so that the beta angles still face the way they're meant to
@@ -363,8 +370,9 @@ Partial Module FunctionsMath
                         '************************************************************
 
                     Case Else
+                        x1temp = thisobject.x3
                         thisobject.x3 = thisobject.x3 * aa + thisobject.y3 * cc + ee
-                        thisobject.y3 = thisobject.x3 * bb + thisobject.y3 * dd + ff
+                        thisobject.y3 = x1temp * bb + thisobject.y3 * dd + ff
 
                         If ((thisobject.betapc = 0) And (thisobject.betapt = 6.2831855F)) Then
                             'Coincident point - special case, do not calculate
@@ -373,10 +381,12 @@ Partial Module FunctionsMath
                             thisobject.x1 = thisobject.x2
                             thisobject.y1 = thisobject.y2
                         Else
+                            x1temp = thisobject.x1
                             thisobject.x1 = thisobject.x1 * aa + thisobject.y1 * cc + ee
-                            thisobject.y1 = thisobject.x1 * bb + thisobject.y1 * dd + ff
+                            thisobject.y1 = x1temp * bb + thisobject.y1 * dd + ff
+                            x1temp = thisobject.x2
                             thisobject.x2 = thisobject.x2 * aa + thisobject.y2 * cc + ee
-                            thisobject.y2 = thisobject.x2 * bb + thisobject.y2 * dd + ff
+                            thisobject.y2 = x1temp * bb + thisobject.y2 * dd + ff
                         End If
 
                         ' Options 2 and 5 reverse the arc's ends, including z, before the angles
@@ -405,10 +415,12 @@ Partial Module FunctionsMath
                 '*******************************************************************************
                 Select Case cmoption
                     Case 1
+                        x1temp = thisobject.x2
                         thisobject.x2 = thisobject.x2 * aa + thisobject.y2 * cc + ee
-                        thisobject.y2 = thisobject.x2 * bb + thisobject.y2 * dd + ff
+                        thisobject.y2 = x1temp * bb + thisobject.y2 * dd + ff
+                        x1temp = thisobject.x1
                         thisobject.x1 = thisobject.x1 * aa + thisobject.y1 * cc + ee
-                        thisobject.y1 = thisobject.x1 * bb + thisobject.y1 * dd + ff
+                        thisobject.y1 = x1temp * bb + thisobject.y1 * dd + ff
                         ' x3 of a 2D polyline gets only the x scale, with no offset or shear.
                         thisobject.x3 = thisobject.x3 * aa
                         thisobject.z2 = gg + (thisobject.z2 - gg) * zz
@@ -426,10 +438,12 @@ Partial Module FunctionsMath
                         thisobject.z3 = x1temp
 
                     Case Else
+                        x1temp = thisobject.x2
                         thisobject.x2 = thisobject.x2 * aa + thisobject.y2 * cc + ee
-                        thisobject.y2 = thisobject.x2 * bb + thisobject.y2 * dd + ff
+                        thisobject.y2 = x1temp * bb + thisobject.y2 * dd + ff
+                        x1temp = thisobject.x1
                         thisobject.x1 = thisobject.x1 * aa + thisobject.y1 * cc + ee
-                        thisobject.y1 = thisobject.x1 * bb + thisobject.y1 * dd + ff
+                        thisobject.y1 = x1temp * bb + thisobject.y1 * dd + ff
 
                         If (cmoption = 2) Or (cmoption = 3) Or (cmoption = 5) Or (cmoption = 6) Then
                             Select Case cmoption
@@ -465,8 +479,9 @@ Partial Module FunctionsMath
                             thisobject.Rotation = thisobject.Rotation + 360
                         End If
                     Case Else
+                        x1temp = thisobject.x1
                         thisobject.x1 = thisobject.x1 * aa + thisobject.y1 * cc + ee
-                        thisobject.y1 = thisobject.x1 * bb + thisobject.y1 * dd + ff
+                        thisobject.y1 = x1temp * bb + thisobject.y1 * dd + ff
                         thisobject.z1 = gg + (thisobject.z1 - gg) * zz
                         thisobject.radius = thisobject.radius * aa
                 End Select
@@ -486,8 +501,9 @@ Partial Module FunctionsMath
                             thisobject.Rotation = thisobject.Rotation + 360
                         End If
                     Case Else
+                        x1temp = thisobject.x1
                         thisobject.x1 = thisobject.x1 * aa + thisobject.y1 * cc + ee
-                        thisobject.y1 = thisobject.x1 * bb + thisobject.y1 * dd + ff
+                        thisobject.y1 = x1temp * bb + thisobject.y1 * dd + ff
                         ' Font size follows aa only for option 1. Other non-rotating options move
                         ' the text without resizing it.
                         If (cmoption = 1) Then thisobject.FontSize = thisobject.FontSize * aa
@@ -499,12 +515,15 @@ Partial Module FunctionsMath
 
                 Select Case cmoption
                     Case 1
+                        x1temp = thisobject.x1
                         thisobject.x1 = thisobject.x1 * aa + thisobject.y1 * cc + ee
-                        thisobject.y1 = thisobject.x1 * bb + thisobject.y1 * dd + ff
+                        thisobject.y1 = x1temp * bb + thisobject.y1 * dd + ff
+                        x1temp = thisobject.x2
                         thisobject.x2 = thisobject.x2 * aa + thisobject.y2 * cc + ee
-                        thisobject.y2 = thisobject.x2 * bb + thisobject.y2 * dd + ff
+                        thisobject.y2 = x1temp * bb + thisobject.y2 * dd + ff
+                        x1temp = thisobject.x3
                         thisobject.x3 = thisobject.x3 * aa + thisobject.y3 * cc + ee
-                        thisobject.y3 = thisobject.x3 * bb + thisobject.y3 * dd + ff
+                        thisobject.y3 = x1temp * bb + thisobject.y3 * dd + ff
                         thisobject.z1 = gg + (thisobject.z1 - gg) * zz
                         thisobject.z2 = gg + (thisobject.z2 - gg) * zz
                     Case 3, 4
@@ -513,12 +532,15 @@ Partial Module FunctionsMath
                         CalcMatrix2(cmbeta, ee, ff, thisobject.x3, thisobject.y3)
 
                     Case Else
+                        x1temp = thisobject.x1
                         thisobject.x1 = thisobject.x1 * aa + thisobject.y1 * cc + ee
-                        thisobject.y1 = thisobject.x1 * bb + thisobject.y1 * dd + ff
+                        thisobject.y1 = x1temp * bb + thisobject.y1 * dd + ff
+                        x1temp = thisobject.x2
                         thisobject.x2 = thisobject.x2 * aa + thisobject.y2 * cc + ee
-                        thisobject.y2 = thisobject.x2 * bb + thisobject.y2 * dd + ff
+                        thisobject.y2 = x1temp * bb + thisobject.y2 * dd + ff
+                        x1temp = thisobject.x3
                         thisobject.x3 = thisobject.x3 * aa + thisobject.y3 * cc + ee
-                        thisobject.y3 = thisobject.x3 * bb + thisobject.y3 * dd + ff
+                        thisobject.y3 = x1temp * bb + thisobject.y3 * dd + ff
                 End Select
 
                 If (thisobject.x1 > thisobject.x2) Then
@@ -533,16 +555,20 @@ Partial Module FunctionsMath
 
                 Select Case cmoption
                     Case 1
+                        x1temp = thisobject.x1
                         thisobject.x1 = thisobject.x1 * aa + thisobject.y1 * cc + ee
-                        thisobject.y1 = thisobject.x1 * bb + thisobject.y1 * dd + ff
+                        thisobject.y1 = x1temp * bb + thisobject.y1 * dd + ff
+                        x1temp = thisobject.x2
                         thisobject.x2 = thisobject.x2 * aa + thisobject.y2 * cc + ee
-                        thisobject.y2 = thisobject.x2 * bb + thisobject.y2 * dd + ff
+                        thisobject.y2 = x1temp * bb + thisobject.y2 * dd + ff
+                        x1temp = thisobject.x3
                         thisobject.x3 = thisobject.x3 * aa + thisobject.y3 * cc + ee
-                        thisobject.y3 = thisobject.x3 * bb + thisobject.y3 * dd + ff
+                        thisobject.y3 = x1temp * bb + thisobject.y3 * dd + ff
                         ' For beams, betapc and betapt are transformed as an extra x,y point, not
                         ' as angles. Radius is scaled as a z value about gg.
+                        x1temp = thisobject.betapc
                         thisobject.betapc = thisobject.betapc * aa + thisobject.betapt * cc + ee
-                        thisobject.betapt = thisobject.betapc * bb + thisobject.betapt * dd + ff
+                        thisobject.betapt = x1temp * bb + thisobject.betapt * dd + ff
                         thisobject.z1 = gg + (thisobject.z1 - gg) * zz
                         thisobject.z2 = gg + (thisobject.z2 - gg) * zz
                         thisobject.z3 = gg + (thisobject.z3 - gg) * zz
@@ -554,14 +580,18 @@ Partial Module FunctionsMath
                         CalcMatrix2(cmbeta, ee, ff, thisobject.betapc, thisobject.betapt)
 
                     Case Else
+                        x1temp = thisobject.x1
                         thisobject.x1 = thisobject.x1 * aa + thisobject.y1 * cc + ee
-                        thisobject.y1 = thisobject.x1 * bb + thisobject.y1 * dd + ff
+                        thisobject.y1 = x1temp * bb + thisobject.y1 * dd + ff
+                        x1temp = thisobject.x2
                         thisobject.x2 = thisobject.x2 * aa + thisobject.y2 * cc + ee
-                        thisobject.y2 = thisobject.x2 * bb + thisobject.y2 * dd + ff
+                        thisobject.y2 = x1temp * bb + thisobject.y2 * dd + ff
+                        x1temp = thisobject.x3
                         thisobject.x3 = thisobject.x3 * aa + thisobject.y3 * cc + ee
-                        thisobject.y3 = thisobject.x3 * bb + thisobject.y3 * dd + ff
+                        thisobject.y3 = x1temp * bb + thisobject.y3 * dd + ff
+                        x1temp = thisobject.betapc
                         thisobject.betapc = thisobject.betapc * aa + thisobject.betapt * cc + ee
-                        thisobject.betapt = thisobject.betapc * bb + thisobject.betapt * dd + ff
+                        thisobject.betapt = x1temp * bb + thisobject.betapt * dd + ff
                 End Select
 
                 '*******************************************************************************
@@ -718,6 +748,7 @@ Partial Module FunctionsMath
         TextSize = New System.Drawing.SizeF(TextSize.Width / TextLayoutScale, TextSize.Height / TextLayoutScale)
         thisGraphics.Dispose()
         thisFont.Dispose()
+        thisFontFamily.Dispose()
 
         ' The height covers every line: the measured height times LineCount, scaled by 0.8 like
         ' the width.
