@@ -321,8 +321,8 @@ Partial Module FunctionsMath
     Public Sub PointOnCircle(ByVal thisCursorX As Single, ByVal thisCursorY As Single, ByVal radius As Single, ByVal rx As Single, ByVal ry As Single, ByRef thisX As Single, ByRef thisY As Single)
         Dim dx, dy As Single
         Dim S As Single
-        dx = CursorX - rx
-        dy = CursorY - ry
+        dx = thisCursorX - rx
+        dy = thisCursorY - ry
         ' S is zero when the point is the centre. Example: centre (0,0), radius 5, point (6,8)
         ' gives S = 10 and a result of (3,4).
         S = Math.Sqrt((dx * dx) + (dy * dy))
@@ -526,7 +526,7 @@ Partial Module FunctionsMath
         ' through CalcCircleDelta. The height follows the fraction FIC / Radi.
         Radi = thisobject.betapt
         CalcCircleDelta(thisobject.betapc, Radi)
-        DZ = thisobject.z1 - thisobject.z2
+        DZ = thisobject.z2 - thisobject.z1
         FIC = TANFI
         CalcCircleDelta(thisobject.betapc, FIC)
         ThisPz1 = (thisobject.z1 + (DZ * FIC / CheckZero(Radi)))
