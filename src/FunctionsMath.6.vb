@@ -107,7 +107,7 @@ Partial Friend Module FunctionsMath
                 ' Otherwise the angle step is spacing over radius: spacing 5 at radius 100 gives
                 ' 0.05.
                 If spacing / thisobject.radius > Abs(endpt - startpt) Then
-                    a = bsign * (endpt - startpt)
+                    a = bsign * Abs(endpt - startpt)
                 Else
                     a = bsign * spacing / thisobject.radius
                 End If
@@ -267,8 +267,8 @@ Partial Friend Module FunctionsMath
                 incr += 1
                 ReDim Preserve polygondata(incr)
 
-                Dim ca(2, 2) As Object
-                CalcObjectSegments(thisobject, Offset, ca(2, 2), 0, 0)
+                Dim ca(2, 2) As Single
+                CalcObjectSegments(thisobject, Offset, ca, 0, 0)
 
                 Dim mxo As Single
                 Dim myo As Single
