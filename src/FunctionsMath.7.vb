@@ -596,7 +596,7 @@ Partial Module FunctionsMath
         ' end, z2.
         If thisaccumangle > 0 Then
 
-            o4.z1 = thisarcequation.arc.z1 + (thisarcequation.grade * TotalSubtense * thisarcequation.arc.radius)
+            o4.z1 = thisarcequation.arc.z1 - (thisarcequation.grade * TotalSubtense * thisarcequation.arc.radius)
             o4.z2 = thisarcequation.arc.z1
         Else
             o4.z1 = thisarcequation.arc.z1
