@@ -296,7 +296,7 @@ Partial Module FunctionsMath
             x3 = CursorX - H2 * Math.Cos(alfa0 - Pi / 2)
             y3 = CursorY - H2 * Math.Sin(alfa0 - Pi / 2)
             If alfa0 = Pi / 2 Then
-                x3 = x4 + System.Math.Sign(A2) * (x1 - x4)
+                x3 = x1
                 y3 = CursorY
             End If
             If clv = True Then
@@ -305,8 +305,8 @@ Partial Module FunctionsMath
                 radius = Math.Abs(A2 / 2)
             End If
 
-            NewArc.x3 = x3 + Math.Abs(A2 / 2) * Math.Cos(alfa0 - Pi / 2)
-            NewArc.y3 = y3 + Math.Abs(A2 / 2) * Math.Sin(alfa0 - Pi / 2)
+            NewArc.x3 = x3 + (A2 / 2) * Math.Cos(alfa0 - Pi / 2)
+            NewArc.y3 = y3 + (A2 / 2) * Math.Sin(alfa0 - Pi / 2)
 
         Else
 
@@ -588,7 +588,7 @@ Partial Module FunctionsMath
         'test if lines are co-linear or radius is 0
         diam = Math.Abs(p1x * p2y - p2x * p1y)
         If diam < 0.00001 Or diam > 999999 Then
-            If diam < 0.000001 Then
+            If Math.Abs(p1y) < 0.000001 Then
                 'line is vertical
                 c2 = x2
                 ' The arc sits at cursor height, centred midway between the x of the two line
