@@ -232,7 +232,7 @@ Partial Module FunctionsMath
         thl1direction = CSng(xl * y4 - yl * x4)
         ' An arc center nearer the line than its radius stops the fit. NewArc.radius has already
         ' been replaced when this exit is taken.
-        If Math.Abs(thl1direction) < tangentdistance Then
+        If Math.Abs(xl * y4 - yl * x4) < tangentdistance Then
             exitflag = True
             Exit Sub
         End If
@@ -304,7 +304,7 @@ Partial Module FunctionsMath
         bamag = Math.Sqrt(linedx * linedx + linedy * linedy)
         If linedx = 0.0# Then
             beta = -HALFPI
-            If pointdy < 0 Then TOMSWAP(tempyL1, tempyarc)
+            If linedy > 0 Then TOMSWAP(tempyL1, tempyarc) : linedy = -linedy
         Else
             beta = Math.Atan(linedy / linedx)
         End If
@@ -370,7 +370,7 @@ Partial Module FunctionsMath
                 newL2 = arcr - arcradius
                 f1 = newL2 * newL2 - tangentx * tangentx
                 If f1 <= 0 Then
-                    newarcradius = PI
+                    newarcradius = 0.0#
                 Else
                     newarcradius = CSng(Math.Sqrt(f1))
                 End If
@@ -602,7 +602,11 @@ Partial Module FunctionsMath
                         GetCirclePoint(NewArc.x2, NewArc.y2, Drawings(CurrentDrawingIndex).ObjectArray(l2rownum), line2x, line2y, line2z)
                     End If
                 Else
-                    GetLinePoint(NewArc.x1, NewArc.y1, Drawings(CurrentDrawingIndex).ObjectArray(l2rownum), line1x, line1y, line1z)
+                    If Drawings(CurrentDrawingIndex).ObjectArray(l2rownum).kc = 1 Then
+                        GetLinePoint(NewArc.x1, NewArc.y1, Drawings(CurrentDrawingIndex).ObjectArray(l2rownum), line1x, line1y, line1z)
+                    Else
+                        GetCirclePoint(NewArc.x1, NewArc.y1, Drawings(CurrentDrawingIndex).ObjectArray(l2rownum), line1x, line1y, line1z)
+                    End If
                     If Drawings(CurrentDrawingIndex).ObjectArray(l1rownum).kc = 1 Then
                         GetLinePoint(NewArc.x2, NewArc.y2, Drawings(CurrentDrawingIndex).ObjectArray(l1rownum), line2x, line2y, line2z)
                     Else
