@@ -486,7 +486,7 @@ Partial Module FunctionsMath
             Call CheckBetweenCircleEnds2(DrawingIndex, pX, pY, ObjRow, criticalflag)
         End If
         If criticalflag = True Then
-            d1 = (FindMouseDownX - Drawings(DrawingIndex).ObjectArray(ObjRow).x3) * (pX - Drawings(DrawingIndex).ObjectArray(ObjRow).x3) + (pY - Drawings(DrawingIndex).ObjectArray(ObjRow).y3) * (pY - Drawings(DrawingIndex).ObjectArray(ObjRow).y3)
+            d1 = (pX - Drawings(DrawingIndex).ObjectArray(ObjRow).x3) * (pX - Drawings(DrawingIndex).ObjectArray(ObjRow).x3) + (pY - Drawings(DrawingIndex).ObjectArray(ObjRow).y3) * (pY - Drawings(DrawingIndex).ObjectArray(ObjRow).y3)
             ' The floor keeps Sqrt off zero. The value that follows is |center distance - radius|,
             ' a plain distance, not squared as in the point and spiral routines.
             If d1 < 0.00001 Then d1 = 0.00001
@@ -706,7 +706,7 @@ Partial Module FunctionsMath
 
                         Case Else
                             d1 = (pX - spx) * (pX - spx) + (pY - spy) * (pY - spy)
-                            If d1 < Drawings(DrawingIndex).ObjectArray(ObjRow).radius Then
+                            If d1 < Drawings(DrawingIndex).ObjectArray(ObjRow).radius And d1 < MinDistance Then
                                 MinDistance = d1
                                 MinObjRow = ObjRow
                                 MinObjectType = 4
@@ -879,7 +879,7 @@ Partial Module FunctionsMath
                             Next
                         Case Else
                             d1 = (dMousex - dPx) * (dMousex - dPx) + (dMousey - dPy) * (dMousey - dPy)
-                            If d1 < Drawings(DrawingIndex).ObjectArray(ObjRow).radius Then
+                            If d1 < Drawings(DrawingIndex).ObjectArray(ObjRow).radius And d1 < MinDistance Then
                                 MinDistance = d1
                                 MinObjRow = ObjRow
                             End If
