@@ -355,6 +355,7 @@ Module LayersStyles
         Dim layer As Integer
 
         thisnode = thisTreeView.GetNodeAt(e.X, e.Y)
+        If thisnode Is Nothing Then Exit Sub
         layer = thisnode.Tag
 
         ' The 30 px icon strip has three zones from the node's left edge: up to +10 sets 1, up to
@@ -421,6 +422,12 @@ Module LayersStyles
         If DestinationNode.Name = SourceNode.Name Then
             Exit Sub
         End If
+
+        Dim AncestorNode As TreeNode = DestinationNode.Parent
+        Do While AncestorNode IsNot Nothing
+            If AncestorNode Is SourceNode Then Exit Sub
+            AncestorNode = AncestorNode.Parent
+        Loop
 
         ' NodeSection holds the value set by the last DragOver: 1 inserts before the target, 2
         ' inserts after it, and anything else adds the source as the target's last child.
@@ -688,7 +695,11 @@ Module LayersStyles
         layer = Drawings(CurrentDrawingIndex).DrawScreen.Layer
 
         ' An out-of-range layer or style leaves the previous preview image unchanged.
-        If layer > UBound(Drawings(CurrentDrawingIndex).LayerArray) Then Exit Sub
+        If layer > UBound(Drawings(CurrentDrawingIndex).LayerArray) Then
+            dcgoutput.Dispose()
+            display.Dispose()
+            Exit Sub
+        End If
 
         If Drawings(CurrentDrawingIndex).LayerArray(layer).layercolor = 0 Then
             layercolor = 0
@@ -699,7 +710,11 @@ Module LayersStyles
 
         style = Drawings(CurrentDrawingIndex).DrawScreen.Style
 
-        If style > UBound(Drawings(CurrentDrawingIndex).StyleArray) Then Exit Sub
+        If style > UBound(Drawings(CurrentDrawingIndex).StyleArray) Then
+            dcgoutput.Dispose()
+            display.Dispose()
+            Exit Sub
+        End If
 
 
         ' When the layer colour equals the background, the background is cleared to a contrasting
@@ -776,7 +791,9 @@ Module LayersStyles
         End With
 
         ' The control keeps its own copy, so the local bitmap can be disposed.
+        Dim oldImage As Image = FormMain.PropertiesPb.Image
         FormMain.PropertiesPb.Image = display.Clone
+        If oldImage IsNot Nothing Then oldImage.Dispose()
         dcgoutput.Dispose()
         display.Dispose()
 
@@ -808,8 +825,9 @@ Module LayersStyles
 
         ' A right-click opens the style editor instead of changing the selection.
         If e.Button = Windows.Forms.MouseButtons.Right Then
-            Dim EditStyles As New EditStyles
-            EditStyles.ShowDialog()
+            Using EditStyles As New EditStyles
+                EditStyles.ShowDialog()
+            End Using
             StylesListMouseDown = False
             Exit Sub
         End If
