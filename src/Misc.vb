@@ -409,7 +409,9 @@ Module Misc
         '
         If Talrarel.SymbolsMouseRect.X < 0 Then Exit Sub
         ' A negative X on SymbolsMouseRect means there is no highlight to draw.
-        g.DrawRectangle(New System.Drawing.Pen(System.Drawing.Color.Red, 3), Talrarel.SymbolsMouseRect)
+        Using rectPen As New System.Drawing.Pen(System.Drawing.Color.Red, 3)
+            g.DrawRectangle(rectPen, Talrarel.SymbolsMouseRect)
+        End Using
         '
     End Sub
     '
