@@ -179,9 +179,8 @@ KeyByPass:
             MsgBox("Could not find Prefered font." _
             & vbCr & "Please select a font available on this system using the Preferences Dialog box" _
             & vbCr & vbCr & "Defaulting to Arial Font", , "Talrarel Startup Message")
-            ' If there is no match, name holds the last family the loop visited. That name becomes
-            ' the font, whatever the message box says.
-            Talrarel.FontName = name
+            ' If there is no match, Arial becomes the font, as the message box says.
+            Talrarel.FontName = "Arial"
         End If
         StartupStep = 44
         If debugMsg Then MsgBox("Font: " & Talrarel.FontName)
@@ -1328,8 +1327,8 @@ ErrorHandler:
                         tbox.y2 = cornery + CRScale * ratio
                     Else
                         If diry > 0 Then
-                            tbox.y1 = cornery + CRScale * ratio - Math.Abs(diry / scalex)
-                            tbox.y2 = cornery + CRScale * ratio + block
+                            tbox.y1 = cornery + CRScale * ratio - (Math.Abs(diry / scalex) + block)
+                            tbox.y2 = cornery + CRScale * ratio
                         Else
                             tbox.y1 = cornery
                             tbox.y2 = cornery + Math.Abs(diry / scalex) + block
@@ -1362,6 +1361,11 @@ ErrorHandler:
                     ' screen comes from the copied pixels.
                     DrawWindow(AxisType, newBufferGraphics, drawingindex, ThisDrawScreen, ThePicture.ClientSize.Width, ThePicture.ClientSize.Height, tbox, True, False)
                     If useGlobalBitmap Then
+                        ' The temporary source clone and the previous buffer are released before
+                        ' the buffer is replaced.
+                        thisbufferbitmap.Dispose()
+                        If m_BufferGraphics IsNot Nothing Then m_BufferGraphics.Dispose()
+                        m_BufferBitmap.Dispose()
                         ' The result is cloned before the Using block ends, because
                         ' newBufferBitmap is disposed there. Keeping a reference to it instead
                         ' would leave a disposed bitmap in the buffer.
@@ -1803,7 +1807,7 @@ ErrorHandler:
                         ' For spirals, x3 is the plan length. The row order is TS (x2, y2, z2)
                         ' first, then SC (x1, y1, z1).
                         Length2D = Drawings(drawingindex).ObjectArray(thisobjectrow).x3
-                        Length = CStr((Math.Sqrt((Length2D * Length2D) + (theta22 * theta22))))
+                        Length = CStr((Math.Sqrt((Length2D * Length2D) + (theta22 * Length2D * theta22 * Length2D))))
                         ConvertToDrawingUnits _
                         (Drawings(CurrentDrawingIndex).DrawScreen.Units, Length, a1311)
                         GridDataArray(1, 12) = StrgNum(a1311)
@@ -1923,7 +1927,7 @@ ErrorHandler:
 
                         GridDataArray(0, 6) = "x1" : GridDataArray(0, 7) = "y1" : GridDataArray(0, 8) = "z1"
                         GridDataArray(0, 9) = "x2" : GridDataArray(0, 10) = "y2" : GridDataArray(0, 11) = "z2"
-                        GridDataArray(0, 12) = "Position"
+                        GridDataArray(0, 18) = "Position"
                         ConvertToDrawingUnits _
                           (Drawings(CurrentDrawingIndex).DrawScreen.Units, Drawings(drawingindex).ObjectArray(thisobjectrow).x1, dx)
                         GridDataArray(1, 6) = StrgNum(dx)
@@ -1943,7 +1947,7 @@ ErrorHandler:
                         ConvertToDrawingUnits _
                         (Drawings(CurrentDrawingIndex).DrawScreen.Units, Drawings(drawingindex).ObjectArray(thisobjectrow).z2, dz)
                         GridDataArray(1, 11) = StrgNum(dz)
-                        GridDataArray(1, 12) = CStr(Drawings(drawingindex).ObjectArray(thisobjectrow).Position)
+                        GridDataArray(1, 18) = CStr(Drawings(drawingindex).ObjectArray(thisobjectrow).Position)
                 End Select
         End Select
     End Sub
