@@ -393,7 +393,7 @@ Public Class Profile
                         o.z1 = elev1 : o.z2 = elev2
                     End If
                 Case 4
-                    o.z1 = elev1 : o.z1 = elev2
+                    o.z1 = elev1 : o.z2 = elev2
             End Select
 
             SaveObject(o, 1, j, False, "", True, DrawingIndex)
@@ -558,7 +558,7 @@ Public Class Profile
         thisobject.kc = 5
         thisobject.FontName = Talrarel.FontName
         thisobject.FontSize = CSng(Talrarel.TalrarelFontSize * 1.4)
-        Using mypen As New Pen(Brushes.Black)
+        Using mypen As New Pen(Brushes.Black), measureFont As New Font(thisobject.FontName, thisobject.FontSize)
             mypen.ScaleTransform(totalwidth / totalheight, 1)
             For j As Integer = 0 To uboundprofiledata
                 With g
@@ -603,6 +603,7 @@ Public Class Profile
                         mypen.Color = Color.ForestGreen
                         mypen.DashStyle = Drawing2D.DashStyle.Dash
                         .DrawLine(mypen, sta1, totalheight - leftelev, sta2, totalheight - rightelev)
+                        mypen.DashStyle = Drawing2D.DashStyle.Solid
                     End If
                     ' draw circle for vertex
 
@@ -631,7 +632,7 @@ Public Class Profile
                 DrawText(thisobject, g, mypen, (scaley * totalheight), False)
 
                 mypen.Color = Color.Red
-                size = g.MeasureString(thisobject.text, New Font(thisobject.FontName, thisobject.FontSize))
+                size = g.MeasureString(thisobject.text, measureFont)
                 ' The elevation in brackets goes just past the rotated station text, using its
                 ' measured length.
                 thisobject.y1 = size.Width - 1 * thisobject.FontSize
@@ -646,7 +647,7 @@ Public Class Profile
                     cx = length / 2
                     thisobject.x1 = scalex * (sta1 - profiledata(0, 3)) + scalex * cx + thisobject.FontSize
                     thisobject.text = MakeObjectNumber(Drawings(0).ObjectArray(elevationlength).kc, elevationlength)
-                    size = g.MeasureString(thisobject.text, New Font(thisobject.FontName, thisobject.FontSize))
+                    size = g.MeasureString(thisobject.text, measureFont)
                     ' The object label lines up against the top edge of the drawing; the segment
                     ' length is placed after it.
                     thisobject.y1 = scaley * totalheight - (size.Width + 3)
@@ -656,7 +657,7 @@ Public Class Profile
 
                     ConvertToDrawingUnits(Drawings(0).DrawScreen.Units, length, cx)
                     thisobject.text = cx.ToString("f2") & "  "
-                    size = g.MeasureString(thisobject.text, New Font(thisobject.FontName, thisobject.FontSize))
+                    size = g.MeasureString(thisobject.text, measureFont)
                     thisobject.y1 = CSng(FontHeight - (size.Width - 0.5 * thisobject.FontSize))
                     mypen.Color = Color.Black
                     DrawText(thisobject, g, mypen, CSng(scaley * totalheight), False)
@@ -667,7 +668,7 @@ Public Class Profile
                 End If
                 ' draw grade text below
                 thisobject.text = "Grade = " & grade.ToString("f3") & textstring
-                size = g.MeasureString(thisobject.text, New Font(thisobject.FontName, thisobject.FontSize))
+                size = g.MeasureString(thisobject.text, measureFont)
                 thisobject.x1 = CSng(w / 2 - size.Width / 2)
                 thisobject.y1 = scaley * totalheight
                 thisobject.Rotation = 0
