@@ -284,6 +284,8 @@ Module RunRails
                             delt1x = CursorX - Drawings(CurrentDrawingIndex).ObjectArray(scratchobject).x1
                             delt1y = CursorY - Drawings(CurrentDrawingIndex).ObjectArray(scratchobject).y1
                             trialdist = delt1x * delt1x + delt1y * delt1y
+                            totemx = Drawings(CurrentDrawingIndex).ObjectArray(scratchobject).x1
+                            totemy = Drawings(CurrentDrawingIndex).ObjectArray(scratchobject).y1
                             delt2x = CursorX - totemx
                             delt2y = CursorY - totemy
                             disttotem = delt2x * delt2x + delt2y * delt2y
@@ -512,8 +514,9 @@ Module RunRails
             trackx1 = TrackDrawings(drawingindex).Tracks(ThisTrainIndex).track(oldtrackposition).x
             tracky1 = TrackDrawings(drawingindex).Tracks(ThisTrainIndex).track(oldtrackposition).y
             startposition = oldtrackposition
-            ' This reads the point after oldtrackposition, so the existing track must have at
-            ' least that many points.
+            ' This reads the point after oldtrackposition. When the head is on the last point,
+            ' the step is taken from the point before it.
+            If oldtrackposition >= UBound(TrackDrawings(drawingindex).Tracks(ThisTrainIndex).track) Then oldtrackposition -= 1
             trackstepx = TrackDrawings(drawingindex).Tracks(ThisTrainIndex).track(oldtrackposition + 1).x - TrackDrawings(drawingindex).Tracks(ThisTrainIndex).track(oldtrackposition).x
             trackstepy = TrackDrawings(drawingindex).Tracks(ThisTrainIndex).track(oldtrackposition + 1).y - TrackDrawings(drawingindex).Tracks(ThisTrainIndex).track(oldtrackposition).y
 
@@ -1587,12 +1590,12 @@ Jump3:
         reentry = True
         For thistruckcount = 1 To TotalRunrailTrains
             With Drawings(CurrentDrawingIndex)
-                If .Trains(thistruckcount).CurrentX <> 0 And .Trains(thistruckcount).CurrentY <> 0 Then
+                If .Trains(thistruckcount).CurrentX <> 0 Or .Trains(thistruckcount).CurrentY <> 0 Then
                     trainnumber = .Trains(thistruckcount).TrackPosition
                     currentspeed = .Trains(thistruckcount).Speed
                     GetSpeedTime(currentspeed, SpeedTime, SpeedStep)
                     Dim trackcountupper As Integer = UBound(TrackDrawings(CurrentDrawingIndex).Tracks(thistruckcount).track)
-                    If trackcountupper = 0 Then Exit Sub
+                    If trackcountupper = 0 Then Continue For
 
                     TrainVisible = False
                     Do
@@ -1814,7 +1817,7 @@ JUMPTRAINVISIBLE:
         With Drawings(ThisDrawingIndex)
             ' A train that has not been placed is held at speed 0, and its slider is put back to
             ' stopped.
-            If .Trains(ThisTrainIndex).CurrentX = 0 And .Trains(ThisTrainIndex).CurrentX = 0 Then
+            If .Trains(ThisTrainIndex).CurrentX = 0 And .Trains(ThisTrainIndex).CurrentY = 0 Then
                 If GiveCheckPlacementError Then PrintError("You must first PLACE the Train on the Track", "", 0)
                 theticker = 0
                 If ThisTrainIndex = 1 Then
@@ -1941,7 +1944,7 @@ errorhandler:
         ' each placed train's current track.
         If TrackDrawings(DrawingIndex).Tracks(1).track Is Nothing And TrackDrawings(DrawingIndex).Tracks(2).track Is Nothing Then
             GetNewTrainPaths(DrawingIndex, True)
-        ElseIf UBound(TrackDrawings(DrawingIndex).Tracks(1).track) > 0 Or UBound(TrackDrawings(DrawingIndex).Tracks(1).track) > 0 Then
+        ElseIf UBound(TrackDrawings(DrawingIndex).Tracks(1).track) > 0 Or UBound(TrackDrawings(DrawingIndex).Tracks(2).track) > 0 Then
             GetNewTrainPaths(DrawingIndex, False)
         Else
             GetNewTrainPaths(DrawingIndex, True)
@@ -2067,6 +2070,7 @@ errorhandler:
                          CInt(Drawings(CurrentDrawingIndex).DrawScreen.CornerZ), _
                          Drawings(CurrentDrawingIndex).DrawScreen.CRScale, True)
         CalcCarTriangles(RunrailTriangles, RunrailLines, TheCar.FigureNumber)
+        ThisPen.Dispose()
     End Sub
     Private Sub DrawCarID(ByVal TheCar As RunrailCarsType, ByVal fillcolor As Integer, ByVal g As System.Drawing.Graphics, ByVal yoffset As Single)
         Dim tangle, tempx1, tempy1, p1, p2 As Single
