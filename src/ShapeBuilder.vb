@@ -38,7 +38,7 @@ Public Class ShapeBuilder
 
     Private Sub Button1_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Button1.Click
         On Error Resume Next
-        ShapeBuilderAxistype = TabControl1.SelectedIndex
+        ShapeBuilderTabIndex = TabControl1.SelectedIndex
         Close()
     End Sub
 
@@ -174,7 +174,7 @@ Public Class ShapeBuilder
         End If
         Label15.Text = "Units: " & GetUnitsName(Drawings(CurrentDrawingIndex).DrawScreen.Units)
         ' LastYardBuilder(3) holds the last turnout count; zero or less falls back to 1. Editing a
-        ' yard dimension also writes this slot (see TextFtIn1_ValueChanged).
+        ' yard dimension does not write this slot (see TextFtIn1_ValueChanged).
         If LastYardBuilder(3) > 0 Then
             NumericUpDown2.Value = LastYardBuilder(3)
         Else
@@ -934,7 +934,7 @@ Public Class ShapeBuilder
                     SaveObject(newobject, 1, totalturnouts, False, "", False, CurrentDrawingIndex)
                 Next l
                 ' Recomputes the stored bounding box of the moved copy.
-                GetMaxObjectSize(FormMain.PictureBox1, CurrentDrawingIndex, saveturnoutrow, Drawings(CurrentDrawingIndex).ObjectArray(saveturnoutrow).bx1, Drawings(CurrentDrawingIndex).ObjectArray(saveturnoutrow).by1, Drawings(CurrentDrawingIndex).ObjectArray(saveturnoutrow).bz1, Drawings(CurrentDrawingIndex).ObjectArray(saveturnoutrow).bx2, Drawings(CurrentDrawingIndex).ObjectArray(saveturnoutrow).by2, Drawings(CurrentDrawingIndex).ObjectArray(saveturnoutrow).bz1)
+                GetMaxObjectSize(FormMain.PictureBox1, CurrentDrawingIndex, saveturnoutrow, Drawings(CurrentDrawingIndex).ObjectArray(saveturnoutrow).bx1, Drawings(CurrentDrawingIndex).ObjectArray(saveturnoutrow).by1, Drawings(CurrentDrawingIndex).ObjectArray(saveturnoutrow).bz1, Drawings(CurrentDrawingIndex).ObjectArray(saveturnoutrow).bx2, Drawings(CurrentDrawingIndex).ObjectArray(saveturnoutrow).by2, Drawings(CurrentDrawingIndex).ObjectArray(saveturnoutrow).bz2)
                 ' Generated lines take their layer and style from the copy's first member.
                 lastline = findex(1)
                 ' A ladder line from the previous turnout's point 3 to the new copy's point 1 is
@@ -1265,21 +1265,22 @@ Public Class ShapeBuilder
     ''' <summary>
     ''' Copies the entered value, in drawing units, to the label the editor was opened for.
     ''' Conversion to internal units happens only when building. The value is also recorded in
-    ''' LastYardBuilder at the tab's ToolIndex.
+    ''' LastYardBuilder at the tab's ToolIndex, except for the yard tab, whose slot holds the
+    ''' turnout count.
     ''' </summary>
     Private Sub TextFtIn1_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextFtIn1.ValueChanged
         Dim EnteredValue As Single
         Dim NewDimensionTotal As Single = 0
         NewDimensionTotal = TextFtIn1.Value
-        EnteredValue = NewDimensionTotal
         If NewDimensionTotal < 0.0000001 Then
             NewDimensionTotal = 0.0000001
         End If
         If NewDimensionTotal > 9999999 Then
             NewDimensionTotal = 9999999
         End If
+        EnteredValue = NewDimensionTotal
 
-        LastYardBuilder(TextFtIn1.ToolIndex) = EnteredValue
+        If TextFtIn1.ToolIndex <> 3 Then LastYardBuilder(TextFtIn1.ToolIndex) = EnteredValue
         Select Case TextFtIn1.ToolIndex
             Case 1 '' cylinder builder
                 Select Case TextFtIn1.ToolButton
