@@ -30,7 +30,7 @@ Public Class Shapes
     Private Sub InitializePropertiesGrid(ByRef thisPG As PropertyGrid, ByVal ThisObjectRow As Integer)
         Dim frmLine As Shapes.Line, frmCircle As Shapes.Circle, frmSpiral As Shapes.Spiral
         Dim frmSymbol As Shapes.Symbol, frmText As Shapes.Text, frmFigure As Shapes.Figure
-        Dim frmDimension As Shapes.Dimension
+        Dim frmDimension As Shapes.Dimension, frmPicture As Shapes.Picture
 
         ' The title is set before the type check, so it changes even when the method returns early
         ' for None.
@@ -200,6 +200,10 @@ Public Class Shapes
                             Else
                                 style = FontStyle.Regular
                             End If
+                            .FontName = DO1.FontName
+                            .FontSize = DO1.FontSize
+                            .FontBold = (style And FontStyle.Bold) = FontStyle.Bold
+                            .FontItalic = (style And FontStyle.Italic) = FontStyle.Italic
                         End If
                     End If
                     ' Image takes the same Bitmap reference the drawing object holds, so anything
@@ -254,6 +258,32 @@ Public Class Shapes
                     .PtAngle = DO1.betapt
                 End With
                 thisPG.SelectedObject = frmDimension
+            Case eObjectType.Picture
+                frmPicture = New Shapes.Picture
+                With frmPicture
+                    .ShapeType = eObjectType.None
+                    .Layer = DO1.layer
+                    .Style = DO1.Style
+                    .Position = DO1.Position
+                    .Locked = DO1.Locked
+                    .x1 = DO1.x1
+                    .y1 = DO1.y1
+                    .z1 = DO1.z1
+                    .x2 = DO1.x2
+                    .y2 = DO1.y2
+                    .z2 = DO1.z2
+                    .x3 = DO1.x3
+                    .y3 = DO1.y3
+                    .z3 = DO1.z3
+                    .x4 = DO1.x4
+                    .y4 = DO1.y4
+                    .z4 = DO1.z4
+                    .Image = DO1.bmp
+                    .Radius = DO1.radius
+                    .PcAngle = DO1.betapc
+                    .PtAngle = DO1.betapt
+                End With
+                thisPG.SelectedObject = frmPicture
         End Select
     End Sub
     ''' <summary>
