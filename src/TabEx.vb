@@ -49,7 +49,9 @@ Public Class TabEx
         brushBackHighlight2 As New SolidBrush(Color.FromArgb(200, Talrarel.CrBackColorLight)),
         penLine As New Pen(Color.FromArgb(255, 200, 200, 200)),
         penSelect As New Pen(Color.FromArgb(255, Color.Chocolate), 2),
-        brushShadow As New SolidBrush(Color.FromArgb(5, Talrarel.CrBackColorLight))
+        brushShadow As New SolidBrush(Color.FromArgb(5, Talrarel.CrBackColorLight)),
+        fontClose As New Font(Me.Font.Name, Me.Font.Size, FontStyle.Bold),
+        brushCloseText As New SolidBrush(Talrarel.CrTextColor)
 
             Dim rect As Rectangle
             Dim iconW As Integer
@@ -72,21 +74,21 @@ Public Class TabEx
                 End If
                 If i = MouseIndex Then
                     g.FillRectangle(brushBackHighlight2, rect)
-                    g.DrawString("X", New Font(Me.Font.Name, Me.Font.Size, FontStyle.Bold), New SolidBrush(Talrarel.CrTextColor), CSng(closeX), CSng(closeY))
+                    g.DrawString("X", fontClose, brushCloseText, CSng(closeX), CSng(closeY))
                     ' Shows the filled button only while hovering the close area with no press in
                     ' progress.
                     If MouseState = 2 Then
                         Dim rectC As New Rectangle(closeX - 2, closeY, ButtonSize.Width, ButtonSize.Height)
                         g.FillRectangle(brushClosing, rectC)
-                        g.DrawString("X", New Font(Me.Font.Name, Me.Font.Size, FontStyle.Bold), brushClosing2, CSng(closeX), CSng(closeY))
+                        g.DrawString("X", fontClose, brushClosing2, CSng(closeX), CSng(closeY))
                     End If
                 Else
-                    g.DrawString("X", New Font(Me.Font.Name, Me.Font.Size, FontStyle.Bold), New SolidBrush(Talrarel.CrTextColor), CSng(closeX), CSng(closeY))
+                    g.DrawString("X", fontClose, brushCloseText, CSng(closeX), CSng(closeY))
                 End If
 
                 iconW = 0
                 If Not TabIcon Is Nothing Then
-                    iconW = TabIcon.Width
+                    iconW = CInt(0.6 * rect.Height)
                     g.DrawImage(TabIcon, New Rectangle(rect.X + 3, CInt(rect.Y + (0.2 * rect.Height)), CInt(0.6 * rect.Height), CInt(0.6 * rect.Height)))
                 End If
 
