@@ -34,11 +34,15 @@ Module ToolBars
 
         rect.Height = 20
 
-        g.FillRectangle(New SolidBrush(Color.Chocolate), rect)
+        Using titleBrush As New SolidBrush(Color.Chocolate)
+            g.FillRectangle(titleBrush, rect)
+        End Using
 
         ' Drawn twice, black then white one pixel right and down, giving a shadow.
-        g.DrawString(theTitle, New Font(theForm.Font.FontFamily, 14, FontStyle.Bold), Brushes.Black, 4, -2)
-        g.DrawString(theTitle, New Font(theForm.Font.FontFamily, 14, FontStyle.Bold), Brushes.White, 5, -1)
+        Using titleFont As New Font(theForm.Font.FontFamily, 14, FontStyle.Bold)
+            g.DrawString(theTitle, titleFont, Brushes.Black, 4, -2)
+            g.DrawString(theTitle, titleFont, Brushes.White, 5, -1)
+        End Using
 
         ControlPaint.DrawBorder(g, theForm.DisplayRectangle, Color.Black, ButtonBorderStyle.Solid)
 
@@ -286,7 +290,7 @@ Public Class TextFtIn
 
             ' A first token with a fractional part, such as 4.5, is taken as the whole value,
             ' and any inches or fraction after it are ignored.
-            If thisDoubleVal.ToString.Trim.Length > 1 AndAlso thisDoubleVal.ToString.Contains(".") Then
+            If thisDoubleVal.ToString.Trim.Length > 1 AndAlso thisDoubleVal.ToString.Contains(Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator) Then
                 thisFeetStr = DecimalToUnitString(thisDoubleVal, UnitsCR)
                 thisDec = thisDoubleVal
             Else
@@ -324,7 +328,7 @@ Public Class TextFtIn
                     Else
                         ' For example, "3 1/2" gives 3 + 0.5 = 3.5.
                         thisDec = thisInchesValue + (thisSign * thisFractionValue)
-                        thisFeetStr = thisSignStr & thisInchesValue.ToString
+                        thisFeetStr = thisSignStr & Math.Abs(thisInchesValue).ToString
                         If (thisNumer <> 0) And (thisDenom <> 0) Then
                             thisFeetStr &= " - " & thisNumer.ToString & " / " & thisDenom.ToString & chr(34)
                         Else
@@ -368,7 +372,7 @@ Public Class TextFtIn
             ' A decimal entry is split back into parts: 47.0561 gives 60 * 0.0561 = 3.366, so
             ' 3 minutes, then 60 * 0.366 = 21.96, rounded to 22 seconds. This path assigns the
             ' Value field; the only caller passes Value as thisDegrees.
-            If thisDegValue.ToString.Trim.Length > 1 AndAlso thisDegValue.ToString.Contains(".") Then
+            If thisDegValue.ToString.Trim.Length > 1 AndAlso thisDegValue.ToString.Contains(Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator) Then
                 Value = thisDegValue
                 thisDeg = CInt(Math.Floor(thisDegValue))  'flatten
                 Dim dummyval As Double = 60 * (Value - thisDeg)  'as decimal minutes
@@ -517,7 +521,10 @@ Public Class TextFtIn
 
         If ToolTipVisible Then toolTip1.Hide(Me)
 
-        If CloseNotVisible Then Me.Visible = False
+        If CloseNotVisible AndAlso Me.Visible Then
+            Me.Visible = False
+            Exit Sub
+        End If
         RaiseEvent ValueChanged(Me, New EventArgs())
         RaiseEvent Closed(Me, New EventArgs())
     End Sub
@@ -700,9 +707,10 @@ Public Class TextFtIn
         CaretPosition = False
         If LeaveEvent Then
             toolTip1.Hide(Me)
+            Dim closedByHide As Boolean = CloseNotVisible AndAlso Me.Visible
             If CloseNotVisible Then Me.Visible = False
             DeselectAll()
-            RaiseEvent Closed(Me, New EventArgs())
+            If Not closedByHide Then RaiseEvent Closed(Me, New EventArgs())
         End If
     End Sub
 
