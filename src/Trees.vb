@@ -86,13 +86,14 @@ Module Trees
         DrawBranches(g, p, tr, AxisType, yoffset)
     End Sub
     Private Sub DrawEllipseGradientFill(ByVal g As Graphics, ByVal tr As ObjectType, ByVal yoffset As Single, ByVal p As Pen)
-        Dim path As New GraphicsPath
-        Dim r As New RectangleF(tr.x1 - tr.radius, yoffset - (tr.y1 + tr.radius), 2 * tr.radius, 2 * tr.radius)
-        path.AddEllipse(r)
-        ' Fill the ellipse.
-        Using pthGrBrush As New PathGradientBrush(path)
-            pthGrBrush.CenterColor = getopaquecolor(p.color, tr.z4)
-            g.FillPath(pthGrBrush, path)
+        Using path As New GraphicsPath
+            Dim r As New RectangleF(tr.x1 - tr.radius, yoffset - (tr.y1 + tr.radius), 2 * tr.radius, 2 * tr.radius)
+            path.AddEllipse(r)
+            ' Fill the ellipse.
+            Using pthGrBrush As New PathGradientBrush(path)
+                pthGrBrush.CenterColor = getopaquecolor(p.color, tr.z4)
+                g.FillPath(pthGrBrush, path)
+            End Using
         End Using
     End Sub
     Public Sub GetTree(ByVal tr As ObjectType, ByRef tree As List(Of Line3d))
@@ -238,7 +239,7 @@ Module Trees
                             Else
                                 a = rl
                             End If
-                            l3d.x1 = tr.x1 + (Sin(a - (m / 2)) * (l - (l / 2)))
+                            l3d.x1 = tr.x1 + (Cos(a - (m / 2)) * (l - (l / 2)))
                             l3d.y1 = tr.y1 + (Sin(a - (m / 2)) * (l - (l / 2)))
                             l3d.z1 = tr.z1 + tr.radius + (zi / 2 * k)
                             l3d.x2 = tr.x1 + Cos(a) * l
@@ -329,10 +330,12 @@ Module Trees
             new_transform = New Matrix
             ' The Transform getter returns a copy. This keeps the caller's transform for restoring
             ' below, whatever rotation is applied.
+            new_transform.Dispose()
             new_transform = g.Transform
             ' Rotation applies only in plan view 0, not 9. The centre is flipped with yoffset to
             ' match the drawn coordinates.
             If tr.Rotation <> 0 And thisAxisType = 0 Then
+                old_transform.Dispose()
                 old_transform = g.Transform
                 old_transform.RotateAt(tr.Rotation, New PointF(tr.x1, (yoffset - tr.y1)))
                 g.Transform = old_transform
@@ -372,7 +375,7 @@ Module Trees
         Dim delt As Double = (Math.PI * 2) / tr.z3
         Dim rad As Double = 0.9
         For i As Single = -(Math.PI / 2) To (Math.PI * 2) * 0.65 Step delt
-            DrawBranchFractal(g, tr.x1, tr.y1, 7, tr.radius / 4, i, rad, 0.3)
+            DrawBranchFractal(g, tr.x1, tr.y1, tr.radius / 4, 7, i, rad, 0.3)
         Next i
     End Sub
     Private Sub DrawBranchFractal(ByVal gr As Graphics, ByVal X As Integer, ByVal Y As Integer, ByVal length As Double, ByVal depth As Integer, ByVal rotation As Double, ByVal thescale As Double, ByVal dtheta As Double, Optional ByVal bstep As Integer = 0)
@@ -395,8 +398,8 @@ Module Trees
         ' Each call draws one segment and, while depth > 1, two children, which gives 2^depth - 1
         ' segments. X and Y are Integer, so each joint is rounded.
         If depth > 1 Then
-            DrawBranchFractal(gr, cx, cy, depth - 1, length * thescale, rotation + dtheta, thescale, dtheta, bstep)
-            DrawBranchFractal(gr, cx, cy, depth - 1, length * thescale, rotation - dtheta, thescale, dtheta, bstep)
+            DrawBranchFractal(gr, cx, cy, length * thescale, depth - 1, rotation + dtheta, thescale, dtheta, bstep)
+            DrawBranchFractal(gr, cx, cy, length * thescale, depth - 1, rotation - dtheta, thescale, dtheta, bstep)
         End If
     End Sub
     Private Function GetOpaqueColor(ByVal c As System.Drawing.Color, ByVal a As Integer) As System.Drawing.Color
