@@ -97,8 +97,8 @@ ErrorHandler:
         Dim thisname As String
 
         GetFileName(1, 0, filerr, ThisFileName)
-        ' If no file is chosen, the previous list stays as it was and rows refer to the current
-        ' drawing again.
+        ' If no file is chosen, the previous list stays as it was and UseTurnoutFile keeps
+        ' matching it.
         If Not filerr Then
 
             'User selction of existing drawing
@@ -142,7 +142,7 @@ ErrorHandler:
             UseTurnoutFile = True
 
         Else
-            UseTurnoutFile = False
+            ' Rows still refer to wherever the current list came from.
         End If
 
 
@@ -168,7 +168,7 @@ ErrorHandler:
 
     Private Sub List1_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles List1.SelectedIndexChanged
         If onerrflag Then On Error GoTo ErrorHandler
-        Label11.Text = List1.Items(List1.SelectedIndex)
+        If List1.SelectedIndex >= 0 Then Label11.Text = List1.Items(List1.SelectedIndex)
         Exit Sub
 ErrorHandler:
         HandleError("List1_SelectedIndexChanged")
