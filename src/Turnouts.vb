@@ -111,7 +111,7 @@ Module Turnouts
         ElseIf Math.Abs(o.x2 - x1) + Math.Abs(o.y2 - y1) < e Then
             Turnout.x1 = x2 : Turnout.y1 = y2 : Turnout.x2 = x1 : Turnout.y2 = y1 : Turnout.x3 = o.x1 : Turnout.y3 = o.y1
         Else
-            Turnout.x1 = x1 : Turnout.y1 = y1 : Turnout.x2 = x2 : Turnout.y2 = y2 : Turnout.x3 = o.x2 : Turnout.y3 = o.y2
+            Turnout.x1 = x1 : Turnout.y1 = y1 : Turnout.x2 = x2 : Turnout.y2 = y2 : Turnout.x3 = o.x1 : Turnout.y3 = o.y1
         End If
 
         o = Drawings(CurrentDrawingIndex).ObjectArray(rows(3))
@@ -418,6 +418,7 @@ Module Turnouts
                     ' the caller through the ByRef array.
                     ReDim Preserve linerows(UBound(linerows) + 1)
                     linerows(UBound(linerows)) = addrow
+                    addrow = 0
                 End If
             End If
         Next
@@ -507,9 +508,9 @@ Module Turnouts
 
         ReDim rows(0)
         GetFigureObjects(0, CurrentDrawingIndex, turnoutrow, rows)
+        o = Drawings(CurrentDrawingIndex).ObjectArray(rows(1))
+        ix1 = o.x1 * 2 : iy1 = o.y1 * 2
         If addflag = True Then
-            o = Drawings(CurrentDrawingIndex).ObjectArray(rows(1))
-            ix1 = o.x1 * 2 : iy1 = o.y1 * 2
             For i = 1 To rows(0)
                 objectrow = rows(i)
                 o = Drawings(CurrentDrawingIndex).ObjectArray(objectrow)
