@@ -72,7 +72,7 @@ Partial Module _3d
                         o = Drawings(ThisDrawingIndex).ObjectArray(rowsf(i + 1))
                     End If
                     Select Case o.kc 'set next segment to go the right way
-                        Case 3 : o.x1 = o.x2 : o.y1 = o.y2 : o.z1 = o.z2 : o.x2 = o.x1 : o.y2 = o.y1 : o.z2 = o.z1
+                        Case 3 : ddx = o.x1 : ddy = o.y1 : ddz = o.z1 : o.x1 = o.x2 : o.y1 = o.y2 : o.z1 = o.z2 : o.x2 = ddx : o.y2 = ddy : o.z2 = ddz
                     End Select
                     ' Distances are compared squared. The 0.00001 threshold means ends within
                     ' about 0.0032 units count as joined.
@@ -280,7 +280,7 @@ Partial Module _3d
                         If distb > dista Then
                             startang = 0.0 : endang = o.y3
                             sweep = 1 * Math.Sign(o.y3) 'positive if y3 is positive, negative if y3 is negative
-                            zslope = (o.z2 - o.z1) / o.y3 ' y3 is the spiral length
+                            zslope = (o.z1 - o.z2) / o.y3 ' y3 is the spiral length
                             startangz = o.z2
                         Else
                             startang = o.y3 : endang = 0.0
@@ -297,7 +297,7 @@ Partial Module _3d
                         'figure end point
                         q += 1
                         ReDim Preserve thepoly(q)
-                        CalcSpiralPoint(o.x2, o.y2, o.x3, o.y3, o.z3, ang, thepoly(q).x, thepoly(q).y)
+                        CalcSpiralPoint(o.x2, o.y2, o.x3, o.y3, o.z3, endang, thepoly(q).x, thepoly(q).y)
                         thepoly(q).z = startangz + (endang - startang) * zslope
                         lastx = thepoly(q).x
                         lasty = thepoly(q).y
@@ -614,8 +614,8 @@ Partial Module _3d
 
         thepoly(3).x = p.x3 : thepoly(3).y = p.y3 : thepoly(3).z = p.z3 + v
         tverts.Add(New VertX(thepoly(0).x, thepoly(0).y, thepoly(0).z, 0, 0, textureImageIndex))
-        tverts.Add(New VertX(thepoly(2).x, thepoly(2).y, thepoly(1).z, 0, 1, textureImageIndex))
-        tverts.Add(New VertX(thepoly(1).x, thepoly(1).y, thepoly(2).z, 1, 0, textureImageIndex))
+        tverts.Add(New VertX(thepoly(2).x, thepoly(2).y, thepoly(2).z, 0, 1, textureImageIndex))
+        tverts.Add(New VertX(thepoly(1).x, thepoly(1).y, thepoly(1).z, 1, 0, textureImageIndex))
 
 
         ' The second triangle shares corners 1 and 2 with the first, which form the diagonal.
@@ -1548,8 +1548,8 @@ Partial Module _3d
                 m_CopyPoints(m_NumCopyPoints + 2) = m_Points(2)
             End If
 
-            m_CopyPoints(m_NumCopyPoints + 1) = m_Points(1)
-            m_CopyPoints(m_NumCopyPoints + 2) = m_Points(2)
+            m_CopyPoints(m_NumCopyPoints + 1) = m_CopyPoints(1)
+            m_CopyPoints(m_NumCopyPoints + 2) = m_CopyPoints(2)
             m_NumTriangles = 0
             ReDim m_Triangles(m_NumPoints - 2)
             ' Each pass removes one ear vertex until three points remain, and the last triangle is
@@ -1843,13 +1843,13 @@ Partial Module _3d
                     startang = thisObject.betapc
                     endang = thisObject.betapt
                     zslope = (thisObject.z1 - thisObject.z2) / (startang - endang)
-                    startangz = thisObject.z1 + lowervalue
+                    startangz = thisObject.z1
                 Else
                     startang = thisObject.betapt
                     endang = thisObject.betapc
                     If startang > endang Then endang += CSng(Math.PI * 2)
                     zslope = (thisObject.z2 - thisObject.z1) / (startang - endang)
-                    startangz = thisObject.z2 + lowervalue
+                    startangz = thisObject.z2
                 End If
 
                 ' Both sides are walked from startang to endang, keeping the side-by-side layout
@@ -2015,7 +2015,7 @@ Partial Module _3d
                         For ang = startang To endang Step aa
                             bx3 = CheckZero(ThisObject.radius * Math.Cos(ang) + ThisObject.x3)
                             by3 = CheckZero(ThisObject.radius * Math.Sin(ang) + ThisObject.y3)
-                            zb = startangz + (ang - startang) * zslope + offsetdistance
+                            zb = startangz + (ang - startang) * zslope
                             ' The prism for each step ends a seventh of the step beyond the new
                             ' point, so neighbouring prisms overlap at the joints.
                             c1 = (bx3 - xa) / 7
@@ -2037,7 +2037,7 @@ Partial Module _3d
                         Next
                         bx3 = CheckZero(ThisObject.radius * Math.Cos(endang) + ThisObject.x3)
                         by3 = CheckZero(ThisObject.radius * Math.Sin(endang) + ThisObject.y3)
-                        zb = startangz + (ang - startang) * zslope + offsetdistance
+                        zb = startangz + (endang - startang) * zslope
                         c1 = 0
                         c2 = 0
                         c3 = 0
