@@ -67,7 +67,7 @@ Module print
         If onerrflag Then On Error GoTo L1
 
         ' A zero ratio would give a zero CRScale and an empty drawing box, so the page is skipped.
-        If Drawings(CurrentDrawingIndex).Prn.pagescaleratio = 0 Then Exit Sub
+        If Drawings(CurrentDrawingIndex).Prn.pagescaleratio = 0 Then pen.Dispose() : Exit Sub
 
         Dim x_dpi As Integer = CInt(e.Graphics.DpiX)
         Dim y_dpi As Integer = CInt(e.Graphics.DpiY)
