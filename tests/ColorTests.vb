@@ -7,6 +7,13 @@ Public Class ColorTests
         End Sub
     End Class
 
+    Private Class ClickablePanel
+        Inherits ColorPanel
+        Public Sub Click(x As Integer, y As Integer)
+            OnMouseDown(New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
+        End Sub
+    End Class
+
     <Fact>
     Public Sub ClickOnSwatchSelectsItsColourAndGapDoesNot()
         Dim grid As New ClickableGrid
@@ -20,5 +27,15 @@ Public Class ColorTests
         grid.Click(21, 8)
         Assert.Equal(ColorTranslator.FromWin32(&H80FFFF).ToArgb, grid.SelectedColor.ToArgb)
         Assert.Equal(1, raised)
+    End Sub
+
+    <Fact>
+    Public Sub ClickOnTheBaseStripTakesTheCellUnderThePointer()
+        Dim panel As New ClickablePanel With {.Size = New Size(215, 300)}
+        ' The strip starts at x = 5 and its 105 cells are 200 / 105 px wide: 7 px in lies in cell 3,
+        ' where the marker is drawn.
+        panel.Click(12, 10)
+        Assert.Equal(3, panel.ColorValue)
+        Assert.Equal(panel.ColorList(3), panel.SelectedColor)
     End Sub
 End Class

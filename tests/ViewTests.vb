@@ -195,6 +195,50 @@ Public Class ViewTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ClickBelowTheLayersChangesNoLayer()
+        Setup()
+        Using host As New Form
+            Dim tree As TreeView = LayerTree(host)
+            ' In the signal's third zone, but below the last node.
+            Dim b As Rectangle = GetLayerNode(tree, 1).Bounds
+            LayersTreeViewMouseClickSub(New MouseEventArgs(MouseButtons.Left, 1, b.Left + 25, tree.ClientSize.Height - 5, 0), tree, Drawings(1).LayerArray, 1)
+            Assert.Equal(1, Drawings(1).LayerArray(0).Visible)
+            Assert.Equal(1, Drawings(1).LayerArray(1).Visible)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DeletingALayerKeepsTheCurrentLayerAndTheLastLayers3dSettings()
+        Setup()
+        CreateNewLayer(1, "Yard", Color.Black.ToArgb)
+        Drawings(1).DrawScreen.Layer = 2
+        ' The editor deletes Track and is closed with OK; its message box is answered OK.
+        Dim t As New Timer With {.Interval = 100}, ok As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               For Each dlg In Application.OpenForms.OfType(Of EditLayers).Where(Function(x) x.Visible).ToList()
+                                   t.Stop()
+                                   dlg.LayerEditorTreeView.SelectedNode = GetLayerNode(dlg.LayerEditorTreeView, 1)
+                                   dlg.Button5.PerformClick()
+                                   dlg.Button1.PerformClick()
+                               Next
+                           End Sub
+        AddHandler ok.Tick, Sub()
+                                For Each m In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible AndAlso x.GetType().Name = "MessageBoxForm").ToList()
+                                    m.Controls.OfType(Of Button).First(Function(x) x.Text.Replace("&", "") = "OK").PerformClick()
+                                Next
+                            End Sub
+        t.Start() : ok.Start()
+        ' As Edit Layers... opens the editor.
+        CancelTreeviewDoubleClick = False
+        LayerTreeViewClickSub()
+        t.Dispose() : ok.Dispose()
+        Assert.Equal({"Layer 0", "Yard"}, Drawings(1).LayerArray.Select(Function(l) l.layername))
+        ' Yard is still the current layer, and keeps its 3D wires.
+        Assert.Equal(1S, Drawings(1).DrawScreen.Layer)
+        Assert.True(Drawings(1).Screen3d(1).Wires)
+    End Sub
+
     ' The drawing's layer tree, shown on a form of its own.
     Private Shared Function LayerTree(host As Form) As TreeView
         Dim tree As New TreeView With {.Dock = DockStyle.Fill}
