@@ -116,6 +116,19 @@ Public Class DrawingToolsTests
         Assert.Equal(1, ToolSetup.CommandStep)
     End Sub
 
+    ' The angle turns clockwise from the baseline, here pointing west from the base point.
+    <Fact>
+    Public Sub PointAtDistanceAndAngleFromAWestwardBaseline()
+        StartTool(63)
+        Pick(5, 5)
+        Answer({"2", "90"}, Nothing)
+        Pick(1, 5)
+        Dim p = Last()
+        Assert.Equal(4, p.kc)
+        Assert.Equal(5.0!, p.x1, 4)
+        Assert.Equal(7.0!, p.y1, 4)
+    End Sub
+
     <Fact>
     Public Sub TextIsPlacedAndKeptWhenTheEditorCloses()
         StartTool(60)

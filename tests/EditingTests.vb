@@ -232,6 +232,41 @@ Public Class EditingTests
         Assert.InRange(o.y2, 1.999!, 2.001!)
     End Sub
 
+    ' Extend meets a line that crosses it on the y axis, where both lines have the intercept -1.
+    <Fact>
+    Public Sub ExtendMeetsALineCrossingOnTheYAxis()
+        MakeDrawing()
+        Dim l As ObjectType, row As Integer
+        l.kc = 1 : l.x1 = -1 : l.y1 = 0 : l.x2 = 1 : l.y2 = -2
+        SaveObject(l, 0, row, False, "", False, 1)
+        Tool(25)
+        Press(4.2, 1.1)
+        MouseDownShift = 1
+        FindMouseDownX = 0.5 : FindMouseDownY = -1.5
+        FindObject(5, 1, exitflag)
+        Press(0.5, -1.5)
+        MouseDownShift = 0
+        Dim o = Obj(14)
+        Assert.Equal({8.0!, 3.0!}, {o.x1, o.y1})
+        Assert.InRange(o.x2, -0.001!, 0.001!) : Assert.InRange(o.y2, -1.001!, -0.999!)
+    End Sub
+
+    ' Divide at Intersection splits a line drawn right to left where the other line crosses it.
+    <Fact>
+    Public Sub DivideAtIntersectionSplitsALineDrawnRightToLeft()
+        MakeDrawing()
+        Dim l = Obj(10), row As Integer = 10
+        l.x1 = 4 : l.x2 = 0
+        SaveObject(l, 1, row, False, "", False, 1)
+        Tool(23)
+        Press(1, 0)
+        Press(2, 2)
+        Assert.Equal(16, UBound(Drawings(1).ObjectArray))
+        Dim a = Obj(10), b = Obj(16)
+        Assert.Equal({0.0!, 4.0!}, {a.x1, b.x1})
+        Assert.InRange(a.x2, 1.999!, 2.001!) : Assert.InRange(b.x2, 1.999!, 2.001!)
+    End Sub
+
     ' The toolbar remembers the tool before the current one for the pop-up's Last Tool button.
     <Fact>
     Public Sub PopUpOffersTheToolUsedBefore()
