@@ -210,6 +210,16 @@ Public Class FileMenuTests
         Assert.Empty(shown)
         Drawings(CurrentDrawingIndex).SaveFlag = False
         Menu("CloseToolStripMenuItem_Click")
+        ' With a second file that is no drawing, the first is merged and the drawing is still marked changed.
+        Dim notes As String = Path.Combine(Dir, "notes.crw")
+        File.WriteAllText(notes, "12,13" & vbCrLf & "no drawing")
+        Menu("NewToolStripMenuItem_Click")
+        Using Answer("""old.crw"" ""notes.crw""") : Menu("MergeGartariaToolStripMenuItem_Click") : End Using
+        Assert.Equal(3, Found(1).Length + Found(2).Length + Found(5).Length)
+        Assert.Contains("Import - Merge", shown)
+        Assert.True(Drawings(CurrentDrawingIndex).SaveFlag)
+        Drawings(CurrentDrawingIndex).SaveFlag = False
+        Menu("CloseToolStripMenuItem_Click")
     End Sub
 
     <Fact>

@@ -54,6 +54,13 @@ Public Class ViewTests
             Assert.Equal(scale, .CRScale, 2)
             Assert.Equal(20 - scale / 2, .CornerX, 2)
             Assert.Equal(15 - scale * hw / 2, .CornerY, 2)
+            ' A wheel notch up after the fence zooms in by an eighth about the point under the pointer.
+            Dim cw As Integer = f.PictureBox1.ClientSize.Width, px As Integer = 40, py As Integer = 30
+            Dim ux As Single = .CornerX + px * .CRScale / cw, uy As Single = .CornerY + (cw * hw - py) * .CRScale / cw
+            GetType(FormMain).GetMethod("VScroll1_MouseWheel", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {f.PictureBox1, New MouseEventArgs(MouseButtons.None, 0, px, py, 120)})
+            Assert.Equal(scale * 7 / 8, .CRScale, 2)
+            Assert.Equal(ux, .CornerX + px * .CRScale / cw, 2)
+            Assert.Equal(uy, .CornerY + (cw * hw - py) * .CRScale / cw, 2)
         End With
     End Sub
 
