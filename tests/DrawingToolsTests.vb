@@ -177,6 +177,52 @@ Public Class DrawingToolsTests
         Assert.Contains(ends, Function(p) Math.Abs(p.X - 10) < 0.001 And Math.Abs(p.Y - a.y3) < 0.001)
     End Sub
 
+    ' A fillet between two parallel lines lies midway between them, with the second line above.
+    <Fact>
+    Public Sub FilletOfParallelLinesLiesBetweenThem()
+        StartTool(49)
+        AddLine(0, 0, 10, 0)
+        AddLine(0, 5, 10, 5)
+        Pick(5, 0)
+        Pick(5, 5)
+        Pick(12, 2.5)
+        Dim a = Last()
+        Assert.Equal(2, a.kc)
+        Assert.Equal(2.5!, a.radius, 3)
+        Assert.Equal(2.5!, a.y3, 3)
+    End Sub
+
+    ' A fillet between a line drawn upward and a circle touches the line as one drawn downward.
+    <Fact>
+    Public Sub FilletOfAnUpwardVerticalLineAndACircleTouchesBoth()
+        StartTool(49)
+        AddLine(0, -10, 0, 10)
+        AddCircle(10, 0, 3)
+        Pick(0, 5)
+        Pick(10, 3)
+        Pick(3, 3)
+        Dim a = Last()
+        Dim d As Double = Math.Sqrt((a.x3 - 10) ^ 2 + a.y3 ^ 2)
+        Assert.Equal(2, a.kc)
+        Assert.Equal(a.radius, a.x3, 3)
+        Assert.True(Math.Abs(d - (a.radius + 3)) < 0.001 Or Math.Abs(d - Math.Abs(a.radius - 3)) < 0.001)
+    End Sub
+
+    ' With a typed radius, the arc from three points takes the centre whose arc passes the third.
+    <Fact>
+    Public Sub ArcFromThreePointsWithATypedRadiusPassesTheThirdPoint()
+        StartTool(51)
+        SetDimension.CircleRadius.OnOff = True
+        SetDimension.CircleRadius.Value = 5
+        Pick(0, 0)
+        Pick(6, 0)
+        Pick(3, 1)
+        Dim a = Last()
+        Assert.Equal(2, a.kc)
+        Assert.Equal(3.0!, a.x3, 3)
+        Assert.Equal(-4.0!, a.y3, 3)
+    End Sub
+
     ' The next tool starts afresh: a row the last tool kept from being found is found again, and
     ' an Enter state left by an edit button does not swallow the first pick.
     <Fact>
