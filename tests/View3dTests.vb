@@ -124,6 +124,44 @@ Public Class View3dTests
     End Sub
 
     <Fact>
+    Public Sub PictureLiesOnItsCornerHeights()
+        WithView(Sub()
+                     ' A picture 4 x 2 with its left corners (2, 3) and (2, 1) at 0 and its right
+                     ' corners (6, 3) and (6, 1) at 1.
+                     Dim p As New ObjectType
+                     p.kc = 8 : p.x1 = 2 : p.y1 = 3 : p.x2 = 6 : p.y2 = 3 : p.x3 = 6 : p.y3 = 1 : p.betapc = 2 : p.betapt = 1
+                     p.z2 = 1 : p.z3 = 1 : p.bmp = New Bitmap(40, 20)
+                     SaveObject(p, 0, 0, False, "", True, 1)
+                     Form3d1.Button3.PerformClick()
+                     Dim t = CType(Field("TheTextures"), List(Of VertX))
+                     ' Two triangles, the first on the top left, bottom left and top right corners.
+                     Assert.Equal(6, t.Count)
+                     Assert.Equal({0.0F, 0.0F, 1.0F}, t.Take(3).Select(Function(v) v.z - t(0).z))
+                     Assert.Equal({0.0F, -2.0F, 0.0F}, t.Take(3).Select(Function(v) v.y - t(0).y))
+                 End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ArcInAPrismStyleIsLiftedByTheStyleOffsetOnce()
+        WithView(Sub()
+                     ' A quarter arc of radius 1 about (2, 0) in style 1, whose offset 40 lifts
+                     ' curves by 40 / 200.
+                     Drawings(1).StyleArray(1).Offset = 40
+                     Drawings(1).DrawScreen.Style = 1
+                     Dim a As New ObjectType
+                     a.kc = 2 : a.x3 = 2 : a.y3 = 0 : a.radius = 1 : a.betapc = CSng(Math.PI / 2) : a.betapt = 0
+                     a.x1 = 2 : a.y1 = 1 : a.x2 = 3 : a.y2 = 0
+                     SaveObject(a, 0, 0, False, "", True, 1)
+                     Form3d1.Button3.PerformClick()
+                     ' The arc's prisms follow the 69 vertices of the drawing; the line's (the
+                     ' first 36) are not lifted.
+                     Dim tris = CType(Field("TheTriangleList"), point3dC()).Take(CInt(Field("TotalVertices")))
+                     Dim top = Function(r As IEnumerable(Of point3dC)) r.Max(Function(v) v.z)
+                     Assert.Equal(0.2F, top(tris.Skip(69)) - top(tris.Take(36)), 3)
+                 End Sub)
+    End Sub
+
+    <Fact>
     Public Sub PrintTakesTheViewAreaFromTheScreen()
         WithView(Sub()
                      ' The print dialog is answered with Cancel.
