@@ -255,6 +255,17 @@ Public Class DrawingToolsTests
         Dim l = Last()
         Assert.Equal(3.0!, l.x2, 4)
         Assert.Equal(0.0!, l.y2, 4)
+        ' Where the decimal separator is a comma.
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Main.InputFtIn(4, 1, 1, 0, 0, 0)
+            Main.tText1.Text = "3,5"
+            Main.tText1.tTextBoxClose()
+            Assert.Equal(3.5!, SetDimension.LineLength.Value, 4)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     ' The picker as the start sizes it: the cell in column 17, row 1 is symbol 86, a tree of the

@@ -68,6 +68,15 @@ Public Class TrackToolsTests
         AssertNear(11, t.x2) : AssertNear(0, t.y2)
         AssertNear(13, t.x3) : AssertNear(0, t.y3)
         AssertNear(13, t.X4) : AssertNear(0.34, t.Y4)
+        ' The same turnout with its straight route drawn towards the points.
+        Dim rows(0) As Integer
+        GetFigureObjects(0, 1, fig, rows)
+        With Drawings(1).ObjectArray(rows(2))
+            TOMSWAP(.x1, .x2) : TOMSWAP(.y1, .y2)
+        End With
+        GetTurnoutCoords(fig, t)
+        AssertNear(11, t.x2) : AssertNear(0, t.y2)
+        AssertNear(13, t.x3) : AssertNear(0, t.y3)
     End Sub
 
     <Fact>
@@ -153,6 +162,14 @@ Public Class TrackToolsTests
             Application.DoEvents()
             Assert.Equal(rows, UBound(Drawings(1).ObjectArray))
             Assert.StartsWith("Enter a Width greater than", Assert.Single(seen))
+            ' Closed on the turnout tab, it opens there again with the axis it built on.
+            sb.TabControl1.SelectedIndex = 1
+            sb.Button1.PerformClick()
+        End Using
+        Using sb As New ShapeBuilder
+            sb.Show()
+            Assert.Equal(1, sb.TabControl1.SelectedIndex)
+            Assert.Equal(2, sb.ComboBox1.SelectedIndex)
         End Using
     End Sub
 
