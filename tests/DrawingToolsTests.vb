@@ -241,6 +241,25 @@ Public Class DrawingToolsTests
         Assert.Equal(first, ToolSetup.FoundObject1)
     End Sub
 
+    ' With ortho on, the line from a circle to a point is previewed from its tangent point: at
+    ' ortho angle 0 the top of the circle.
+    <Fact>
+    Public Sub CircleToPointPreviewStartsAtTheOrthoTangentPoint()
+        StartTool(40)
+        AddCircle(0, 0, 1)
+        Pick(1, 0)
+        ToolSetup.FoundObject2 = 0 ' this tool picks one object; an earlier test's row is not in this drawing
+        Drawings(1).DrawScreen.OrthoOffOn = 1 : Drawings(1).DrawScreen.OrthoAngle = 0
+        CursorX = 3 : CursorY = 1
+        Using bmp As New Bitmap(200, 200), g = Graphics.FromImage(bmp)
+            DrawTracer(0, ToolSetup.TracerType, g) ' the first pass takes the start
+            DrawTracer(0, ToolSetup.TracerType, g)
+        End Using
+        Dim l = Drawings(1).ObjectArray(0)
+        Assert.Equal(0.0!, l.x1, 4)
+        Assert.Equal(1.0!, l.y1, 4)
+    End Sub
+
     ' The auto-dimension length typed in the input box fixes the length of the next line.
     <Fact>
     Public Sub LineTakesTheTypedAutoDimensionLength()

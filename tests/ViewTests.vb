@@ -302,6 +302,17 @@ Public Class ViewTests
         End Using
     End Sub
 
+    ' A style of fill type 5 draws a slanted line over each segment of the object, the last one
+    ' too: layer 0's line is cut every 0.3 from x = 50 down to 0.2, then at its end, 0; the last
+    ' segment's line runs from (0, -1.2) to (0.2, -0.6), pixels (50, 170) to (70, 110).
+    <Fact>
+    Public Sub OffsetStyleDrawsTheLastSegmentsLine()
+        Setup()
+        Drawings(1).StyleArray(0).FillType = 5 : Drawings(1).StyleArray(0).Offset = 0.3
+        Dim shown = Render(New Bitmap(250, 200))
+        Assert.True(Enumerable.Range(135, 20).Any(Function(y) shown.GetPixel(58, y).A > 0))
+    End Sub
+
     <Fact>
     Public Sub PreferencesReachTalrarelAndSettingsComeBack()
         Setup()
