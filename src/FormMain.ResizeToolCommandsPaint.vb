@@ -451,10 +451,10 @@ Partial Public Class FormMain
         NoFindRow = 0
         FindObject(13, 9, exitflag)
         If exitflag = True Then Exit Sub
-        Dim ibperaa As Integer = GetMouseKey(sender.ModifierKeys)
+        Dim mouseKey As Integer = GetMouseKey(sender.ModifierKeys)
         ' Unless mouse key value 3 is returned, an object that belongs to a figure is handled as
         ' that figure (type 6).
-        If ibperaa <> 3 Then
+        If mouseKey <> 3 Then
             GetFigureNumber(CurrentDrawingIndex, FoundObjectRow, DragFigure)
             If DragFigure > 0 Then
                 FoundObjectType = 6
