@@ -839,10 +839,10 @@ ErrorHandler:
                     SetMousePointer(93)
                     Exit Sub
                 ElseIf SetDimension.CircleRadius.OnOff = True Then
-                    SetMousePointer(92)
+                    SetMousePointer(RadiusCursor)
                     Exit Sub
                 ElseIf SetDimension.CircleAngle.OnOff = True Then
-                    SetMousePointer(94)
+                    SetMousePointer(AngleCursor)
                     Exit Sub
                 End If
             Case Is = 5
@@ -905,13 +905,13 @@ ErrorHandler:
                 Exit Sub
             Case Is = 14 'elevation point dimension
                 If SetDimension.PointRadius.OnOff = True And SetDimension.Elevation.OnOff = True Then
-                    SetMousePointer(92)
+                    SetMousePointer(RadiusCursor)
                     Exit Sub
                 ElseIf SetDimension.PointRadius.OnOff = True Then
-                    SetMousePointer(92)
+                    SetMousePointer(RadiusCursor)
                     Exit Sub
                 ElseIf SetDimension.Elevation.OnOff = True Then
-                    SetMousePointer(96)
+                    SetMousePointer(ElevationCursor)
                     Exit Sub
                 End If
         End Select
