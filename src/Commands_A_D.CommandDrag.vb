@@ -154,7 +154,7 @@ StepOne:        'Find Object to Drag
                             ' While a fence selection is active, DragObjectRow, HighlightObject
                             ' and DragFigure all point at the scratch row 1. Mouse state is
                             ' cleared so the next click starts a fresh step.
-                            DragObjectType = 6
+                            DragObjectType = FREEHAND
                             DragObjectRow = 1
                             HighlightObject = 1
                             DragFigure = 1
