@@ -992,7 +992,7 @@ Partial Module DrawObjects
 
                                     Case Is = 39
                                         If SetDimension.PointRadius.OnOff Then
-                                            pt.radius = CType(SetDimension.PointRadius.Value, Single)
+                                            pt.radius = SetDimension.PointRadius.Value
                                         Else
                                             pt.radius = CType(Sqrt((pt.x1 - CursorX) ^ 2 + (pt.y1 - CursorY) ^ 2), Single)
                                             SetDimension.PointRadius.Value = StrgNum(pt.radius)
@@ -1028,7 +1028,7 @@ Partial Module DrawObjects
                                             Case Is = 3
                                                 Dim cp As ObjectType = c
                                                 If SetDimension.CircleRadius.OnOff Then
-                                                    cp.radius = CType(SetDimension.CircleRadius.Value, Single)
+                                                    cp.radius = SetDimension.CircleRadius.Value
                                                     Call Arc2PointsRadius(cp.x1, cp.y1, cp.x2, cp.y2, cp.radius, CursorX, CursorY, cp)
                                                 Else
                                                     Call Arc3Points(cp, CursorX, CursorY)

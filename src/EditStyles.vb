@@ -554,7 +554,7 @@ Public Class EditStyles
             .y2 = 5 * scale / 6
             .kc = 1
             .Style = CShort(styleNo)
-            .layer = CShort(Drawings(CurrentDrawingIndex).DrawScreen.Layer)
+            .layer = Drawings(CurrentDrawingIndex).DrawScreen.Layer
         End With
         SetScale(e.Graphics, ScreenX, 0, 0, scale) 'set scale to draw
         oldpen = New Pen(Color.Black)
@@ -1217,7 +1217,7 @@ Public Class EditStyles
         For i = 1 To UBound(Drawings(CurrentDrawingIndex).ObjectArray)
             If (Drawings(CurrentDrawingIndex).ObjectArray(i).kc > 0 And Drawings(CurrentDrawingIndex).ObjectArray(i).Style = ThisStyleRow) Then
                 If CInt(Drawings(CurrentDrawingIndex).ObjectArray(i).kc) <> 6 Then
-                    Drawings(CurrentDrawingIndex).ObjectArray(i).Style = CShort(Drawings(CurrentDrawingIndex).DrawScreen.Style)
+                    Drawings(CurrentDrawingIndex).ObjectArray(i).Style = Drawings(CurrentDrawingIndex).DrawScreen.Style
                 End If
             End If
         Next i

@@ -628,7 +628,7 @@ Public Class Form3d
                             DisposeTextures()
                             For Each aa As Integer In TextureIndexList
                                 If Drawings(CurrentDrawingIndex3D).ObjectArray(aa).bmp IsNot Nothing Then
-                                    TexturesList.Add(New Texture(device, DirectCast(Drawings(CurrentDrawingIndex3D).ObjectArray(aa).bmp, Bitmap), Usage.Dynamic, Pool.Default))
+                                    TexturesList.Add(New Texture(device, Drawings(CurrentDrawingIndex3D).ObjectArray(aa).bmp, Usage.Dynamic, Pool.Default))
                                 Else
                                     TexturesList.Add(Nothing)
                                 End If
@@ -2157,7 +2157,7 @@ Label1002:
 
     Private Sub Button12_Click(sender As Object, e As EventArgs) Handles Button12.Click
         'terrain color
-        Dim oldc As Integer = CType(Drawings(CurrentDrawingIndex3D).DrawScreen.TerrainColor3d, Integer)
+        Dim oldc As Integer = Drawings(CurrentDrawingIndex3D).DrawScreen.TerrainColor3d
         Dim c As Integer
         c = GetColor(oldc)
         If c <> 1 Then
@@ -2176,7 +2176,7 @@ Label1002:
 
     Private Sub Button13_Click(sender As Object, e As EventArgs) Handles Button13.Click
         'bg color
-        Dim oldc As Integer = CType(Drawings(CurrentDrawingIndex3D).DrawScreen.Reserved2, Integer)
+        Dim oldc As Integer = Drawings(CurrentDrawingIndex3D).DrawScreen.Reserved2
         Dim c As Integer
         c = GetColor(oldc)
         If c <> 1 Then

@@ -96,7 +96,7 @@ Partial Public Class FormMain
 
         If started Then
             ' Restores the saved splitter position on every resize.
-            SplitContainer1.SplitterDistance = CInt(globals.Talrarel.Reserved16)
+            SplitContainer1.SplitterDistance = globals.Talrarel.Reserved16
         End If
 
         TabControl1.Top = 0

@@ -131,7 +131,7 @@ Partial Public Class FormMain
 
         If onerrflag Then On Error Resume Next
         Dim x0, x1 As Single
-        x0 = CSng(Drawings(CurrentDrawingIndex).DrawScreen.TerrainToolbar_ChangeElevation)
+        x0 = Drawings(CurrentDrawingIndex).DrawScreen.TerrainToolbar_ChangeElevation
         Dim i, j As Integer
 
         ' Places the input box just right of the first toolbar button. The y position adds up the
@@ -149,7 +149,7 @@ Partial Public Class FormMain
 
         If onerrflag Then On Error Resume Next
         Dim x0, x1 As Single
-        x0 = CSng(Drawings(CurrentDrawingIndex).DrawScreen.TerrainToolbar_SetElevation)
+        x0 = Drawings(CurrentDrawingIndex).DrawScreen.TerrainToolbar_SetElevation
         Dim i, j As Integer
 
         ' Shifts the box past button 1, label 1 and button 2, plus 10 pixels, so it sits next to

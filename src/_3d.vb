@@ -2621,7 +2621,7 @@ Partial Module _3d
         Form3d1.ScaleZNud.Value = CInt(Drawings(DrawingIndex).DrawScreen.Reserved6)
 
 
-        Form3d1.Button12.BackColor = Color.FromArgb(CInt(Drawings(DrawingIndex).DrawScreen.TerrainColor3d))
+        Form3d1.Button12.BackColor = Color.FromArgb(Drawings(DrawingIndex).DrawScreen.TerrainColor3d)
         Form3d1.Button13.BackColor = Color.FromArgb(CInt(Drawings(DrawingIndex).DrawScreen.Reserved2))
         Form3d1.Button1.BackColor = Color.FromArgb(Drawings(DrawingIndex).Reserved1)
         Dim inptvalue As Single

@@ -82,9 +82,9 @@ Module print
         Else    '  Mod V6.0.2
             CornerX = Drawings(CurrentDrawingIndex).Prn.pagecornerx '          Mod V6.0.2
             CornerY = Drawings(CurrentDrawingIndex).Prn.pagecornery '          Mod V6.0.2
-            PAGEWIDTH = CSng(Drawings(CurrentDrawingIndex).Prn.pagewidth) '   Width of printed page in inches  Mod V6.0.2
-            PAGEHEIGHT = CSng(Drawings(CurrentDrawingIndex).Prn.pageheight) '   Height of printed page in inches  Mod V6.0.2
-            SCALERATIO = CSng(Drawings(CurrentDrawingIndex).Prn.pagescaleratio) '   Scale of printed page   Mod V6.0.2
+            PAGEWIDTH = Drawings(CurrentDrawingIndex).Prn.pagewidth '   Width of printed page in inches  Mod V6.0.2
+            PAGEHEIGHT = Drawings(CurrentDrawingIndex).Prn.pageheight '   Height of printed page in inches  Mod V6.0.2
+            SCALERATIO = Drawings(CurrentDrawingIndex).Prn.pagescaleratio '   Scale of printed page   Mod V6.0.2
         End If
 
         Dim pagewidthin, pageheightin As Single
@@ -130,7 +130,7 @@ Module print
             PrintDrawScreen.CornerX = printerpagecol * SCALERATIO * PAGEWIDTH + CornerX - PrintBLX * SCALERATIO / x_dpi '        Mod V6.0.2
             PrintDrawScreen.CornerY = printerpagerow * SCALERATIO * PAGEHEIGHT + CornerY '   Mod V6.0.2  Don't extract y_dpi, odd page number fix
         End If
-        PrintDrawScreen.Units = CShort(Drawings(CurrentDrawingIndex).Prn.units)
+        PrintDrawScreen.Units = Drawings(CurrentDrawingIndex).Prn.units
         PrintDrawScreen.GridOffOn = CShort(CInt(Drawings(CurrentDrawingIndex).Prn.GridLines))
         PrintDrawScreen.GridIncrement = Drawings(CurrentDrawingIndex).Prn.GridIncrement
 
