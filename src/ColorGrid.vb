@@ -310,13 +310,13 @@ Public Class ColorPanel
                     SelectedColor = ColorList(ColorValue)
                 Case Is < r.Bottom + 5 + r.Height + Border2
                     ' Keeps RGB and replaces only alpha.
-                    SelectedColor = Color.FromArgb(CInt(val), SelectedColor)
+                    SelectedColor = Color.FromArgb(val, SelectedColor)
                 Case Is < r.Bottom + 5 + 2 * (r.Height + Border2)
-                    SelectedColor = Color.FromArgb(CInt(SelectedColor.A), CInt(val), CInt(SelectedColor.G), CInt(SelectedColor.B))
+                    SelectedColor = Color.FromArgb(CInt(SelectedColor.A), val, CInt(SelectedColor.G), CInt(SelectedColor.B))
                 Case Is < r.Bottom + 5 + 3 * (r.Height + Border2)
-                    SelectedColor = Color.FromArgb(CInt(SelectedColor.A), CInt(SelectedColor.R), CInt(val), CInt(SelectedColor.B))
+                    SelectedColor = Color.FromArgb(CInt(SelectedColor.A), CInt(SelectedColor.R), val, CInt(SelectedColor.B))
                 Case Is < r.Bottom + 5 + 4 * (r.Height + Border2)
-                    SelectedColor = Color.FromArgb(CInt(SelectedColor.A), CInt(SelectedColor.R), CInt(SelectedColor.G), CInt(val))
+                    SelectedColor = Color.FromArgb(CInt(SelectedColor.A), CInt(SelectedColor.R), CInt(SelectedColor.G), val)
             End Select
 
 

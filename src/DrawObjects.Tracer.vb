@@ -845,7 +845,7 @@ Partial Module DrawObjects
                                         ' 1 means the cursor is as far from the kept end as the
                                         ' other end is.
                                         s1 = SpiralLength / maxspirallength
-                                        s2 = CSng(s1)
+                                        s2 = s1
                                         n1yb = 2 * LastZ
                                         n2yb = 2 * LastYbar
                                         ' n / (-2 / s1) + n / 2 equals n * (1 - s1) / 2, and n is
@@ -854,7 +854,7 @@ Partial Module DrawObjects
                                         ' s1 = 1 gives 0.
                                         n1yb = CSng(n1yb / (-2.0 / s1) + n1yb / 2)
                                         n2yb = CSng(n2yb / (-2.0 / s2) + n2yb / 2)
-                                        BarSize = CSng(s1)
+                                        BarSize = s1
                                         CalcMatrix(s, 1, 0, s1, 0, 0, s2, n1yb, n2yb, BarSize, grade)
                                         Call DrawTracerObjectHightlights(axistype, gr)
                                         Call DrawObject(2, axistype, CurrentDrawingIndex, s, gr, selectpen, m4, l4, scaleylw, viewcornerh, viewcornerv, False)

@@ -192,7 +192,7 @@ Public Class EditLayers
         newcolor = GetColor(TempLayers(CurLayer).layercolor)
         ' An opaque ARGB value has its top bit set and is negative as an Integer. Only results
         ' below 1 are stored.
-        If newcolor < 1 Then TempLayers(CurLayer).layercolor = CInt(newcolor)
+        If newcolor < 1 Then TempLayers(CurLayer).layercolor = newcolor
         UpdateLayerDisplay()
     End Sub
     Private Sub TextBox1_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox1.TextChanged
