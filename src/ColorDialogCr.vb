@@ -299,11 +299,10 @@ Public Class ColorDialogCr
         Dim itm As String = CustomList.Items(e.Index).ToString
         Dim splits() As String = Split(itm, "|")
         Dim clr As Color = Color.FromArgb(CInt(splits(1)))
-        Dim qcolor As Color = clr
         Dim contrastColor As Color = Color.White
         ' The text turns black only when R+G+B exceeds 504. Yellow (255+255+0 = 510) gets black
         ' text here but white text in the combo boxes, whose cutoff is 540.
-        If CInt(qcolor.R) + qcolor.G + qcolor.B > 240 + 240 + 24 Then
+        If CInt(clr.R) + clr.G + clr.B > 240 + 240 + 24 Then
             contrastColor = Color.Black
         End If
         Using fillbrush As New SolidBrush(clr)

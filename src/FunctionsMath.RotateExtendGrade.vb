@@ -97,9 +97,7 @@ Partial Module FunctionsMath
         Modulo = x - y * ip1
     End Function
     Public Function Properangle(ByVal x As Single) As Single
-        Dim w As Single
-        w = Modulo(x, CSng(2 * System.Math.PI))
-        Return w
+        Return Modulo(x, CSng(2 * System.Math.PI))
     End Function
     Public Sub LineCoef(ByRef a As Single, ByRef b As Single, ByRef c As Single, ByVal linep1x As Single, ByVal linep1y As Single, ByVal linep2x As Single, ByVal linep2y As Single)
         If onerrflag Then On Error Resume Next
