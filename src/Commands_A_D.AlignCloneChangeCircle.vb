@@ -499,7 +499,7 @@ Partial Module Commands_A_D
         ' A full circle runs from angle 0 to 2*pi, so PC and PT come out at the same point.
         With c
             .betapc = 0
-            .betapt = 6.2831855F
+            .betapt = TWOPI
             CalcCircleCoords(.x3, .y3, .radius, .betapc, .x1, .y1)
             CalcCircleCoords(.x3, .y3, .radius, .betapt, .x2, .y2)
             ' Both ends are set to z 0, whatever z the radius point had.

@@ -424,11 +424,11 @@ errorexit:
                             betac = betac + Math.PI
                         End If
                         If divisionobject.y3 > CursorY Then
-                            betac = betac + 6.2831855F
+                            betac = betac + TWOPI
                         End If
                         ' After both corrections the angle can pass 2π, so it is wrapped back
                         ' once.
-                        If betac > 6.2831855F Then betac = betac - 6.2831855F
+                        If betac > TWOPI Then betac = betac - TWOPI
                         'get divisoin P
                         divisionobject.betapt = betac
                         divisionx = divisionobject.radius * Math.Cos(divisionobject.betapt) + divisionobject.x3
@@ -525,7 +525,7 @@ errorexit:
             ' Sweep from betapt to betapc, wrapping through 2π when betapc is the smaller.
             ' Example: betapt 6.0, betapc 0.5 gives 0.5 + 6.2832 - 6.0 = 0.783.
             If .betapc < .betapt Then
-                betalen = .betapc + 6.2831855F - .betapt
+                betalen = .betapc + TWOPI - .betapt
             Else
                 betalen = .betapc - .betapt
             End If
@@ -548,7 +548,7 @@ errorexit:
             End If
 
             If .betapc < .betapt Then
-                dzb = .betapc + 6.2831855F - .betapt
+                dzb = .betapc + TWOPI - .betapt
             Else
                 dzb = .betapc - .betapt
             End If

@@ -146,11 +146,11 @@ Partial Module Commands_A_D
                             ' A full circle is stored with betapt = 2π and betapc = 0. It is
                             ' treated as a 2π sweep ending at 2π, so the steps below walk down
                             ' from 2π.
-                            If .betapt = 6.2831855F And .betapc = 0 Then
-                                tot_ang = 6.2831855F
-                                .betapc = 6.2831855F
+                            If .betapt = TWOPI And .betapc = 0 Then
+                                tot_ang = TWOPI
+                                .betapc = TWOPI
                             ElseIf tot_ang < 0 And .betapt > .betapc Then
-                                tot_ang = (.betapc + 6.2831855F) - .betapt
+                                tot_ang = (.betapc + TWOPI) - .betapt
                             End If
                             ' zline is the rise per radian, so each piece rises (z2 - z1) /
                             ' numseg. Example: a rise of 6 over π rad in 3 pieces gives 6/π per
@@ -162,7 +162,7 @@ Partial Module Commands_A_D
                                 .betapt = .betapc - (1.0# / numseg * tot_ang)
                                 ' Keeps the angle in 0..2π after a step passes below zero.
                                 If .betapt < 0 Then
-                                    .betapt = .betapt + 6.2831855F
+                                    .betapt = .betapt + TWOPI
                                 End If
                                 .x2 = (.radius * Cos(.betapt)) + .x3
                                 .y2 = (.radius * Sin(.betapt)) + .y3
@@ -192,7 +192,7 @@ Partial Module Commands_A_D
                             FoundObject = Drawings(CurrentDrawingIndex).ObjectArray(FoundObjectRow)
                             .betapt = .betapc - (1.0# / numseg * tot_ang)
                             If .betapt < 0 Then
-                                .betapt = .betapt + 6.2831855F
+                                .betapt = .betapt + TWOPI
                             End If
                             .x2 = (.radius * Cos(.betapt)) + .x3
                             .y2 = (.radius * Sin(.betapt)) + .y3

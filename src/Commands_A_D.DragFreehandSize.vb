@@ -109,12 +109,12 @@ Partial Module Commands_A_D
                         ' Example: betapc=6.0 and betapt=0.5 give 3.25. Example: betapc=0.5 and
                         ' betapt=6.0 give (12.28+0.5)/2=6.39, wrapped to 0.11.
                         If thisDragData.dragobject.betapc < thisDragData.dragobject.betapt Then
-                            tx = thisDragData.dragobject.betapt + 6.2831855F
+                            tx = thisDragData.dragobject.betapt + TWOPI
                         Else
                             tx = thisDragData.dragobject.betapt
                         End If
                         ty = (tx + thisDragData.dragobject.betapc) / 2
-                        If ty > 6.2831855F Then ty = ty - 6.2831855F
+                        If ty > TWOPI Then ty = ty - TWOPI
                         ' Puts the arc's midpoint on the cursor. Start, end and centre all move by
                         ' the same delta, so the radius and both angles stay as they were.
                         spirdeltax = thisDragData.dragoverx - (thisDragData.dragobject.x3 + (thisDragData.dragobject.radius * Cos(ty)))

@@ -592,13 +592,13 @@ Partial Module Commands_A_D
                         bMinus = c.betapc - (SetDimension.CircleAngle.Value * 0.017453293)
                         ' A single wrap step keeps the angle within 0 to 2 pi only while the
                         ' offset is under a full turn.
-                        If bMinus > 6.2831855F Then bMinus -= 6.2831855F
-                        If bMinus < 0.0 Then bMinus += 6.2831855F
+                        If bMinus > TWOPI Then bMinus -= TWOPI
+                        If bMinus < 0.0 Then bMinus += TWOPI
                         CalcCircleCoords(c.x3, c.y3, c.radius, bMinus, newx, newy)
                         distanceMinus = (newx - CursorX) ^ 2 + (newy - CursorY) ^ 2
                         bPlus = c.betapc + (SetDimension.CircleAngle.Value * 0.017453293)
-                        If bPlus > 6.2831855F Then bPlus -= 6.2831855F
-                        If bPlus < 0.0 Then bPlus += 6.2831855F
+                        If bPlus > TWOPI Then bPlus -= TWOPI
+                        If bPlus < 0.0 Then bPlus += TWOPI
                         CalcCircleCoords(c.x3, c.y3, c.radius, bPlus, newx, newy)
                         distancePlus = (newx - CursorX) ^ 2 + (newy - CursorY) ^ 2
                         If distanceMinus < distancePlus Then

@@ -166,14 +166,14 @@ Partial Module Commands_A_D
             ' start angle 0 with 90 degrees gives 3π/2 (after wrapping) and π/2.
             sa1 = c.betapc - SetDimension.CircleAngle.Value * 0.017453293
             ' Each candidate is wrapped into the 0 to 2π range once.
-            If sa1 > 6.2831855F Then sa1 = sa1 - 6.2831855F
-            If sa1 < 0 Then sa1 = sa1 + 6.2831855F
+            If sa1 > TWOPI Then sa1 = sa1 - TWOPI
+            If sa1 < 0 Then sa1 = sa1 + TWOPI
             Call CalcCircleCoords(c.x3, c.y3, c.radius, sa1, dx1, dy1)
             dSA1 = (dx1 - CursorX) ^ 2 + (dy1 - CursorY) ^ 2
 
             sa2 = c.betapc + SetDimension.CircleAngle.Value * 0.017453293
-            If sa2 > 6.2831855F Then sa2 = sa2 - 6.2831855F
-            If sa2 < 0 Then sa2 = sa2 + 6.2831855F
+            If sa2 > TWOPI Then sa2 = sa2 - TWOPI
+            If sa2 < 0 Then sa2 = sa2 + TWOPI
             Call CalcCircleCoords(c.x3, c.y3, c.radius, sa2, dx2, dy2)
             dSA2 = (dx2 - CursorX) ^ 2 + (dy2 - CursorY) ^ 2
 

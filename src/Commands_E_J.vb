@@ -1198,7 +1198,7 @@ GetLine:
                             extendincrement = c.betapc - FirstBetaDirection * extendincrement
                             ' Only results below zero are wrapped, by adding 2π. A value above 2π
                             ' is passed on unchanged.
-                            If extendincrement < 0 Then extendincrement = extendincrement + 6.2831855F
+                            If extendincrement < 0 Then extendincrement = extendincrement + TWOPI
                             CalcCircleCoords(c.x3, c.y3, c.radius, extendincrement, CursorX, CursorY)
                         End If
                         CalcCircleAngle(CursorX, CursorY, c.x3, c.y3, c.betapt)

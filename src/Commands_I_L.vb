@@ -117,11 +117,11 @@ Module Commands_I_L
         ' Turns a survey azimuth (clockwise from north, +Y) into a math angle (counterclockwise
         ' from +X) as 2π − az + π/2. Azimuth 90° gives 2π, which is reduced to 0, so the point
         ' lands on +X. Azimuth 0 gives 2.5π, which is reduced to π/2, so the point lands on +Y.
-        lAzimuth = 6.2831855F - lAzimuth + 1.5707964F
+        lAzimuth = TWOPI - lAzimuth + 1.5707964F
         ' Only values at or above 2π are reduced. An input above 2.5π leaves a negative angle,
         ' which Cos and Sin still handle.
-        Do While lAzimuth >= 6.2831855F
-            lAzimuth = lAzimuth - 6.2831855F
+        Do While lAzimuth >= TWOPI
+            lAzimuth = lAzimuth - TWOPI
         Loop
         ' The distance is measured from l.x1/l.y1, so callers must have the start point in l
         ' before calling. Only X and Y are set; CursorZ keeps its value.

@@ -25,14 +25,14 @@ Partial Module DrawObjects
 
                 ' Only exactly 0 to 2*pi counts as a full turn. Otherwise the curve runs from
                 ' betapt to betapc, wrapping past 2*pi when the end would lie before the start.
-                If TheObject.betapc = 0 And TheObject.betapt = 6.2831855F Then
+                If TheObject.betapc = 0 And TheObject.betapt = TWOPI Then
                     BetaEndX = TheObject.betapt
                     BetaStart = TheObject.betapc
                 Else
                     BetaEndX = TheObject.betapc
                     BetaStart = TheObject.betapt
                     If BetaStart > BetaEndX Then
-                        BetaEndX = BetaEndX + 6.2831855F
+                        BetaEndX = BetaEndX + TWOPI
                     End If
                 End If
 
@@ -95,7 +95,7 @@ Partial Module DrawObjects
 
                     ' Here a betapc under 0.01 still counts as a full circle, while the polyline
                     ' branches need exactly 0.
-                    If TheObject.betapc < 0.01 And TheObject.betapt = 6.2831855F Then
+                    If TheObject.betapc < 0.01 And TheObject.betapt = TWOPI Then
                         Start = 0
                         sweep = 360
                         g.DrawArc(p, TheObject.x3 - TheObject.radius, yoffset - (TheObject.y3 + TheObject.radius), DiameterX, DiameterX, Start, sweep)
@@ -130,13 +130,13 @@ Partial Module DrawObjects
                     Dim BetaEndY As Single, BetaZoom As Single
                     Dim EndX As Single, EndY As Single
 
-                    If TheObject.betapc = 0 And TheObject.betapt = 6.2831855F Then
+                    If TheObject.betapc = 0 And TheObject.betapt = TWOPI Then
                         BetaEndX = TheObject.betapt
                         BetaStart = TheObject.betapc
                     Else
                         BetaEndX = TheObject.betapc
                         BetaStart = TheObject.betapt
-                        If BetaStart > BetaEndX Then BetaEndX += 6.2831855F
+                        If BetaStart > BetaEndX Then BetaEndX += TWOPI
                     End If
 
                     BetaPolyline = 0.1

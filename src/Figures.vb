@@ -494,9 +494,9 @@ ch1:
                                 ds = Drawings(CurrentDrawingIndex).DrawScreen.CRScale / (400 * .radius)
                             End If
                             If ds < 0.01 Then ds = 0.01
-                            ' 6.2831855F is 2π as a Single. A full circle is walked from 0 to 2π
+                            ' TWOPI is 2π as a Single. A full circle is walked from 0 to 2π
                             ' with a positive step, whatever the current point.
-                            If .betapc = 0 And .betapt = 6.2831855F Then
+                            If .betapc = 0 And .betapt = TWOPI Then
                                 da = .betapc
                                 x4 = .betapt
                                 x2c = 1
@@ -514,12 +514,12 @@ ch1:
                                 If dist2 < dist1 Then
                                     da = .betapc
                                     x4 = .betapt
-                                    If da < x4 Then da = da + 6.2831855F
+                                    If da < x4 Then da = da + TWOPI
                                     x2c = -1
                                 Else
                                     da = .betapt
                                     x4 = .betapc
-                                    If da > x4 Then x4 = x4 + 6.2831855F
+                                    If da > x4 Then x4 = x4 + TWOPI
                                     x2c = 1
                                 End If
                             End If

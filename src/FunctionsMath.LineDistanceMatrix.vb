@@ -289,11 +289,11 @@ Partial Module FunctionsMath
                         thisobject.x3 = thisobject.x3 * aa + thisobject.y3 * cc + ee
                         thisobject.y3 = x1temp * bb + thisobject.y3 * dd + ff
 
-                        ' A full circle is marked by betapc = 0 and betapt = 6.2831855F (2*pi as a
+                        ' A full circle is marked by betapc = 0 and betapt = TWOPI (2*pi as a
                         ' Single). The test is an exact float compare, so a full circle must store
                         ' exactly this constant. Its end points are then put back at the centre
                         ' plus radius along x rather than transformed.
-                        If ((thisobject.betapc = 0) And (thisobject.betapt = 6.2831855F)) Then
+                        If ((thisobject.betapc = 0) And (thisobject.betapt = TWOPI)) Then
                             'Coincident point - special case, do not calculate
                             thisobject.x2 = thisobject.x3 + thisobject.radius
                             thisobject.y2 = thisobject.y3
@@ -328,14 +328,14 @@ Partial Module FunctionsMath
                             '************************************************
                             'Keep both beta angles within 0 to 2*pi
                             If thisobject.betapc < 0 Then
-                                thisobject.betapc = 6.2831855F + thisobject.betapc
-                            ElseIf thisobject.betapc > 6.2831855F Then
-                                thisobject.betapc = thisobject.betapc - 6.2831855F
+                                thisobject.betapc = TWOPI + thisobject.betapc
+                            ElseIf thisobject.betapc > TWOPI Then
+                                thisobject.betapc = thisobject.betapc - TWOPI
                             End If
                             If thisobject.betapt < 0 Then
-                                thisobject.betapt = 6.2831855F + thisobject.betapt
-                            ElseIf thisobject.betapt > 6.2831855F Then
-                                thisobject.betapt = thisobject.betapt - 6.2831855F
+                                thisobject.betapt = TWOPI + thisobject.betapt
+                            ElseIf thisobject.betapt > TWOPI Then
+                                thisobject.betapt = thisobject.betapt - TWOPI
                             End If
                         End If
 
@@ -353,7 +353,7 @@ Partial Module FunctionsMath
                         CalcMatrix2(cmbeta, ee, ff, thisobject.x1, thisobject.y1)
                         CalcMatrix2(cmbeta, ee, ff, thisobject.x2, thisobject.y2)
 
-                        If ((thisobject.betapc = 0) And (thisobject.betapt = 6.2831855F)) Then
+                        If ((thisobject.betapc = 0) And (thisobject.betapt = TWOPI)) Then
                             'Coincident point - special case, do not calculate
                             thisobject.x2 = thisobject.x3 + thisobject.radius
                             thisobject.y2 = thisobject.y3
@@ -374,7 +374,7 @@ Partial Module FunctionsMath
                         thisobject.x3 = thisobject.x3 * aa + thisobject.y3 * cc + ee
                         thisobject.y3 = x1temp * bb + thisobject.y3 * dd + ff
 
-                        If ((thisobject.betapc = 0) And (thisobject.betapt = 6.2831855F)) Then
+                        If ((thisobject.betapc = 0) And (thisobject.betapt = TWOPI)) Then
                             'Coincident point - special case, do not calculate
                             thisobject.x2 = thisobject.x3 + thisobject.radius
                             thisobject.y2 = thisobject.y3
@@ -399,7 +399,7 @@ Partial Module FunctionsMath
                                     TOMSWAP(thisobject.z1, thisobject.z2)
                             End Select
 
-                            If ((thisobject.betapc = 0) And (thisobject.betapt = 6.2831855F)) Then
+                            If ((thisobject.betapc = 0) And (thisobject.betapt = TWOPI)) Then
                                 'Coincident point - special case, do not calculate
                             Else
                                 CalcCircleAngle(thisobject.x1, thisobject.y1, thisobject.x3, thisobject.y3, beta2)
@@ -433,8 +433,8 @@ Partial Module FunctionsMath
                         ' 0..2*pi. With z3 = 0.5 and cmbeta = 1, the result is -0.5 + 6.283 =
                         ' 5.783.
                         x1temp = thisobject.z3 - cmbeta
-                        If (x1temp >= 6.2831855F) Then x1temp = x1temp - 6.2831855F
-                        If (x1temp < 0) Then x1temp = x1temp + 6.2831855F
+                        If (x1temp >= TWOPI) Then x1temp = x1temp - TWOPI
+                        If (x1temp < 0) Then x1temp = x1temp + TWOPI
                         thisobject.z3 = x1temp
 
                     Case Else

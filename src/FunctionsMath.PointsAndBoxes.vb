@@ -482,7 +482,7 @@ Partial Module FunctionsMath
         ' betapc = 0 together with betapt = 6.2831855 (2π as Single) marks a full circle, and the
         ' test is exact equality. Full circles use FindMouseDownX/Y, while arcs use
         ' foundpointx/foundpointy.
-        If thisobject.betapc = 0 And thisobject.betapt = 6.2831855F Then 'implies it is a complete circle
+        If thisobject.betapc = 0 And thisobject.betapt = TWOPI Then 'implies it is a complete circle
             PXC = CheckZero(thisobject.x3 - FindMouseDownX)
             PYC = CheckZero(thisobject.y3 - FindMouseDownY)
             TANFI = Math.Atan(PYC / PXC)
@@ -498,12 +498,12 @@ Partial Module FunctionsMath
             ' PXC.
             TANFI = Math.Atan(PYC / PXC)
             If TANFI < 0 Then
-                TANFI = TANFI + 6.2831855F ' take mod 2PI
+                TANFI = TANFI + TWOPI ' take mod 2PI
             End If
             ' Determine if selected point is past 180 degrees
             If PXC > 0 Then ' point is in quadrant 2 or 3
                 TANFI = TANFI + Math.PI ' take mod 2PI with the real beta1c angle
-                If TANFI > 6.2831855F Then TANFI = TANFI - 6.2831855F
+                If TANFI > TWOPI Then TANFI = TANFI - TWOPI
                 ' An angle within 0.01 of betapc marks the start end. Otherwise the point is taken
                 ' as the betapt end, and the step runs the other way.
                 If Math.Abs(TANFI - thisobject.betapc) > 0.01 Then ' means it's beta2c now
@@ -540,7 +540,7 @@ Partial Module FunctionsMath
     Public Sub CalcCircleDelta(ByVal ThisBetaPC As Single, ByRef thisbeta As Single)
         If onerrflag Then On Error Resume Next
         If thisbeta > ThisBetaPC + 0.0001 Then
-            thisbeta = ThisBetaPC + 6.2831855F - thisbeta
+            thisbeta = ThisBetaPC + TWOPI - thisbeta
         Else
             thisbeta = ThisBetaPC - thisbeta
         End If
@@ -550,8 +550,8 @@ Partial Module FunctionsMath
         If onerrflag Then On Error Resume Next
         Dim radi As Single
         Dim dz, fi As Single
-        If thisobject.betapc = 0 And thisobject.betapt = 6.2831855F Then
-            radi = 6.2831855F
+        If thisobject.betapc = 0 And thisobject.betapt = TWOPI Then
+            radi = TWOPI
         Else
             radi = thisobject.betapt
             CalcCircleDelta(thisobject.betapc, radi)
@@ -565,7 +565,7 @@ Partial Module FunctionsMath
         If thisobject.betapc > fi Then
             GCPpz1 = thisobject.z1 + (dz * (thisobject.betapc - fi) / CheckZero(radi))
         Else
-            GCPpz1 = thisobject.z1 + (dz * (thisobject.betapc + 6.2831855F - fi) / CheckZero(radi))
+            GCPpz1 = thisobject.z1 + (dz * (thisobject.betapc + TWOPI - fi) / CheckZero(radi))
         End If
 
     End Sub

@@ -406,7 +406,7 @@ Partial Friend Module FunctionsMath
             alpha += PI
         End If
 
-        If alpha > 6.2831855F Then alpha -= 6.2831855F
+        If alpha > TWOPI Then alpha -= TWOPI
         ' X,Y COORDS OF PT ON CIRCUMFERENCE
 
         thistan = System.Math.Atan(CirDistY / CirDistX)
@@ -496,7 +496,7 @@ Partial Friend Module FunctionsMath
         'ALWAYS CALC FROM GREATER TO LESSER
         Cbeta = c.betapc
         ' Lifts betapc above the cut angle so the difference below is not negative.
-        If Cbeta < ptbeta Then Cbeta += 6.2831855F
+        If Cbeta < ptbeta Then Cbeta += TWOPI
 
         'FIX 1
         'BUG REPORT GONE IF ACTUAL ANGLE IS LARGER BECAUSE OF PHANTOM LINEOBJECTCHECK NOT FOUND
@@ -553,7 +553,7 @@ Partial Friend Module FunctionsMath
                     arcendptb = c.betapt
                 End If
                 If arcendptb1 < arcendptb Then
-                    arcendptb1 += 6.2831855F
+                    arcendptb1 += TWOPI
 
                 End If
                 'IN COMMAND IS CODED atx thicky ctny
@@ -598,7 +598,7 @@ Partial Friend Module FunctionsMath
                     arcendpta1 = ptbeta
                 Else
                     arcendptb1 = c.betapt
-                    arcendpta1 = ptbeta + 6.2831855F
+                    arcendpta1 = ptbeta + TWOPI
                 End If
                 ' c holds the second arc until the reload below.
                 c = Drawings(CurrentDrawingIndex).ObjectArray(SecondObjectRow)
@@ -609,7 +609,7 @@ Partial Friend Module FunctionsMath
                     If c.betapt < c.betapc Then
                         arcendptb2 = c.betapc
                     Else
-                        arcendptb2 = c.betapc + 6.2831855F
+                        arcendptb2 = c.betapc + TWOPI
                     End If
                     arcendpta2 = ptbeta
                 ElseIf Sign(ax) <> Sign(cx) And Sign(ay) <> Sign(cy) Then
@@ -617,7 +617,7 @@ Partial Friend Module FunctionsMath
                     'TEST IF cendptb IS TRIMMED OUT CLOSER TO BETAPC
                     'CASE FOR NOT TRIM TOO FAR
                     If c.betapt > c.betapc Then
-                        c.betapc += 6.2831855F
+                        c.betapc += TWOPI
                     End If
                     'TEST IF IT IS IN BETAT OR BETAPC & RESET ANGLES
 
@@ -627,7 +627,7 @@ Partial Friend Module FunctionsMath
                     ' midpta is the angle half a circle from the cut point, wrapped back into one
                     ' turn.
                     midpta = ptbeta + PI
-                    If midpta > 6.2831855F Then midpta -= 6.2831855F
+                    If midpta > TWOPI Then midpta -= TWOPI
                     If System.Math.Abs(c.betapt - midpta) < 0.0001 Then
                         arcendptb2 = c.betapt
                         arcendpta2 = c.betapc
@@ -642,7 +642,7 @@ Partial Friend Module FunctionsMath
                     If c.betapt < c.betapc Then
                         arcendpta2 = ptbeta
                     Else
-                        arcendpta2 = ptbeta + 6.2831855F
+                        arcendpta2 = ptbeta + TWOPI
                     End If
                     'END NEW ROUTINE
                     '----------------------------------------------
