@@ -372,16 +372,16 @@ Public Class ColorDialogCr
         If onerrflag = True Then On Error Resume Next
 
         Using b As SolidBrush = New SolidBrush(CType(KnownColorsCb.Items(e.Index), Color))
-        With e.Graphics
-            .FillRectangle(b, e.Bounds)
-            If CInt(b.Color.R) + b.Color.G + b.Color.B > 210 + 210 + 120 Then
-                .DrawString(CType(KnownColorsCb.Items(e.Index), Color).Name, KnownColorsCb.Font, Brushes.Black, e.Bounds.X + 2, e.Bounds.Y + 2)
-            Else
-                .DrawString(CType(KnownColorsCb.Items(e.Index), Color).Name, KnownColorsCb.Font, Brushes.White, e.Bounds.X + 2, e.Bounds.Y + 2)
+            With e.Graphics
+                .FillRectangle(b, e.Bounds)
+                If CInt(b.Color.R) + b.Color.G + b.Color.B > 210 + 210 + 120 Then
+                    .DrawString(CType(KnownColorsCb.Items(e.Index), Color).Name, KnownColorsCb.Font, Brushes.Black, e.Bounds.X + 2, e.Bounds.Y + 2)
+                Else
+                    .DrawString(CType(KnownColorsCb.Items(e.Index), Color).Name, KnownColorsCb.Font, Brushes.White, e.Bounds.X + 2, e.Bounds.Y + 2)
 
-            End If
+                End If
 
-        End With
+            End With
         End Using
 
     End Sub

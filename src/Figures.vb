@@ -360,12 +360,8 @@ ch1:
                                 End Select
                                 Select Case .kc
                                     Case 3
-                                        Dim tx As Single = x1
-                                        Dim ty As Single = y1
-                                        x1 = x2
-                                        y1 = y2
-                                        x2 = tx
-                                        y2 = ty
+                                        TOMSWAP(x1, x2)
+                                        TOMSWAP(y1, y2)
                                 End Select
                             End With
 

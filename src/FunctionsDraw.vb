@@ -1768,15 +1768,9 @@ nextobj1:
                                     End If
                                 Case 2, 3
                                     If tempnextobjecttype = 3 Then
-                                        Dim swapx As Single = r2.x1
-                                        Dim swapy As Single = r2.y1
-                                        Dim swapz As Single = r2.z1
-                                        r2.x1 = r2.x2
-                                        r2.y1 = r2.y2
-                                        r2.z1 = r2.z2
-                                        r2.x2 = swapx
-                                        r2.y2 = swapy
-                                        r2.z2 = swapz
+                                        TOMSWAP(r2.x1, r2.x2)
+                                        TOMSWAP(r2.y1, r2.y2)
+                                        TOMSWAP(r2.z1, r2.z2)
                                     End If
                                     If Math.Abs(r2.x1 - tempxpxc) < predictlength And Math.Abs(r2.y1 - temypxc) < predictlength Then
                                         pxfa = temxpxc

@@ -72,7 +72,7 @@ Partial Module _3d
                         o = Drawings(ThisDrawingIndex).ObjectArray(rowsf(i + 1))
                     End If
                     Select Case o.kc 'set next segment to go the right way
-                        Case 3 : ddx = o.x1 : ddy = o.y1 : ddz = o.z1 : o.x1 = o.x2 : o.y1 = o.y2 : o.z1 = o.z2 : o.x2 = ddx : o.y2 = ddy : o.z2 = ddz
+                        Case 3 : TOMSWAP(o.x1, o.x2) : TOMSWAP(o.y1, o.y2) : TOMSWAP(o.z1, o.z2)
                     End Select
                     ' Distances are compared squared. The 0.00001 threshold means ends within
                     ' about 0.0032 units count as joined.
