@@ -227,6 +227,19 @@ errorexit:
                     Exit Sub
                 End If
                 GetFigureNumber(CurrentDrawingIndex, FoundObjectRow, figurenumber)
+                'with Shift, the start point for what is going to be moved is the picked object's
+                'end, for a figure as for a single object
+                If MouseDownShift = 1 Or MouseDownShift = 3 Then
+                    'Get Point on Directional Line or last point on an arc
+                    FindObject(4, 1, exitflag)
+                    If exitflag = True Then Exit Sub
+                    k = CursorX
+                    q = CursorY
+                    t = CursorZ
+                    StartMouseDownX = CursorX
+                    StartMouseDownY = CursorY
+                    StartMouseDownZ = CursorZ
+                End If
                 ' Shift alone (1) or none still selects the whole figure. Higher values act on the
                 ' single object.
                 If figurenumber > 0 And MouseDownShift < 2 Then
@@ -243,19 +256,6 @@ errorexit:
                     af = FoundObjectType
                     SaveOldPosition = FoundObjectRow
                     DragObjectRow = FoundObjectRow
-                    'in this case, set the start point for what is going to be moved to the cursor
-                    'position where the figure was selected
-                    If MouseDownShift = 1 Or MouseDownShift = 3 Then
-                        'Get Point on Directional Line or last point on an arc
-                        FindObject(4, 1, exitflag)
-                        If exitflag = True Then Exit Sub
-                        k = CursorX
-                        q = CursorY
-                        t = CursorZ
-                        StartMouseDownX = CursorX
-                        StartMouseDownY = CursorY
-                        StartMouseDownZ = CursorZ
-                    End If
                 End If
                 'k, q and t hold the point selected with the cursor in step 1
                 'foundpointx holds the endpoint of the object line or arc if shift held down

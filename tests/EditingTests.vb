@@ -106,6 +106,13 @@ Public Class EditingTests
         Assert.Equal({14.0!, 14.0!, -2.0!, 6.0!}, {Obj(16).x1, Obj(16).x2, Obj(16).y1, Obj(16).y2})
         ' The tool starts over: the next press picks anew, nothing is acted on at once.
         Assert.Equal({3, 1, 0}, {MasterCol, ToolSetup.CommandStep, HighlightObject})
+        ' Shift on a figure's member copies the whole figure from that member's picked end.
+        Tool(15) : Press(12, 3) : Press(6, -2)
+        Tool(3)
+        MouseDownShift = 1 : Press(12, 5)
+        MouseDownShift = 0 : Press(20, 10)
+        Dim copy = Drawings(1).ObjectArray.ToList().FindLastIndex(Function(o) o.kc = 1 And o.x1 = o.x2 And o.y2 - o.y1 = 8)
+        Assert.Equal({20.0!, 2.0!, 10.0!}, {Obj(copy).x1, Obj(copy).y1, Obj(copy).y2})
     End Sub
 
     <Fact>
