@@ -330,7 +330,7 @@ Partial Module DrawObjects
     Public Sub DrawFigureTotal(ByVal axistype As Integer, ByVal DrawingIndex As Integer, ByVal thisobjectrow As Integer,
                 ByVal g As System.Drawing.Graphics, ByVal p As Pen,
                 ByVal w As Integer, ByVal h As Integer, ByVal ThisCornerX As Single, ByVal ThisCornerY As Single,
-                ByVal ThisCornerZ As Integer, ByVal ThisScale As Single, ByVal DrawVisible As Boolean)
+                ByVal ThisCornerZ As Single, ByVal ThisScale As Single, ByVal DrawVisible As Boolean)
 
         If onerrflag Then
             On Error Resume Next
