@@ -321,12 +321,12 @@ Module Draw
 
         Dim rect As New System.Drawing.Rectangle(0, 0, g.VisibleClipBounds.Width, g.VisibleClipBounds.Height)
 
+        Using lightBrush As New SolidBrush(Talrarel.CrBackColorLight)
+            g.FillRectangle(lightBrush, rect)
+        End Using
         ' An angle of -90 degrees makes the gradient run vertically.
         Using gradientBrush As New System.Drawing.Drawing2D.LinearGradientBrush(rect, Talrarel.CrBackColorDark, Talrarel.CrBackColorLight, -90.0F)
             g.FillRectangle(gradientBrush, rect)
-        End Using
-        Using lightBrush As New SolidBrush(Talrarel.CrBackColorLight)
-            g.FillRectangle(lightBrush, rect)
         End Using
 
     End Sub

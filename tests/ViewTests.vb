@@ -358,4 +358,16 @@ Public Class ViewTests
         Assert.Equal("Black|-16777216", settings.CustomColor0)
         f.SaveSettingsOnExitToolStripMenuItem.PerformClick()
     End Sub
+
+    ' The layer, style, picture, shape-builder and colour dialogs paint their background from the
+    ' dark colour at the bottom to the light one at the top.
+    <Fact>
+    Public Sub DialogBackgroundRunsFromDarkToLight()
+        Talrarel.CrBackColorDark = Color.DimGray : Talrarel.CrBackColorLight = Color.Gainsboro
+        Using bmp As New Bitmap(40, 100), g = Graphics.FromImage(bmp)
+            DrawGradientFill(g)
+            Assert.InRange(CInt(bmp.GetPixel(20, 1).R), 210, 220)
+            Assert.InRange(CInt(bmp.GetPixel(20, 98).R), 105, 115)
+        End Using
+    End Sub
 End Class
