@@ -13,9 +13,9 @@ Public Class ColorDialogCr
         Me.DoubleBuffered = True
         CancelEvent = True
 
-        ' The setting holds entries joined by commas, and each entry is "name|argb". A name
-        ' containing a comma or a pipe would be split into the wrong fields here and in every
-        ' later Split on "|".
+        ' The setting holds entries joined by commas, and each entry is "name|argb". Saving and
+        ' renaming put a space for a comma or a pipe in a name, which would otherwise be split into
+        ' the wrong fields here and in every later Split on "|".
         Dim CustomColorArray() As String = Split(My.Settings.CustomColor0, ",")
         For cc As Integer = 0 To CustomColorArray.Length - 1
             CustomList.Items.Add(CustomColorArray(cc))
@@ -266,8 +266,9 @@ Public Class ColorDialogCr
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
         If onerrflag = True Then On Error Resume Next
         ' The entry is stored in the same "name|argb" form that the settings string and the Split
-        ' calls expect.
-        Dim customstr As String = CustomText.Text & "|" & SelectedColor.ToArgb.ToString
+        ' calls expect, so a comma or a pipe in the name becomes a space.
+        Dim customname As String = CustomText.Text.Replace(",", " ").Replace("|", " ")
+        Dim customstr As String = customname & "|" & SelectedColor.ToArgb.ToString
         Dim overwizcolor As Boolean = True
         Dim comparecolor As Color
         For cc As Integer = 0 To CustomList.Items.Count - 1
@@ -276,7 +277,7 @@ Public Class ColorDialogCr
             comparecolor = Color.FromArgb(CInt(splits(1)))
             ' A name equal to an existing one (exact, case-sensitive) replaces that entry's color
             ' in place. Any other name, including an empty one, is appended.
-            If CustomText.Text = splits(0) Then overwizcolor = False : CustomList.Items(cc) = customstr : Exit For
+            If customname = splits(0) Then overwizcolor = False : CustomList.Items(cc) = customstr : Exit For
         Next cc
         If overwizcolor = True Then CustomList.Items.Add(customstr)
 
@@ -481,7 +482,7 @@ Public Class ColorDialogCr
             Dim oldname As String = splits(0)
             ' The new name is trimmed, and a blank entry cancels the rename. The entry's ARGB
             ' value is kept unchanged.
-            Dim newname As String = InputBox("Enter the New Name", "Rename Custom Color", oldname).Trim
+            Dim newname As String = InputBox("Enter the New Name", "Rename Custom Color", oldname).Replace(",", " ").Replace("|", " ").Trim
             If newname = "" Then Exit Sub
             newname = newname & "|" & splits(1)
             CustomList.Items(CustomList.SelectedIndex) = newname
