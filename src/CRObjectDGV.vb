@@ -1425,7 +1425,6 @@ Partial Public Class CRObjectDGV
 
 
                 Case "y4"
-                    .y4 = temp
                     Select Case .kc
                         Case 8 'picture
                             dy = temp - .y4

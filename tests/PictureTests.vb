@@ -112,6 +112,22 @@ Public Class PictureTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub PictureY4InTheGridMovesThePicture()
+        Dim row As Integer = MakeDrawing(), dgv = Global.Gartaria.My.MyProject.Forms.FormMain.DgvObject
+        ReDim Talrarel.View3dChanged(8) ' a change marks the drawing's 3D view
+        onerrflag2 = True ' as the start sets it: a redraw that fails ends and lets later ones draw
+        SetUpObjectDGV(row)
+        Dim y4 As Integer = dgv.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = "y4").Index
+        ' y4 from 0 to 2 moves the whole picture up by 2, as y3 and z4 move it.
+        dgv.SaveObjectProperty(2, 2, "", y4)
+        With Drawings(8).ObjectArray(row)
+            Assert.Equal(2.0!, .y4)
+            Assert.Equal(5.0!, .y1)
+            Assert.Equal(3.0!, .y3)
+        End With
+    End Sub
+
     ' The fence is the picture itself, 4 x 2 units, and the dialog asks for 300 pixels across.
     Private Shared Function Export(filterIndex As Integer, ext As String) As String
         MakeDrawing()
