@@ -1583,6 +1583,7 @@ Partial Public Class CRObjectDGV
                             .z2 = .z1 + dz * LengthRatio
                         Case 2
                             CalcCircleData(.radius, .x3, .y3, .x1, .y1, .z1, .betapc, .betapt, .x2, .y2, .z2, ArcLength, ArcText, ArcZ)
+                            dz = .z2 - .z1
                             ArcAngle = ArcLength / .radius
                             dxt = Math.Sqrt(ArcLength * ArcLength + dz * dz)
                             AngleRatio = ArcAngle * temp / dxt
@@ -1592,8 +1593,9 @@ Partial Public Class CRObjectDGV
                                 .betapt = .betapc - AngleRatio
                                 If .betapt < 0.0! Then .betapt = .betapt + 2 * CSng(Math.PI)
                                 CalcCircleCoords(.x3, .y3, .radius, .betapt, .x2, .y2)
+                                dz = dz * temp / dxt
                             End If
-                            .z2 = .z1 + ArcLength * dzt
+                            .z2 = .z1 + dz
                         Case 3, 4, 5, 6
                     End Select
                 Case "Length (xy)"

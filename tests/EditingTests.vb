@@ -174,6 +174,21 @@ Public Class EditingTests
     End Sub
 
     <Fact>
+    Public Sub ObjectGridLengthOfARisingArcKeepsItsGrade()
+        MakeDrawing()
+        ' A quarter turn of radius 5 about (0, 0), from (0, 5) to (5, 0), rising 2.
+        Dim a As ObjectType, row As Integer
+        a.kc = 2 : a.radius = 5 : a.betapc = CSng(Math.PI / 2) : a.y1 = 5 : a.x2 = 5 : a.z2 = 2
+        SaveObject(a, 0, row, False, "", False, 1)
+        SetUpObjectDGV(row)
+        Dim length As Integer = fm.DgvObject.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = "Length (xyz)").Index
+        ' Twice the length (xyz) is a half turn, ending at (0, -5) and rising 4.
+        fm.DgvObject.SaveObjectProperty(2, 2 * Math.Sqrt((2.5 * Math.PI) ^ 2 + 4), "", length)
+        Assert.Equal(-5.0!, Obj(row).y2, 3)
+        Assert.Equal(4.0!, Obj(row).z2, 3)
+    End Sub
+
+    <Fact>
     Public Sub CopyToClipboardAndPasteDropAnEqualObject()
         MakeDrawing()
         Tool(1)
