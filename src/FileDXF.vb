@@ -555,6 +555,7 @@ Friend Module FileDXF
         ' All counters and block storage are reset so that names and indexes from an earlier
         ' import cannot leak into this one.
         dxfTotalLayers = 0 'reset layer count
+        ReDim nLayerStyle(0)
         ReDim dxfStyles(1, 4)
         dxfTotalStyles = 0 'reset style count
         ReDim objBlock(0) 'reset block storage
@@ -820,6 +821,7 @@ SELECTSECTION:
                                                         ' table. dxfMakeLayer later finds entities' layers
                                                         ' by searching these names in the same order.
                                                         ReDim Preserve Drawings(drawingindex).LayerArray(dxfTotalLayers)
+                                                        ReDim Preserve nLayerStyle(0 To dxfTotalLayers)
                                                         Do
                                                             If Not ReadDxfInt(nCode) Then Exit Do
                                                             Select Case nCode
@@ -839,7 +841,6 @@ SELECTSECTION:
                                                                     ' index. Entities without their own group 6 use it
                                                                     ' through nLayerStyle.
                                                                     Call dxfMakeStyle(nStyle)
-                                                                    ReDim Preserve nLayerStyle(0 To dxfTotalLayers)
                                                                     nLayerStyle(dxfTotalLayers) = nStyle
 
                                                                 Case 62 'color

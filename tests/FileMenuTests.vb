@@ -192,6 +192,30 @@ Public Class FileMenuTests
         Menu("CloseToolStripMenuItem_Click")
     End Sub
 
+    ' An entity without a linetype takes its layer's: TRACK, the first layer, is DASHED; YARD names
+    ' none and so gives style 0 (CONTINUOUS), as does every layer once the file's layers name none.
+    <Fact>
+    Public Sub DxfEntityWithoutLineTypeTakesItsLayers()
+        Start()
+        Dim name As String = Path.Combine(Dir, "layers.dxf")
+        Dim dxf As String = File.ReadAllText(Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "data", "layers.dxf")))
+        File.WriteAllText(name, dxf)
+        Using Answer(name) : Menu("ImportDXFToolStripMenuItem_Click") : End Using
+        Assert.Empty(shown)
+        ' Rows 11 and 12 are the line on TRACK and the one on YARD.
+        With Drawings(CurrentDrawingIndex)
+            Assert.Equal({1S, 0S}, {.StyleArray(.ObjectArray(11).Style).LineStyle, .StyleArray(.ObjectArray(12).Style).LineStyle})
+        End With
+        Menu("CloseToolStripMenuItem_Click")
+        File.WriteAllText(name, dxf.Replace("  6" & vbCrLf & "DASHED" & vbCrLf, "").Replace("  6" & vbCrLf & "CONTINUOUS" & vbCrLf, ""))
+        Using Answer(name) : Menu("ImportDXFToolStripMenuItem_Click") : End Using
+        Assert.Empty(shown)
+        With Drawings(CurrentDrawingIndex)
+            Assert.Equal({0S, 0S}, {.StyleArray(.ObjectArray(11).Style).LineStyle, .StyleArray(.ObjectArray(12).Style).LineStyle})
+        End With
+        Menu("CloseToolStripMenuItem_Click")
+    End Sub
+
     <Fact>
     Public Sub MergeReadsA953Export()
         Start()
