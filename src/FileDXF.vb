@@ -1092,6 +1092,7 @@ BLOCKFIGS:
                                                                 ' x2/y2/z2, so the closing line joins the first
                                                                 ' vertex to the last.
                                                                 lclose.x2 = l.x2 : lclose.y2 = l.y2 : lclose.z2 = l.z2
+                                                                lclose.layer = l.layer : lclose.Style = l.Style
                                                                 If bBlockFlag Then
                                                                     objTmp = lclose
                                                                     dxfSaveBlockFigure(objTmp)
@@ -1217,6 +1218,8 @@ outputenties:
                                                 lclose.x2 = l.x2
                                                 lclose.y2 = l.y2
                                                 lclose.z2 = l.z2
+                                                lclose.layer = l.layer
+                                                lclose.Style = l.Style
                                                 If bBlockFlag Then
                                                     objTmp = lclose
                                                     dxfSaveBlockFigure(objTmp)

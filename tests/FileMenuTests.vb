@@ -194,6 +194,7 @@ Public Class FileMenuTests
 
     ' An entity without a linetype takes its layer's: TRACK, the first layer, is DASHED; YARD names
     ' none and so gives style 0 (CONTINUOUS), as does every layer once the file's layers name none.
+    ' A closed polyline's closing side keeps the polyline's layer and style.
     <Fact>
     Public Sub DxfEntityWithoutLineTypeTakesItsLayers()
         Start()
@@ -202,9 +203,14 @@ Public Class FileMenuTests
         File.WriteAllText(name, dxf)
         Using Answer(name) : Menu("ImportDXFToolStripMenuItem_Click") : End Using
         Assert.Empty(shown)
-        ' Rows 11 and 12 are the line on TRACK and the one on YARD.
+        ' Rows 11 and 12 are the line on TRACK and the one on YARD, rows 13 to 15 the sides of the
+        ' closed polyline on TRACK; the sides of the block's closed polyline on YARD, inserted on
+        ' layer 0, follow.
         With Drawings(CurrentDrawingIndex)
             Assert.Equal({1S, 0S}, {.StyleArray(.ObjectArray(11).Style).LineStyle, .StyleArray(.ObjectArray(12).Style).LineStyle})
+            Assert.Equal({"TRACK 1", "TRACK 1", "TRACK 1"}, {13, 14, 15}.Select(Function(i) .LayerArray(.ObjectArray(i).layer).layername & " " & .StyleArray(.ObjectArray(i).Style).LineStyle))
+            Assert.NotEmpty(Found(1).Skip(5))
+            Assert.All(Found(1).Skip(5), Sub(o) Assert.Equal("YARD", .LayerArray(o.layer).layername))
         End With
         Menu("CloseToolStripMenuItem_Click")
         File.WriteAllText(name, dxf.Replace("  6" & vbCrLf & "DASHED" & vbCrLf, "").Replace("  6" & vbCrLf & "CONTINUOUS" & vbCrLf, ""))
