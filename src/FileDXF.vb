@@ -1548,9 +1548,10 @@ terr:
         Else
             dxfBlocksInProgress.Add(blockindex)
             ReDim members(0)
-            ' GetFigureObjects is given row 0, so the block is first copied into that scratch row.
+            ' GetObjects is given row 0, so the block is first copied into that scratch row. Its
+            ' members are rows of objBlockObj, which GetObjects lists as they stand.
             Drawings(DrawingIndex).ObjectArray(0) = objBlock(blockindex)
-            GetFigureObjects(0, DrawingIndex, 0, members)
+            GetObjects(DrawingIndex, 0, members)
             nmembers = members(0)
             If nmembers = 0 Then
                 result = 0

@@ -204,12 +204,12 @@ Public Class FileMenuTests
         Using Answer(name) : Menu("ImportDXFToolStripMenuItem_Click") : End Using
         Assert.Empty(shown)
         ' Rows 11 and 12 are the line on TRACK and the one on YARD, rows 13 to 15 the sides of the
-        ' closed polyline on TRACK; the sides of the block's closed polyline on YARD, inserted on
-        ' layer 0, follow.
+        ' closed polyline on TRACK; the three sides of the block's closed polyline on YARD,
+        ' inserted on layer 0, follow.
         With Drawings(CurrentDrawingIndex)
             Assert.Equal({1S, 0S}, {.StyleArray(.ObjectArray(11).Style).LineStyle, .StyleArray(.ObjectArray(12).Style).LineStyle})
             Assert.Equal({"TRACK 1", "TRACK 1", "TRACK 1"}, {13, 14, 15}.Select(Function(i) .LayerArray(.ObjectArray(i).layer).layername & " " & .StyleArray(.ObjectArray(i).Style).LineStyle))
-            Assert.NotEmpty(Found(1).Skip(5))
+            Assert.Equal(3, Found(1).Skip(5).Count)
             Assert.All(Found(1).Skip(5), Sub(o) Assert.Equal("YARD", .LayerArray(o.layer).layername))
         End With
         Menu("CloseToolStripMenuItem_Click")
