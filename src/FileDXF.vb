@@ -903,6 +903,9 @@ SELECTSECTION:
                                             'Begin new block in DXF file
                                             blockstyle = -1
                                             blocklayer = 0
+                                            ' Like an entity, the block header starts with no
+                                            ' linetype (-1, use the layer's) on layer 0.
+                                            nStyle = -1 : nLayer = 0
                                             v = ""
 
                                             'General idea of process:

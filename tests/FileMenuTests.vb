@@ -213,6 +213,14 @@ Public Class FileMenuTests
             Assert.All(Found(1).Skip(5), Sub(o) Assert.Equal("YARD", .LayerArray(o.layer).layername))
         End With
         Menu("CloseToolStripMenuItem_Click")
+        ' With layer 0's linetype gone, the last one the layers name is TRACK's DASHED; the block's
+        ' sides still take YARD's.
+        File.WriteAllText(name, dxf.Replace("  6" & vbCrLf & "CONTINUOUS" & vbCrLf, ""))
+        Using Answer(name) : Menu("ImportDXFToolStripMenuItem_Click") : End Using
+        With Drawings(CurrentDrawingIndex)
+            Assert.All(Found(1).Skip(5), Sub(o) Assert.Equal(0S, .StyleArray(o.Style).LineStyle))
+        End With
+        Menu("CloseToolStripMenuItem_Click")
         File.WriteAllText(name, dxf.Replace("  6" & vbCrLf & "DASHED" & vbCrLf, "").Replace("  6" & vbCrLf & "CONTINUOUS" & vbCrLf, ""))
         Using Answer(name) : Menu("ImportDXFToolStripMenuItem_Click") : End Using
         Assert.Empty(shown)
